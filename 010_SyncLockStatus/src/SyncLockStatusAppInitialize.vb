@@ -1,0 +1,129 @@
+Option Explicit On
+Option Strict On
+Option Infer Off
+
+Imports DorleTra
+Imports System.Windows
+Imports System.Windows.Threading
+Imports SelriTo
+Imports MELRADEXComServiceSetLib
+Imports MELRADEXComConfigLib
+Imports System.Windows.Forms
+
+
+''' <summary>
+''' Startup for the lock-status client: reads the command line and configuration, builds the server
+''' list and starts discovery in the background.
+''' </summary>
+Public Class SyncLockStatusAppInitialize
+
+  Const ModuleName As String = "SyncLockStatusAppInitialize"
+
+  Public Function AppInit(ByVal NotifyIcon As System.Windows.Forms.NotifyIcon, ByVal Dispatcher As System.Windows.Threading.Dispatcher, ByVal ClientAppIcon As System.Windows.Media.ImageSource) As Boolean
+    Dim MELRADEX_Routine As Integer
+    Dim result As Boolean = False
+    Try
+      MELRADEX_Routine = cMELRADEX.MELRADEX_RoutinePush(ModuleName & "." & "AppInit", -2)
+
+      ' An invalid command line returns False with only a log entry. The routine is still popped
+      ' in Finally.
+      If AppInitUtil.ProcessCommandLine(cMELRADEX) = False Then
+        cMELRADEX.cMELRADEXLog.InsertMsg("Command line not valid", True, True)
+        Exit Function
+      End If
+
+      UpdateConnectionUsers()
+
+      ServiceSet = AppInitUtil.GetConfiguredComServiceSet(cMELRADEX)
+
+      Dim LocalConfig As MELRADEXComConfigLib.ServiceConfig = _
+        ServiceSet.clsMELRADEXComConfig.FindOrCreateServiceConfig(System.Environment.MachineName, "", PelneVex.MFTEnums.AgentConfig_Flags.Server, CType(2, PelneVex.MFTEnums.BindingTypes), CType(0, PelneVex.MFTEnums.EncryptionTypes), 0, CType(0, PelneVex.MFTEnums.Server_ServiceConfigsFlags))
+
+      ' Needs ServiceSet from above, so this step must not move before GetConfiguredComServiceSet.
+      g_ClientConfig = New SelriTo.MELRADEXClientConfig(cMELRADEX, ServiceSet, g_WPFThemes, g_Servers, NotifyIcon, Dispatcher, ClientAppIcon)
+
+      CreateClientsFromDB()
+
+      '  Make servers list from configured componets
+      LoadServersList()
+
+      ' Set before the background tasks start, so their later failures do not change the result.
+      result = True
+
+      If LocalConfig.DiscoverOtherServices Then
+        ' LongRunning asks for a dedicated thread, so these long-lived loops do not hold
+        ' thread-pool threads.
+        Task.Factory.StartNew(Sub() ServiceSet.ListenForAnnouncements(), TaskCreationOptions.LongRunning)
+      End If
+
+      '  Further process on server locations for schedulers
+      Task.Factory.StartNew(Sub() ServiceSet.LocateSchedulers(), TaskCreationOptions.LongRunning)
+
+    Catch ex As Exception
+      MELRADEX_AssertNotify(ex)
+    Finally
+      cMELRADEX.MELRADEX_RoutinePop(MELRADEX_Routine)
+    End Try
+    Return result
+  End Function
+
+  ''' <summary>
+  ''' Rebuilds g_Servers from configured services that have a scheduler. Existing entries are
+  ''' reused, so their state is kept.
+  ''' </summary>
+  Private Sub LoadServersList()
+
+    Dim MELRADEX_Routine As Integer
+
+    Try
+      MELRADEX_Routine = cMELRADEX.MELRADEX_RoutinePush(ModuleName & "." & "LoadServersList", -2)
+
+      '  Make servers list from configured components
+      Dim MyServersList As List(Of SchedulerServiceItem) = New List(Of SchedulerServiceItem)
+
+      Dim ServiceConfigList As List(Of MELRADEXComConfigLib.ServiceConfig) = ServiceSet.clsMELRADEXComConfig.ServiceConfigList
+
+      For Each config As ServiceConfig In ServiceConfigList
+        If config.HasScheduler Then
+          ' Look for existing configured service in SchedulerServiceItem List .Component.ComServerName
+          Dim bAdd As Boolean = False
+          SyncLock g_Servers
+          For Each Scheduler As SchedulerServiceItem In g_Servers
+            ' Matches on upper-case computer name, so names differing only in case map to one
+            ' entry.
+            If Scheduler.ComService.ComServerNameUpper = config.ComputerName.ToUpperInvariant() Then
+              MyServersList.Add(Scheduler)
+              bAdd = True
+              Exit For
+            End If
+          Next
+          End SyncLock
+          '  If not in list then add to list as untested
+          If bAdd = False Then
+            Dim Scheduler As SchedulerServiceItem
+            Dim Service As ComServiceItem = ServiceSet.FindOrCreateServiceItem(config.ComputerName, "", PelneVex.MFTEnums.AgentConfig_Flags.Server)
+            Scheduler = New SchedulerServiceItem(config, Service)
+            MyServersList.Add(Scheduler)
+            If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg("Adding Scheduler: " & Scheduler.ToString, True, True)
+          End If
+        End If
+      Next
+
+      MyServersList.Sort()
+
+      g_Servers.Clear()
+      For Each scheduler As SchedulerServiceItem In MyServersList
+        g_Servers.Add(scheduler)
+      Next
+
+      ServiceSet.clsMELRADEXComConfig.WriteXMLDatabase()
+    Catch ex As Exception
+      MELRADEX_AssertErrAttach(ex)
+      ' Logged here and then rethrown, so AppInit notifies the user and returns False.
+      Throw
+    Finally
+      cMELRADEX.MELRADEX_RoutinePop(MELRADEX_Routine)
+    End Try
+  End Sub
+
+End Class
