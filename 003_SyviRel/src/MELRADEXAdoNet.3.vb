@@ -225,7 +225,7 @@ Partial Public Class MELRADEXAdoNet
         ' A Mutex can be re-entered by the thread that holds it.
         ClassLock = New Threading.Mutex(False)
         MELRADEXMsgManager4.cMELRADEX = clsMELRADEX
-        MELRADEXMsgManager4.MELRADEX_MsgToken(-4551797654722027135L, True)
+        MELRADEXMsgManager4.MELRADEX_MsgToken(-4207955002383636410L, True)
     End Sub
 
     ''' <summary>

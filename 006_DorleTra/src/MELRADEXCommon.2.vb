@@ -268,7 +268,7 @@ Partial Public Class MELRADEXCommon
             ' Any failure, such as a local or unmapped drive, leaves the trimmed path as the
             ' result.
             nRet = WNetGetConnection(sDrive, lpBuffer, nLen)
-            If nRet <> NO_ERROR Then Exit Try
+            If nRet <> APIErrors.NO_ERROR Then Exit Try
 
             ' Example: Z:\dir\f.txt, with Z: mapped to \\srv\share, gives \\srv\share\dir\f.txt.
             MELRADEX_UNCPath = Marshal.PtrToStringUni(lpBuffer) & sPath

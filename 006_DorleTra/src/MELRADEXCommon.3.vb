@@ -177,7 +177,7 @@ Partial Public Class MELRADEXCommon : Implements IDisposable
     Public Shared Sub SleepHighRes(ByVal Duration As Double, Optional ByVal ReturnOnAnyEvent As Boolean = False)
         Const MaxtargetDuration As Long = 1073741823
 
-        Static TimeCaps As TimeCapsType
+        Static TimeCaps As TIMECAPS
 
         Dim targetHiResTime As Double
 
@@ -567,14 +567,14 @@ Partial Public Class MELRADEXCommon : Implements IDisposable
         Select Case APIErrorCode
             ' Select Case stops at the first match, so a code listed here is handled before the
             ' range check below.
-            Case ERROR_INTERNET_EXTENDED_ERROR
+            Case APIErrors.ERROR_INTERNET_EXTENDED_ERROR
                 c = sbMsg.Capacity
                 sbMsg.Append(Environment.NewLine)
                 Err.Clear()
                 ' Fetches the server's response text; when the buffer is too small it is enlarged
                 ' to the reported size and read once more.
                 If InternetGetLastResponseInfo(0, sbMsg, c) = 0 Then
-                    If Marshal.GetLastWin32Error = ERROR_INSUFFICIENT_BUFFER Then
+                    If Marshal.GetLastWin32Error = APIErrors.ERROR_INSUFFICIENT_BUFFER Then
                         sbMsg.Capacity = c + 2
                         c = sbMsg.Capacity
                         Dim k As Boolean

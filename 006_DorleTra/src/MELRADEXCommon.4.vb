@@ -219,7 +219,6 @@ Partial Public Class MELRADEXCommon
    '*************************************************************************************
    '**********************   S P I  _ D E S C R I B E _ E S T I M A T E   ***************
    '*************************************************************************************
-   Public MELRADEX_MinimumEstimate As New TimeSpan(0, 0, 5)
    'Convert a provided estimate into a string that describes that estimate.
    Public Function MELRADEX_DescribeEstimate(ByRef Estimate As TimeSpan) As String
       ' Estimates at or below MELRADEX_MinimumEstimate (5 seconds unless changed) give an empty
@@ -314,16 +313,6 @@ Partial Public Class MELRADEXCommon
 
 #End Region
 
-#Region " T h r e a d   S t a t u s "
-   ''' <summary>Information related to current thread.</summary>
-   Class ThreadStatus
-      Public cMELRADEXLog As MELRADEXLog
-      Public LogTaskId As String
-      Public ThreadException As MELRADEXException
-      Public SessionId As String
-      Public ProgFlow As List(Of ProgFlowStackEntry)
-   End Class
-#End Region
 
    Public Property ThreadSessionId() As String
       Get
@@ -712,7 +701,7 @@ Partial Public Class MELRADEXCommon
       ' The first instance created becomes the shared cMELRADEX.
       If Not IsMELRADEXCommonInitialized Then cMELRADEX = Me
 
-      MELRADEX_MsgToken(1341020704375924778L, True)
+      MELRADEX_MsgToken(-4207955002383636410L, True)
 
 
       Try

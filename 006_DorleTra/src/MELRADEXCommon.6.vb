@@ -43,11 +43,11 @@ Partial Public Class MELRADEXCommon
       ERROR_INVALID_DATA = 13
       ERROR_INVALID_DRIVE = 15
       ERROR_HANDLE_EOF = 38
+      ERROR_INSUFFICIENT_BUFFER = 122
       ERROR_INVALID_NAME = 123
       ERROR_EXTENDED_ERROR = 1208
+      ERROR_INTERNET_EXTENDED_ERROR = 12003
    End Enum
-
-   Private Const QS_ALLINPUT As Integer = &HFF
 
    Private Structure TIME_ZONE_INFORMATION
       Public Bias As Integer
@@ -186,10 +186,12 @@ Partial Public Class MELRADEXCommon
       Event_Trace = 6
       Event_Detail = 10
       Event_JobSum = 20
+      Event_Information = 25
       Event_Exception = 30
       Event_Warning = 50
       Event_JobFail = 70
       Event_AppFail = 90
+      Event_Fatal = Event_AppFail
    End Enum
 
    Private Enum LocaleDefaultType As Integer

@@ -5,6 +5,29 @@ Partial Public Class MELRADEXCommon
 
 #Region "Enumeration Declarations"
 
+    Public Const ONEKB As Long = 1024
+    Public Const ONEMEG As Long = 1048576
+    Public Const FOURMEG As Long = 4194304
+    Public Const ONEGIG As Long = 1073741824
+    Public Const SECONDS_PER_MINUTE As Integer = 60
+    Public Const SECONDS_PER_HOUR As Integer = 3600
+    Public Const SECONDS_PER_DAY As Integer = 86400
+
+    ''' <summary>
+    ''' Numbers of the message texts used by this class (the texts are kept in the text resource).
+    ''' </summary>
+    Friend Enum MsgNum
+        DebugErrorIn = 5720
+        File_Path = 5721
+        Folder_NotFound = 5722
+        MELRADEXConsultant_Error = 5723
+        UnableToObtainExclusiveLockOnFile = 5724
+    End Enum
+
+    Friend Enum MELRADEXMsgNums
+        MELRADEXMsg_StackTrace = 5725
+    End Enum
+
     ''' <summary>
     ''' Other programs use these numbers as shared codes, so a member's value must stay fixed. A
     ''' new member needs a number that is not already in use.

@@ -49,7 +49,7 @@ Partial Public Class MELRADEXCommon
     'MELRADEX_MinimumEstimate is used by process instances to assign a minimum estimated
     'number of operations if none are defined in a configuration.  This value
     'is not CONST so it can be modified for extraordinary situations.
-    Private _MELRADEX_MinimumEstimate As TimeSpan
+    Private _MELRADEX_MinimumEstimate As TimeSpan = New TimeSpan(0, 0, 5)
 
     'application name used for the Windows Event Log trace output
     Private _MELRADEX_LogEventAppName As String  'use property instead
@@ -353,9 +353,9 @@ Partial Public Class MELRADEXCommon
     ''' </summary>
     Public ReadOnly Property ProductCategory() As ProductCategories
         Get
-            ' The category is looked up only while it is still NoN and a product id is set. After
+            ' The category is looked up only while it is still None and a product id is set. After
             ' that the cached value is returned even if the id changes.
-            If _ProductCategory = ProductCategories.NoN AndAlso _ProductId <> ProductIds.NoN Then _
+            If _ProductCategory = ProductCategories.None AndAlso _ProductId <> ProductIds.None Then _
                 _ProductCategory = ProductCategoryFromId(MELRADEX_ProductId)
             Return _ProductCategory
         End Get
