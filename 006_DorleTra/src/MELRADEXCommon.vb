@@ -52,7 +52,7 @@ Partial Public Class MELRADEXCommon
     Private _MELRADEX_MinimumEstimate As TimeSpan = New TimeSpan(0, 0, 5)
 
     'application name used for the Windows Event Log trace output
-    Private _MELRADEX_LogEventAppName As String  'use property instead
+    Private _MELRADEX_LogEventAppName As String = ""  'use property instead
 
     ''' <summary>
     ''' Default size for new stack trace to save when expired and drop off the end
@@ -94,9 +94,9 @@ Partial Public Class MELRADEXCommon
     ''' </summary>
     Private m_NoUserInterface As Boolean
 
-    Private m_ThreadList As Dictionary(Of Integer, ThreadStatus)
-    Private m_TaskLogs As Dictionary(Of String, TaskLogStatus)
-    Private m_ThreadListLock As Object
+    Private m_ThreadList As New Dictionary(Of Integer, ThreadStatus)
+    Private m_TaskLogs As New Dictionary(Of String, TaskLogStatus)
+    Private m_ThreadListLock As New Object
 
     ''' <summary>
     ''' These equal the Win32 flags 0x100 and 0x1000.
@@ -158,7 +158,7 @@ Partial Public Class MELRADEXCommon
     Private LocaleDecimalSeparator As String
     Private Locale24HrClock As Boolean
     Private Locale1stWeekday As Integer
-    Private LocaleAbbrWeekdays As String()
+    Private LocaleAbbrWeekdays As String() = New String(6) {}
     Private Initialized As Boolean
     Private fLeadZeros As Boolean
     Private sThousand As String
@@ -170,8 +170,8 @@ Partial Public Class MELRADEXCommon
     Private tzDifferential As Integer
     Private TimeZoneInfo As TIME_ZONE_INFORMATION
 
-    Private m_MemoryTrace As Dictionary(Of Long, MemoryTraceEntry)
-    Private m_MemoryTraceLock As Object
+    Private m_MemoryTrace As New Dictionary(Of Long, MemoryTraceEntry)
+    Private m_MemoryTraceLock As New Object
 
     Private _ProductId As ProductIds
 
