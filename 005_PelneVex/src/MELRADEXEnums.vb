@@ -134,6 +134,8 @@ Public Class MELRADEXEnums
         TraceEntityIODetails = 65536
         TraceRebexDetails = 131072
         TraceHubStatus = 262144
+        Throttle = 524288
+        MessageDetail = 1048576
     End Enum
     <Flags()>
     Enum PermissionGrantedFlags

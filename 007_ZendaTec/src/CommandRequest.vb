@@ -58,7 +58,7 @@ Imports System.Runtime.Serialization
         <DataMember(Order:=1)> _
         Public Property CommandType As CommandTypes        ' to distinguish requests from replies
         <DataMember(Order:=2)> _
-        Public Property ProgramType As DorleTra.SPICommon.SPIProgramIds ' identify sender by program, DataConnect or MirrorManager
+        Public Property ProgramType As DorleTra.MELRADEXCommon.MELRADEXProgramIds ' identify sender by program, DataConnect or MirrorManager
         ''' <summary>
         ''' The initializer runs only for requests built locally; the data contract serializer skips
         ''' constructors and initializers, so a received request keeps the sender's RequestId.
@@ -94,7 +94,7 @@ Imports System.Runtime.Serialization
         <DataMember(Order:=17)> _
          Public Property CommandText As String  ' the crux biscuit, the command
         <DataMember(Order:=18)> _
-        Public Property PermissionsGranted As PelneVex.SPIEnums.PermissionGrantedFlags
+        Public Property PermissionsGranted As PelneVex.MELRADEXEnums.PermissionGrantedFlags
         <DataMember(Order:=19)> _
         Public Property Flags As CommandFlags                 'Commandflags used
         <DataMember(Order:=20)> _
@@ -102,7 +102,7 @@ Imports System.Runtime.Serialization
         <DataMember(Order:=21)> _
         Public Property FileVerisons As FileVersion()
         <DataMember(Order:=22)> _
-        Public Property ExData As DorleTra.SPIExceptionData
+        Public Property ExData As DorleTra.MELRADEXExceptionData
         <DataMember(Order:=23)> _
         Public Property LogRecords As LogRecord() = Nothing
         <DataMember(Order:=24)> _

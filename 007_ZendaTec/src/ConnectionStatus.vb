@@ -27,7 +27,7 @@ Imports System.Text
         <DataMember(Order:=3)> _
         Public Property e As ConnectionStatuses
         <DataMember(Order:=4)> _
-        Public Property exData As DorleTra.SPIExceptionData
+        Public Property exData As DorleTra.MELRADEXExceptionData
         ''' <summary>
         ''' The empty default applies only to instances built locally; deserialization skips it, so
         ''' a message without this member leaves it Nothing.

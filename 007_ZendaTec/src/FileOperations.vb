@@ -360,7 +360,7 @@ End Class
 		Return Me.ToString(0, 0)
 	End Function
 
-	Public Function ToString(ByVal Indent As Integer _
+	Public Overloads Function ToString(ByVal Indent As Integer _
 													 , Optional ByVal DetailLevel As MELRADEXEnums.LogDetailLevels = MELRADEXEnums.LogDetailLevels.none _
 													 ) As String
 		Dim rtn As String
@@ -392,12 +392,12 @@ End Class
 		' A null array and an empty array both print as "Nothing".
 		If Me.SecurityDescriptor Is Nothing OrElse Me.SecurityDescriptor.Length = 0 Then
 			rtn &= sIndent & "SecurityDescriptor=Nothing"
-		ElseIf (DetailLevel And MELRADEXEnums.LogDetailLevels.Security) <> MELRADEXEnums.LogDetailLevels.none Then
+		ElseIf (DetailLevel And MELRADEXEnums.LogDetailLevels.TraceSecurityDescriptors) <> MELRADEXEnums.LogDetailLevels.none Then
 			' The bytes are parsed from offset 0 as a non-container, non-directory-service object,
 			' and the indent is passed on to the trace.
 			rtn &= MELRADEXSecurityDescriptor.TraceSecurityDescriptor(New System.Security.AccessControl.CommonSecurityDescriptor(False, False, Me.SecurityDescriptor, 0), Indent)
 		Else
-			' Without the Security detail bit, only the byte count is logged.
+			' Without the TraceSecurityDescriptors detail bit, only the byte count is logged.
 			rtn &= sIndent & String.Format("SecurityDescriptor.Length={0:n0}", Me.SecurityDescriptor.Length)
 		End If
 

@@ -2,7 +2,7 @@ Imports System.Runtime.Serialization
 Imports System.Text
 Imports PelneVex
 Imports PelneVex.MFTEnums
-Imports DorleTra.SPICommon
+Imports DorleTra.MELRADEXCommon
 
 ''' <summary>
 ''' Serialised with DataContractSerializer in the Order values below. Changing a name or an Order
@@ -62,7 +62,7 @@ Public Class MFTCompletedAction
     Public Overrides Function ToString() As String
         Dim sb As New StringBuilder(2048)
         sb.AppendFormat("MFTCompletedAction SourceRootPathId={0}", SourceRootPathId)
-        sb.AppendFormat(", SourceVolumeId={0}", SPIEnums.DisplayKeyWithHubId(SourceVolumeId))
+        sb.AppendFormat(", SourceVolumeId={0}", MELRADEXEnums.DisplayKeyWithHubId(SourceVolumeId))
         sb.AppendFormat(", SourceParentFolderId={0:n0}", SourceParentFolderId)
         sb.AppendFormat(", SourceFileId={0:n0}", SourceFileId)
         sb.AppendFormat(", RecordNumber={0:n0}", RecordNumber)
@@ -70,7 +70,7 @@ Public Class MFTCompletedAction
         sb.Append(vbCrLf)
 
         sb.AppendFormat("DestRootPathId={0}", DestRootPathId)
-        sb.AppendFormat(", DestVolumeId={0}", SPIEnums.DisplayKeyWithHubId(DestVolumeId))
+        sb.AppendFormat(", DestVolumeId={0}", MELRADEXEnums.DisplayKeyWithHubId(DestVolumeId))
         sb.AppendFormat(", DestParentFolderId={0:n0}", DestParentFolderId)
         sb.AppendFormat(", DestFileId={0:n0}", DestFileId)
         ' Flags show as lower-case hex without leading zeros, so 10 shows as 0xa.

@@ -1,6 +1,6 @@
 Imports System.Runtime.Serialization
 Imports System.Text
-Imports DorleTra.SPICommon
+Imports DorleTra.MELRADEXCommon
 
 <DataContract()>
 Public Class MFTDBUpdates
@@ -11,7 +11,7 @@ Public Class MFTDBUpdates
     <DataMember(Order:=3)>
     Public Property DBUpdates As List(Of MFTDBUpdate)
     <DataMember(Order:=4)>
-    Public Property ProgramType As SPIProgramIds
+    Public Property ProgramType As MELRADEXProgramIds
     <DataMember(Order:=5)>
     Public Property RequestorUserId As String
     <DataMember(Order:=6)>
