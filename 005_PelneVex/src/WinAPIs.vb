@@ -163,7 +163,7 @@ Public Class WinAPIs
     Public Declare Unicode Function WNetGetConnection Lib "mpr.dll" Alias "WNetGetConnectionW" (ByVal lpLocalName As String, ByVal lpRemoteName As StringBuilder, ByRef lpnLength As Integer) As Integer
     Public Declare Unicode Function WNetOpenEnum Lib "mpr.dll" Alias "WNetOpenEnumW" (ByVal dwScope As Integer, ByVal dwType As Integer, ByVal dwUsage As Integer, ByRef lpNetResource As NETRESOURCE, ByRef lphEnum As IntPtr) As Integer
     Public Declare Unicode Function WNetEnumResource Lib "mpr.dll" Alias "WNetEnumResourceW" (ByVal hEnum As IntPtr, ByRef lpcCount As Integer, ByVal lpBuffer As IntPtr, ByRef lpBufferSize As Integer) As Integer
-    Public Declare Unicode Function WNetGetLastError Lib "mpr.dll" Alias "WNetGetLastErrorW" (ByRef lpError As Integer, ByVal lpErrorBuf As StringBuilder, ByVal nErrorBufSize As Integer, ByVal lpNameBuf As StringBuilder, ByVal nNameBufSize As Integer) As Integer
+    Public Declare Auto Function WNetGetLastError Lib "mpr.dll" (ByRef lpError As Integer, ByVal lpErrorBuf As StringBuilder, ByVal nErrorBufSize As Integer, ByVal lpNameBuf As StringBuilder, ByVal nNameBufSize As Integer) As Integer
     Public Declare Unicode Function WNetGetUser Lib "mpr.dll" Alias "WNetGetUserW" (ByVal lpName As String, ByVal lpUserName As StringBuilder, ByRef lpnLength As Integer) As Integer
     Public Declare Unicode Function WNetCloseEnum Lib "mpr.dll" (ByVal hEnum As IntPtr) As Integer
     Public Declare Unicode Function NetShareGetInfo Lib "netapi32.dll" (ByVal servername As String, ByVal netname As String, ByVal level As Integer, ByRef bufptr As IntPtr) As Integer
