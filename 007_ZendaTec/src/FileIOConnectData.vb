@@ -24,11 +24,7 @@ Public Class FileIOConnectData
     Public Property VersionString As String
     <DataMember(Order:=4)>
     Public Property VersionInt As Int32
-    ''' <summary>
-    ''' Shares Order 4 with VersionInt; members with equal Order are serialized alphabetically, so
-    ''' Flags goes before VersionInt.
-    ''' </summary>
-    <DataMember(Order:=4)>
+    <DataMember(Order:=10)>
     Public Property Flags As ConnectFlags
     <DataMember(Order:=5)>
     Public Property ComputerName As String

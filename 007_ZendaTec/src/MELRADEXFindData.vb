@@ -390,9 +390,9 @@ Public Class MELRADEXFindDataMember
   Private Sub FixTimeZone()
    
     ' The offset is taken for the current moment and applied to all three times alike.
-    m_LastWriteTime = m_LastWriteTime - TimeZone.CurrentTimeZone.GetUtcOffset(Now).TotalMinutes * 60000
-    m_CreationTime = m_CreationTime - TimeZone.CurrentTimeZone.GetUtcOffset(Now).TotalMinutes * 60000
-    m_LastAccessTime = m_LastAccessTime - TimeZone.CurrentTimeZone.GetUtcOffset(Now).TotalMinutes * 60000
+    m_LastWriteTime = m_LastWriteTime - TimeZone.CurrentTimeZone.GetUtcOffset(Now).Ticks
+    m_CreationTime = m_CreationTime - TimeZone.CurrentTimeZone.GetUtcOffset(Now).Ticks
+    m_LastAccessTime = m_LastAccessTime - TimeZone.CurrentTimeZone.GetUtcOffset(Now).Ticks
 
   End Sub
 

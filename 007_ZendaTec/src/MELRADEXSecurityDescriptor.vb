@@ -542,8 +542,8 @@ Exit_Function:
 																				 }
 
 		With sb
-			' *** Was ACL defaulted?
-			If ((SecurityDescriptor.ControlFlags And ControlFlags.DiscretionaryAclDefaulted) <> 0) Then
+			' *** Was the DACL defaulted? (The SACL's flag is reported by the caller.)
+			If Acl Is SecurityDescriptor.DiscretionaryAcl AndAlso ((SecurityDescriptor.ControlFlags And ControlFlags.DiscretionaryAclDefaulted) <> 0) Then
 				.Append("DACL values obtained from defaults. ")
 			End If
 

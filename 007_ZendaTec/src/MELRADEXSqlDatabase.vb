@@ -21,11 +21,7 @@ Public Class MELRADEXSqlDatabase
     Public Property LastLogBackupDate As Date
   <DataMember(Order:=6)> _
      Public Property FileList As SqlFileItem()
-  ''' <summary>
-  ''' This shares Order 6 with FileList. DataContractSerializer orders equal Order values
-  ''' alphabetically, so BackupFileList is written before FileList.
-  ''' </summary>
-  <DataMember(Order:=6)> _
+  <DataMember(Order:=7)> _
        Public Property BackupFileList As MELRADEXSqlBackupFile()
 
   ''' <summary>

@@ -588,6 +588,8 @@ Public Class MFTFileStatusPkg
                    (Me.FileItems Is Nothing OrElse Me.FileItems.Count = 0) AndAlso
                    (Me.SubfolderItems Is Nothing OrElse Me.SubfolderItems.Count = 0) AndAlso
                    (Me.Alerts Is Nothing OrElse Me.Alerts.Count = 0) AndAlso
+                   (Me.CompletedActions Is Nothing OrElse Me.CompletedActions.Count = 0) AndAlso
+                   (Me.SystemStatistics Is Nothing) AndAlso
                    (Me.MELRADEXExData Is Nothing) Then
                     'No more left
 

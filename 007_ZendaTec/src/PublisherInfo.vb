@@ -365,7 +365,6 @@ Public Class PublisherInfo
                 Next
                 If locksStatuses.Count > 0 Then
                     .StatusChange = .StatusChange Or StatusChangeFlags.LockStatuses
-                    BytesAvail -= ClassSize
                     .LockStatuses = locksStatuses.ToArray
                 End If
 

@@ -438,10 +438,10 @@ Public Class StatusPackage
 				Dim lockCount As Integer = Me.LockStatuses.Count
 				' Determine max we can send
 				For li As Integer = 0 To UBound(Me.LockStatuses)
-					tSize += Me.LockStatuses(li).ClassSize
-					If tSize > BytesAvail Then
+					If tSize + Me.LockStatuses(li).ClassSize > BytesAvail Then
 						Exit For
 					End If
+					tSize += Me.LockStatuses(li).ClassSize
 					tCount += 1
 				Next
 				' When not even the first lock fits, nothing is moved and the source array and
