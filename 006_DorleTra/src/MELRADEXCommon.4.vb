@@ -384,7 +384,7 @@ Partial Public Class MELRADEXCommon
                CurStatus.cMELRADEXLog.ThreadRelease()
             End If
          Else
-            cMELRADEXLog.ThreadRelease()
+            m_MELRADEXLog?.ThreadRelease()
          End If
       End If
    End Sub

@@ -293,7 +293,7 @@ Partial Public Class MELRADEXCommon
                      .Name.ToUpperInvariant,
                      .EnglishName.ToUpperInvariant,
                      .TwoLetterISOLanguageName.ToUpperInvariant,
-                     .ThreeLetterISOLanguageName,
+                     .ThreeLetterISOLanguageName.ToUpperInvariant,
                      .ThreeLetterWindowsLanguageName,
                      .NativeName.ToUpperInvariant
 
@@ -324,7 +324,7 @@ Partial Public Class MELRADEXCommon
 
          ' The result is computed once and cached in Static variables for later calls.
          If Not Checked Then
-            Result = Len(Environment.ExpandEnvironmentVariables("%ProgramFiles(x86)%")) > 0
+            Result = Len(Environment.GetEnvironmentVariable("ProgramFiles(x86)")) > 0
             Checked = True
          End If
          Is_x64 = Result

@@ -390,7 +390,7 @@ Partial Public Class MELRADEXCommon
             Case ProductIds.MELRADEXSyncWeb
                 Return ProductCategories.MELRADEXSyncWeb
             Case Else
-                Throw New ApplicationException(String.Format("Unrecognized ProductId={0}", _ProductId.ToString))
+                Throw New ApplicationException(String.Format("Unrecognized ProductId={0}", Id.ToString))
         End Select
     End Function
 

@@ -279,19 +279,16 @@ Public Class MELRADEXException
                 ' Attempts to unload an application domain.
                 MELRADEXExceptionNumber = 1026
             ElseIf TypeOf Exception Is ApplicationException Then
-                MELRADEXExceptionNumber = 1026
-            ElseIf TypeOf Exception Is ArgumentException Then
-                ' Non-null argument that is passed to a method.
-                MELRADEXExceptionNumber = 1028
+                MELRADEXExceptionNumber = 1027
             ElseIf TypeOf Exception Is ArgumentNullException Then
                 ' Null argument that is passed to a method that doesn't accept it.
                 MELRADEXExceptionNumber = 1029
             ElseIf TypeOf Exception Is ArgumentOutOfRangeException Then
                 ' Argument value is out of range.
                 MELRADEXExceptionNumber = 1030
-            ElseIf TypeOf Exception Is ArithmeticException Then
-                ' Error in an arithmetic, casting, or conversion operation.
-                MELRADEXExceptionNumber = 1031
+            ElseIf TypeOf Exception Is ArgumentException Then
+                ' Non-null argument that is passed to a method.
+                MELRADEXExceptionNumber = 1028
             ElseIf TypeOf Exception Is ArrayTypeMismatchException Then
                 ' Attempting to store the wrong type of object in an array.
                 MELRADEXExceptionNumber = 1032
@@ -332,6 +329,9 @@ Public Class MELRADEXException
                 ' Arithmetic, casting, or conversion operation results in an overflow.
                 MELRADEXExceptionNumber = 1045
 
+            ElseIf TypeOf Exception Is ArithmeticException Then
+                ' Error in an arithmetic, casting, or conversion operation.
+                MELRADEXExceptionNumber = 1031
                 ' *****************************************************************************************************************
                 ' The following exceptions are not in the System namespace.
                 ' *****************************************************************************************************************
@@ -366,10 +366,6 @@ Public Class MELRADEXException
                 MELRADEXExceptionNumber = 1047
                 ' System.Data.ConstraintException, Tries to carry out an action which violates a constraint.
 
-            ElseIf TypeOf Exception Is System.Data.DataException Then
-                MELRADEXExceptionNumber = 1048
-                ' System.Data.DataException, ADO.NET related exception.
-
             ElseIf TypeOf Exception Is System.Data.DBConcurrencyException Then
                 MELRADEXExceptionNumber = 1049
                 ' System.Data.DBConcurrencyException, Attempts to change row that doesn't exist.
@@ -395,9 +391,6 @@ Public Class MELRADEXException
                 MELRADEXExceptionNumber = 1054
                 ' System.Data.InvalidExpressionException, Expression is invalid.
 
-            ElseIf TypeOf Exception Is System.Data.InvalidExpressionException Then
-                MELRADEXExceptionNumber = 1055
-
             ElseIf TypeOf Exception Is System.Data.MissingPrimaryKeyException Then
                 ' System.Data.MissingPrimaryKeyException, Accesses a row that does not have primary key defined.
                 MELRADEXExceptionNumber = 1056
@@ -414,13 +407,16 @@ Public Class MELRADEXException
                 ' System.Data.RowNotInTableException, Edits a row that does not exist in a table.
                 MELRADEXExceptionNumber = 1059
 
-            ElseIf TypeOf Exception Is System.Data.SyntaxErrorException Then
-                ' System.Data.SyntaxErrorException, Error in a syntax.
+            ElseIf TypeOf Exception Is System.Data.StrongTypingException Then
+                ' System.Data.StrongTypingException, Accesses a DBNull value in a strongly typed DataSet.
                 MELRADEXExceptionNumber = 1060
 
             ElseIf TypeOf Exception Is System.Data.SyntaxErrorException Then
                 ' System.Data.SyntaxErrorException, Error in a syntax.
                 MELRADEXExceptionNumber = 1061
+
+            ElseIf TypeOf Exception Is System.Data.InvalidExpressionException Then
+                MELRADEXExceptionNumber = 1055
 
             ElseIf TypeOf Exception Is System.Data.TypedDataSetGeneratorException Then
                 ' System.Data.TypedDataSetGeneratorException, Certain objects share the same name.
@@ -429,6 +425,10 @@ Public Class MELRADEXException
             ElseIf TypeOf Exception Is System.Data.VersionNotFoundException Then
                 ' System.Data.VersionNotFoundException, Retrieves data but version of the data is inexistent.
                 MELRADEXExceptionNumber = 1063
+
+            ElseIf TypeOf Exception Is System.Data.DataException Then
+                MELRADEXExceptionNumber = 1048
+                ' System.Data.DataException, ADO.NET related exception.
 
             Else
                 ' Fallback for any exception type not listed.

@@ -145,7 +145,7 @@ Public Class MELRADEXLog
   ''' <param name="WrapTraceSize">Number of buffer lines to save when logging is not turned on or a log is not active yet</param>
   ''' <returns>True if successful. False if not.</returns>
   Public Function LogStart(ByVal GenerateInfoLines As Boolean, ByVal WrapTraceSize As Integer) As Boolean
-    Return LogStart(False, False, True, WrapTraceSize)
+    Return LogStart(False, False, GenerateInfoLines, WrapTraceSize)
   End Function
   ''' <summary>
   ''' Starts logging (appending to an existing log) or resuming logging
@@ -715,7 +715,7 @@ Public Class MELRADEXLog
 
 
       ' If ThreadSessionId set to " " then do not write the thread information if the log has already been opened
-      If VThreadSessionId = " " AndAlso LogIsOpen() Then Return
+      Dim SkipInfo As Boolean = VThreadSessionId = " " AndAlso LogIsOpen()
 
       If ThreadId = 0 Then ThreadId = Thread.CurrentThread.ManagedThreadId
       ' A change of thread triggers a new header only when there is no session id. A change of
@@ -728,7 +728,7 @@ Public Class MELRADEXLog
       If Len(Current) > 0 AndAlso _
        Current <> LastLogTaskId Then WriteInfo = True : LastLogTaskId = Current
 
-      If WriteInfo AndAlso m_GenerateInfoLines Then
+      If WriteInfo AndAlso m_GenerateInfoLines AndAlso Not SkipInfo Then
         Static VStrBInfo As New StringBuilder(2048)
         VStrBInfo.Clear()
         If m_IncludeDurations Then
