@@ -16,7 +16,7 @@ Module MELRADEXMsgManager4
     ''' </summary>
     Friend Property cMELRADEX() As DorleTra.MELRADEXCommon
         Get
-            If m_cMELRADEX Is Nothing Then m_cMELRADEX = New DorleTra.MELRADEXCommon("MELRADEX", DorleTra.MELRADEXCommon.ProductIds.MELRADEX, MELRADEX_ProductVersion(), MELRADEX_AssemblyFileVersion(), False, DorleTra.MELRADEXCommon.MELRADEXProgramIds.None)
+            If m_cMELRADEX Is Nothing Then m_cMELRADEX = New DorleTra.MELRADEXCommon("MELRADEX", DorleTra.MELRADEXCommon.ProductIds.None, MELRADEX_ProductVersion(), MELRADEX_AssemblyFileVersion(), False, DorleTra.MELRADEXCommon.MELRADEXProgramIds.Unknown)
             Return m_cMELRADEX
         End Get
         Set(value As DorleTra.MELRADEXCommon)
@@ -391,7 +391,7 @@ Module MELRADEXMsgManager4
         Catch ex As Exception            ' Probably a Filenot Found error caused by using the Version Control system to build.
             ' This runs while cMELRADEX is being constructed, so the field is still Nothing and
             ' the error is not logged then.
-            If Not m_cMELRADEX Is Nothing Then m_cMELRADEX.MELRADEX_ErrAttach(0, "", True, False, -1, False, DorleTra.MELRADEXCommon.EventSeverity.None, DorleTra.MELRADEXCommon.EventCategory.None, ex, "")
+            If Not m_cMELRADEX Is Nothing Then m_cMELRADEX.MELRADEX_ErrAttach(0, "", True, False, -1, False, DorleTra.MELRADEXCommon.EventSeverity.Event_None, DorleTra.MELRADEXCommon.EventCategory.None, ex, "")
             MELRADEX_ProductVersion = MELRADEX_Msg(112)  ' Needs: %1 Version
         End Try
 
@@ -407,7 +407,7 @@ Module MELRADEXMsgManager4
         Try
             MELRADEX_AssemblyFileVersion = FileVersionInfo.GetVersionInfo(Assembly.GetExecutingAssembly.Location).FileVersion
         Catch ex As Exception            ' Probably a Filenot Found error caused by using the Version Control system to build.
-            If Not m_cMELRADEX Is Nothing Then m_cMELRADEX.MELRADEX_ErrAttach(0, "", True, False, -1, False, DorleTra.MELRADEXCommon.EventSeverity.None, DorleTra.MELRADEXCommon.EventCategory.None, ex, "")
+            If Not m_cMELRADEX Is Nothing Then m_cMELRADEX.MELRADEX_ErrAttach(0, "", True, False, -1, False, DorleTra.MELRADEXCommon.EventSeverity.Event_None, DorleTra.MELRADEXCommon.EventCategory.None, ex, "")
             ' Returns an empty string when the file version cannot be read.
             MELRADEX_AssemblyFileVersion = ""
         End Try
@@ -431,8 +431,8 @@ Module MELRADEXMsgManager4
 
         ' Goes through cMELRADEX, so the common instance is created if it does not exist yet.
         ' Buffered log lines are flushed only at Warn severity or higher.
-        cMELRADEX.MELRADEX_ErrAttach(0, Desc, True, False, -1, False, DorleTra.MELRADEXCommon.EventSeverity.None, DorleTra.MELRADEXCommon.EventCategory.None, Exception, Suffix)
-        If cMELRADEX.MELRADEX_ThreadException.EventSeverity >= DorleTra.MELRADEXCommon.EventSeverity.Warn Then cMELRADEX.cMELRADEXLog.FlushBufferedLinesAllThreads()
+        cMELRADEX.MELRADEX_ErrAttach(0, Desc, True, False, -1, False, DorleTra.MELRADEXCommon.EventSeverity.Event_None, DorleTra.MELRADEXCommon.EventCategory.None, Exception, Suffix)
+        If cMELRADEX.MELRADEX_ThreadException.EventSeverity >= DorleTra.MELRADEXCommon.EventSeverity.Event_Warning Then cMELRADEX.cMELRADEXLog.FlushBufferedLinesAllThreads()
     End Sub
 
     ' =============================================================================================================
@@ -452,7 +452,7 @@ Module MELRADEXMsgManager4
     ' =============================================================================================================
     Friend Sub MELRADEX_AssertNotify(ByVal Exception As System.Exception, Optional ByVal Desc As String = "", Optional ByVal Suffix As String = "", Optional OptIcon As MsgBoxStyle = MsgBoxStyle.Critical)
 
-        cMELRADEX.MELRADEX_ErrAttach(0, Desc, True, False, -1, False, DorleTra.MELRADEXCommon.EventSeverity.None, DorleTra.MELRADEXCommon.EventCategory.None, Exception, Suffix)
+        cMELRADEX.MELRADEX_ErrAttach(0, Desc, True, False, -1, False, DorleTra.MELRADEXCommon.EventSeverity.Event_None, DorleTra.MELRADEXCommon.EventCategory.None, Exception, Suffix)
 
         ' Flushes the buffers when the thread has a nonzero error number, before the user is
         ' notified.
@@ -515,17 +515,17 @@ Module MELRADEXMsgManager4
                 ' Otherwise the current directory name decides it.
                 If clsMELRADEX.DebugMode Then
                     Select Case clsMELRADEX.MELRADEX_ProductId
-                        Case DorleTra.MELRADEXCommon.ProductIds.SyncLockStatus, DorleTra.MELRADEXCommon.ProductIds.SyncLockStatusService
+                        Case DorleTra.MELRADEXCommon.ProductIds.SyncLockStatus6, DorleTra.MELRADEXCommon.ProductIds.MELRADEXComService6
                             m_AppPath = "c:\SourceSafe\SyncLockStatus\NextRelease\"
-                        Case DorleTra.MELRADEXCommon.ProductIds.SureSync, DorleTra.MELRADEXCommon.ProductIds.SureSyncSchedulerService, DorleTra.MELRADEXCommon.ProductIds.SureSyncScheduleProcessingService, DorleTra.MELRADEXCommon.ProductIds.SureSyncEventLoggerService, DorleTra.MELRADEXCommon.ProductIds.SureSyncPhaseMonitorService, DorleTra.MELRADEXCommon.ProductIds.SureSyncMessagingService
+                        Case DorleTra.MELRADEXCommon.ProductIds.SureSync7, DorleTra.MELRADEXCommon.ProductIds.SyncLockStatus7, DorleTra.MELRADEXCommon.ProductIds.MELRADEXComService7, DorleTra.MELRADEXCommon.ProductIds.MigratePro7, DorleTra.MELRADEXCommon.ProductIds.SQLProtect7, DorleTra.MELRADEXCommon.ProductIds.SyncEndpoint7
                             m_AppPath = "c:\SourceSafe\SureSync 7\NextRelease\"
-                        Case DorleTra.MELRADEXCommon.ProductIds.SureSync8, DorleTra.MELRADEXCommon.ProductIds.SureSync8SchedulerService, DorleTra.MELRADEXCommon.ProductIds.SureSync8ScheduleProcessingService, DorleTra.MELRADEXCommon.ProductIds.SureSync8EventLoggerService, DorleTra.MELRADEXCommon.ProductIds.SureSync8PhaseMonitorService, DorleTra.MELRADEXCommon.ProductIds.SureSync8MessagingService
+                        Case DorleTra.MELRADEXCommon.ProductIds.SureSync8, DorleTra.MELRADEXCommon.ProductIds.SyncLockStatus8, DorleTra.MELRADEXCommon.ProductIds.MELRADEXComService8, DorleTra.MELRADEXCommon.ProductIds.MigratePro8, DorleTra.MELRADEXCommon.ProductIds.SQLProtect8, DorleTra.MELRADEXCommon.ProductIds.SyncEndpoint8
                             m_AppPath = "c:\SourceSafe\SureSync 8\Release\"
-                        Case DorleTra.MELRADEXCommon.ProductIds.SureSync9, DorleTra.MELRADEXCommon.ProductIds.SureSync9SchedulerService, DorleTra.MELRADEXCommon.ProductIds.SureSync9ScheduleProcessingService, DorleTra.MELRADEXCommon.ProductIds.SureSync9EventLoggerService, DorleTra.MELRADEXCommon.ProductIds.SureSync9MessagingService
+                        Case DorleTra.MELRADEXCommon.ProductIds.SureSync9, DorleTra.MELRADEXCommon.ProductIds.SyncLockStatus9, DorleTra.MELRADEXCommon.ProductIds.MELRADEXComService9, DorleTra.MELRADEXCommon.ProductIds.SQLProtect9, DorleTra.MELRADEXCommon.ProductIds.SyncEndpoint9
                             m_AppPath = "c:\SourceSafe\SureSync 9\Release\"
-                        Case DorleTra.MELRADEXCommon.ProductIds.SureSyncWorks, DorleTra.MELRADEXCommon.ProductIds.SureSyncWorksSchedulerService, DorleTra.MELRADEXCommon.ProductIds.SureSyncWorksCapsuleService, DorleTra.MELRADEXCommon.ProductIds.SureSyncWorksEventLoggerService
+                        Case DorleTra.MELRADEXCommon.ProductIds.MFTServer, DorleTra.MELRADEXCommon.ProductIds.MFTClient, DorleTra.MELRADEXCommon.ProductIds.MFTHub, DorleTra.MELRADEXCommon.ProductIds.MFTSyncLockStatus
                             m_AppPath = "c:\SourceSafe\MFT\Release\"
-                        Case DorleTra.MELRADEXCommon.ProductIds.SureSyncWebServices
+                        Case DorleTra.MELRADEXCommon.ProductIds.MELRADEXSyncWeb
                             m_AppPath = "c:\SourceSafe\Web\Release\"
                         Case Else
                             If IO.Directory.GetCurrentDirectory().Contains("SureSync 8") Then
