@@ -56,23 +56,23 @@ Public Class FormatByteCountConverter
         ' Plain numbers pass through as they are. Otherwise only the first matching unit is used,
         ' checked in the order bytes, KB, MB, GB, ignoring case.
         If IsNumeric(stringvalue) Then
-            returnValue = CInt(stringvalue)
+            returnValue = CLng(stringvalue)
         Else
             Dim pos As Integer
             If InStr(stringvalue, "bytes", CompareMethod.Text) > 0 Then
                 pos = InStr(stringvalue, "bytes", CompareMethod.Text)
-                returnValue = CInt(Trim(Left(stringvalue, pos - 1)))
+                returnValue = CLng(Trim(Left(stringvalue, pos - 1)))
             ElseIf InStr(stringvalue, "KB", CompareMethod.Text) > 0 Then
                 pos = InStr(stringvalue, "KB", CompareMethod.Text)
-                ' Binary multiples: "1.5 KB" gives 1.5 * 1024 = 1536. CInt rounds any fraction
+                ' Binary multiples: "1.5 KB" gives 1.5 * 1024 = 1536. CLng rounds any fraction
                 ' left after scaling.
-                returnValue = CInt(CDec(Trim(Left(stringvalue, pos - 1))) * 1024)
+                returnValue = CLng(CDec(Trim(Left(stringvalue, pos - 1))) * 1024)
             ElseIf InStr(stringvalue, "MB", CompareMethod.Text) > 0 Then
                 pos = InStr(stringvalue, "MB", CompareMethod.Text)
-                returnValue = CInt(CDec(Trim(Left(stringvalue, pos - 1))) * 1048576)
+                returnValue = CLng(CDec(Trim(Left(stringvalue, pos - 1))) * 1048576)
             ElseIf InStr(stringvalue, "GB", CompareMethod.Text) > 0 Then
                 pos = InStr(stringvalue, "GB", CompareMethod.Text)
-                returnValue = CInt(CDec(Trim(Left(stringvalue, pos - 1))) * 1073741824)
+                returnValue = CLng(CDec(Trim(Left(stringvalue, pos - 1))) * 1073741824)
             Else
                 ' Text with no recognised unit converts to zero bytes.
                 returnValue = 0

@@ -54,7 +54,7 @@ Public Class WPFScreen
         Get
             Dim rect As System.Drawing.Rectangle = m_Screen.Bounds
             Return New Windows.Rect(rect.X * PrimaryScreenXScale, rect.Y * PrimaryScreenYScale, _
-                                    rect.Width * PrimaryScreenXScale, rect.Height * PrimaryScreenXScale)
+                                    rect.Width * PrimaryScreenXScale, rect.Height * PrimaryScreenYScale)
         End Get
     End Property
 
@@ -73,7 +73,7 @@ Public Class WPFScreen
         Get
             Dim rect As System.Drawing.Rectangle = m_Screen.WorkingArea
             Return New Windows.Rect(rect.X * PrimaryScreenXScale, rect.Y * PrimaryScreenYScale, _
-                                rect.Width * PrimaryScreenXScale, rect.Height * PrimaryScreenXScale)
+                                rect.Width * PrimaryScreenXScale, rect.Height * PrimaryScreenYScale)
         End Get
     End Property
 
