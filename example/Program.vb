@@ -5,5 +5,6 @@ Module Program
   Sub Main()
     Dim Common As New MELRADEXCommon("Example", MELRADEXCommon.ProductIds.None, "1.0", "1.0.0.0", False, MELRADEXCommon.MELRADEXProgramIds.Miscellaneous)
     DorleTraExample.Run(Common)
+    DalvaTixExample.Run(Common)
   End Sub
 End Module

@@ -1,0 +1,43 @@
+Imports DalvaTix
+Imports Xunit
+
+Public Class DalvaTixTests
+
+    <Fact> Public Sub L1_ProductLeadsToItsLicencesAndActivations()
+        Dim Db As New DBLicense()
+        Dim Now As Date = Date.Now
+        Dim Product = Db.Products.AddProductsRow(Guid.NewGuid(), 11, "P", "Product", "PN", 30, True, False, False, False, True, 0, "", "", "", "me", Now, "me", Now)
+        Dim Licence = Db.Licenses.AddLicensesRow(Guid.NewGuid(), Product, 2, 5)
+        Dim Activation = Db.Activations.AddActivationsRow(Guid.NewGuid(), Licence, True, 1, 2, 0, 0, 0, 0, 0, "HOST", "", "", "", "", 0D, 0D, 0D, Now, Now.AddYears(1), 0, "me", "me", Now)
+        Assert.Same(Product, Db.Products.FindByProductId(Product.ProductId))
+        Assert.Same(Licence, Db.Licenses.FindByLicenseId(Licence.LicenseId))
+        Assert.Same(Activation, Db.Products.FindByProductId(Product.ProductId).GetLicensesRows().Single().GetActivationsRows().Single())
+        Assert.Same(Product, Activation.LicensesRow.ProductsRow)
+        Assert.Single(CType(Db.Copy(), DBLicense).Licenses.FindByLicenseId(Licence.LicenseId).GetActivationsRows())
+    End Sub
+
+    <Fact> Public Sub L2_LatestVersionIsRefusedByTheLicenceService()
+        Using StandIn As New LicenseService.LicenseServiceStandIn(New MELRADEXLicServ.MELRADEXLicenseService().Url),
+              Licence As New MELRADEXLicense(TestCommon.Instance)
+            Dim NewVersionAvailable As Boolean
+            Assert.Throws(Of Web.Services.Protocols.SoapException)(Function() Licence.ReportOnLatestVersion(NewVersionAvailable, "1.0", False))
+            Assert.False(NewVersionAvailable)
+        End Using
+    End Sub
+
+    <Fact> Public Sub L3_StoredRegisterDecrypts()
+        Assert.Equal("sa", MELRADEXCrypto.Symmetric.TranslateFrom("AAECAwQFBgcICQoLDA0OD2UrLJfEi24dBNkvJGM8VnI=", 1))
+        Assert.ThrowsAny(Of Security.Cryptography.CryptographicException)(Function() MELRADEXCrypto.Symmetric.TranslateFrom("AAECAwQFBgcICQoLDA0OD2UrLJfEi24dBNkvJGM8VnI=", 2))
+    End Sub
+
+    <Fact> Public Sub L4_VersionAnswerTravelsAndSettingsNameThisMachine()
+        Assert.True(New Uri(New MELRADEXLicServ.MELRADEXLicenseService().Url).IsLoopback)
+        Dim Info As New ProductVersionInfo With {.MajorVersion = 5, .MinorVersion = 1, .CurrentVersionString = "5.1", .Flags = ProductVersionInfo.ProductVersionInfo_Flags.InternalBuild}
+        Dim Serializer As New Runtime.Serialization.DataContractSerializer(GetType(ProductVersionInfo))
+        Using Stream As New IO.MemoryStream()
+            Serializer.WriteObject(Stream, Info)
+            Stream.Position = 0
+            Assert.Equal(Info.ToString(), Serializer.ReadObject(Stream).ToString())
+        End Using
+    End Sub
+End Class
