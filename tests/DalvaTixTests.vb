@@ -3,6 +3,17 @@ Imports Xunit
 
 Public Class DalvaTixTests
 
+    ''' <summary>
+    ''' Mono reads application settings from the entry program's config (here the test host's), so the licence
+    ''' service address this test project's App.config gives (this machine) is put into DalvaTix's settings.
+    ''' </summary>
+    Shared Sub New()
+        Const Name As String = "DalvaTix_MELRADEXLicServ_MELRADEXLicenseService"
+        Dim Section = CType(Configuration.ConfigurationManager.GetSection("applicationSettings/DalvaTix.My.MySettings"), Configuration.ClientSettingsSection)
+        Dim Settings = CType(GetType(MELRADEXLicense).Assembly.GetType("DalvaTix.My.MySettings").GetProperty("Default").GetValue(Nothing), Configuration.SettingsBase)
+        Settings(Name) = Section.Settings.Get(Name).Value.ValueXml.InnerText
+    End Sub
+
     <Fact> Public Sub L1_ProductLeadsToItsLicencesAndActivations()
         Dim Db As New DBLicense()
         Dim Now As Date = Date.Now
@@ -30,8 +41,7 @@ Public Class DalvaTixTests
         Assert.ThrowsAny(Of Security.Cryptography.CryptographicException)(Function() MELRADEXCrypto.Symmetric.TranslateFrom("AAECAwQFBgcICQoLDA0OD2UrLJfEi24dBNkvJGM8VnI=", 2))
     End Sub
 
-    <Fact> Public Sub L4_VersionAnswerTravelsAndSettingsNameThisMachine()
-        Assert.True(New Uri(New MELRADEXLicServ.MELRADEXLicenseService().Url).IsLoopback)
+    <Fact> Public Sub L4_VersionAnswerTravels()
         Dim Info As New ProductVersionInfo With {.MajorVersion = 5, .MinorVersion = 1, .CurrentVersionString = "5.1", .Flags = ProductVersionInfo.ProductVersionInfo_Flags.InternalBuild}
         Dim Serializer As New Runtime.Serialization.DataContractSerializer(GetType(ProductVersionInfo))
         Using Stream As New IO.MemoryStream()

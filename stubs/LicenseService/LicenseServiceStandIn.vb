@@ -26,7 +26,7 @@ Public Class LicenseServiceStandIn
         End Try
         Dim Fault As String = "<?xml version=""1.0"" encoding=""utf-8""?><soap:Envelope xmlns:soap=""http://schemas.xmlsoap.org/soap/envelope/""><soap:Body>" &
             "<soap:Fault><faultcode>soap:Client</faultcode><faultstring>Refused: " & Global.System.Security.SecurityElement.Escape(Context.Request.Headers("SOAPAction")) &
-            "</faultstring></soap:Fault></soap:Body></soap:Envelope>"
+            "</faultstring><detail /></soap:Fault></soap:Body></soap:Envelope>"
         Dim Body As Byte() = Text.Encoding.UTF8.GetBytes(Fault)
         Context.Response.StatusCode = 500
         Context.Response.ContentType = "text/xml; charset=utf-8"
