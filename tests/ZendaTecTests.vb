@@ -81,8 +81,12 @@ Public Class ZendaTecTests
     Dim W As New WinAPIs.WIN32_FIND_DATA With {.cFileName = "a.txt", .nFileSizeHigh = 1, .nFileSizeLow = 5,
       .ftCreationTime = Ft, .ftLastAccessTime = Ft, .ftLastWriteTime = Ft}
     Dim TZ As String = Environment.GetEnvironmentVariable("TZ")
-    Environment.SetEnvironmentVariable("TZ", "Etc/GMT+5")
-    TimeZoneInfo.ClearCachedData()
+    ' Mono keeps TimeZone.CurrentTimeZone apart from TimeZoneInfo's cache for a minute; both are dropped.
+    Dim SetZone = Sub(Zone As String)
+                    Environment.SetEnvironmentVariable("TZ", Zone) : TimeZoneInfo.ClearCachedData()
+                    GetType(TimeZone).GetField("currentTimeZone", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)?.SetValue(Nothing, Nothing)
+                  End Sub
+    SetZone("Etc/GMT+5")
     Try
       Dim M As New MELRADEXFindDataMember(W, FixZone:=True)
       Assert.Equal("a.txt", M.FileName)
@@ -90,8 +94,7 @@ Public Class ZendaTecTests
       Assert.Equal(Ft - TimeZone.CurrentTimeZone.GetUtcOffset(Now).Ticks, M.ftLastWriteTime)
       Assert.Equal(TimeSpan.FromHours(-5), TimeZone.CurrentTimeZone.GetUtcOffset(Now))
     Finally
-      Environment.SetEnvironmentVariable("TZ", TZ)
-      TimeZoneInfo.ClearCachedData()
+      SetZone(TZ)
     End Try
   End Sub
 
