@@ -4,7 +4,7 @@ Module DorleTraExample
   ''' <summary>A log file written, a routine trace, a formatted byte count.</summary>
   Sub Run(Common As MELRADEXCommon)
     Dim Log As MELRADEXLog = Common.cMELRADEXLog
-    Log.LogFolder = IO.Path.Combine(IO.Path.GetTempPath(), "BackEndExample") & IO.Path.DirectorySeparatorChar
+    Log.LogFolder = IO.Path.Combine(IO.Path.GetTempPath(), "BackEndExample", Guid.NewGuid().ToString()) & IO.Path.DirectorySeparatorChar
     IO.Directory.CreateDirectory(Log.LogFolder)
     Log.LogStart()
     Dim Level As Integer = Common.MELRADEX_RoutinePush("DorleTraExample.Run", 1)
