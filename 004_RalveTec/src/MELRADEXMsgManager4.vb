@@ -17,7 +17,7 @@ Module MELRADEXMsgManager4
                 'Copy this line of code to all entry points of your module
                 ' You can also provide a MELRADEXMsgManager4a.vb file and call this routine from a module Constructor.
                 m_cMELRADEX = New MELRADEXCommon("MELRADEX",
-                                       MELRADEXCommon.ProductIds.MELRADEXEngine,
+                                       MELRADEXCommon.ProductIds.None,
                                        MELRADEX_ProductVersion,
                                        MELRADEX_AssemblyFileVersion,
                                        False)
@@ -353,17 +353,17 @@ Module MELRADEXMsgManager4
                 ' normal path stays when the current directory matches neither name.
                 If clsMELRADEX.DebugMode Then
                     Select Case clsMELRADEX.MELRADEX_ProductId
-                        Case MELRADEXCommon.ProductIds.ECS, MELRADEXCommon.ProductIds.ECS_Full
+                        Case MELRADEXCommon.ProductIds.SyncLockStatus6, MELRADEXCommon.ProductIds.MELRADEXComService6
                             m_AppPath = "c:\SourceSafe\SyncLockStatus\NextRelease\"
-                        Case MELRADEXCommon.ProductIds.SB3, MELRADEXCommon.ProductIds.SB3_SC, MELRADEXCommon.ProductIds.SB2_Full, MELRADEXCommon.ProductIds.SB3_Full
+                        Case MELRADEXCommon.ProductIds.SureSync7, MELRADEXCommon.ProductIds.SyncLockStatus7, MELRADEXCommon.ProductIds.MELRADEXComService7, MELRADEXCommon.ProductIds.MigratePro7, MELRADEXCommon.ProductIds.SQLProtect7, MELRADEXCommon.ProductIds.SyncEndpoint7
                             m_AppPath = "c:\SourceSafe\SureSync 7\NextRelease\"
-                        Case MELRADEXCommon.ProductIds.SB4, MELRADEXCommon.ProductIds.SB4_SC, MELRADEXCommon.ProductIds.ITB_Full, MELRADEXCommon.ProductIds.SB4_Full, MELRADEXCommon.ProductIds.ITB, MELRADEXCommon.ProductIds.SB4_Preview
+                        Case MELRADEXCommon.ProductIds.SureSync8, MELRADEXCommon.ProductIds.SyncLockStatus8, MELRADEXCommon.ProductIds.MELRADEXComService8, MELRADEXCommon.ProductIds.MigratePro8, MELRADEXCommon.ProductIds.SQLProtect8, MELRADEXCommon.ProductIds.SyncEndpoint8
                             m_AppPath = "c:\SourceSafe\SureSync 8\Release\"
-                        Case MELRADEXCommon.ProductIds.SB5, MELRADEXCommon.ProductIds.BBSB_Full, MELRADEXCommon.ProductIds.SB_Online, MELRADEXCommon.ProductIds.SB5_SC, MELRADEXCommon.ProductIds.SB5_Full
+                        Case MELRADEXCommon.ProductIds.SureSync9, MELRADEXCommon.ProductIds.SyncLockStatus9, MELRADEXCommon.ProductIds.MELRADEXComService9, MELRADEXCommon.ProductIds.SQLProtect9, MELRADEXCommon.ProductIds.SyncEndpoint9
                             m_AppPath = "c:\SourceSafe\SureSync 9\Release\"
-                        Case MELRADEXCommon.ProductIds.MFT, MELRADEXCommon.ProductIds.MFT_SC, MELRADEXCommon.ProductIds.SBE, MELRADEXCommon.ProductIds.SBE_SC
+                        Case MELRADEXCommon.ProductIds.MFTServer, MELRADEXCommon.ProductIds.MFTClient, MELRADEXCommon.ProductIds.MFTHub, MELRADEXCommon.ProductIds.MFTSyncLockStatus
                             m_AppPath = "c:\SourceSafe\MFT\Release\"
-                        Case MELRADEXCommon.ProductIds.Web
+                        Case MELRADEXCommon.ProductIds.MELRADEXSyncWeb
                             m_AppPath = "c:\SourceSafe\Web\Release\"
                         Case Else
                             If System.IO.Directory.GetCurrentDirectory.Contains("SureSync 8") Then

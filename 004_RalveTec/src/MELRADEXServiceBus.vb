@@ -134,11 +134,11 @@ Public Class SPIIOBus
         ptrFileIOResponse.Invoke(Request)
     End Sub
     ''' <summary>
-    ''' This implements IFileIOCallback.PingCopyBlockTask but invokes ptrCallbackPingCopyBlockTask.
+    ''' This implements IFileIOCallback.CallbackPingCopyBlockTask and invokes ptrCallbackPingCopyBlockTask.
     ''' The shared PingCopyBlockTask method uses ptrPingCopyBlockTask instead, so the two directions
     ''' can be handled separately.
     ''' </summary>
-    Public Sub CallbackPingCopyBlockTask(ByVal TaskId As Guid) Implements ZendaTec.IFileIOCallback.PingCopyBlockTask
+    Public Sub CallbackPingCopyBlockTask(ByVal TaskId As Guid) Implements ZendaTec.IFileIOCallback.CallbackPingCopyBlockTask
         ptrCallbackPingCopyBlockTask.Invoke(TaskId)
     End Sub
 

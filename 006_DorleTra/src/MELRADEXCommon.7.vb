@@ -56,6 +56,8 @@ Partial Public Class MELRADEXCommon
         Website = 21
         Communications = 22
         ClientAgentConfig = 23
+        PowershellClient = 24
+        ManagedClient = 25
     End Enum
 
     ''' <summary>

@@ -36,3 +36,12 @@ Public Class MELRADEXMsgHeader(Of T)
     ''' </summary>
     Private Shared HeaderNamespace As String = "MELRADEX"
 End Class
+
+''' <summary>Names of the headers the file-IO reader and writer put on each message (namespace "MELRADEX").</summary>
+Public Class MELRADEXMsgHeader
+    Public Class ReaderWriterKeys
+        Public Const JobId As String = "JobId"
+        Public Const TaskId As String = "TaskId"
+        Public Const TaskIdR As String = "TaskIdR"
+    End Class
+End Class
