@@ -104,9 +104,8 @@ Public Class MELRADEXThrottle
 
             ' Route trace messages when log level is set to every throttle event
             If m_clsMELRADEX.DebugMode OrElse (m_clsMELRADEX.cMELRADEXLog.DetailLevel And PelneVex.MELRADEXEnums.LogDetailLevels.Throttle) <> 0 Then
-                _RoutineTraceLevel = 1
-            ElseIf m_clsMELRADEX.DebugMode Then
                 m_clsMELRADEX.cMELRADEXLog.DetailLevel = m_clsMELRADEX.cMELRADEXLog.DetailLevel Or PelneVex.MELRADEXEnums.LogDetailLevels.Throttle
+                _RoutineTraceLevel = 1
             End If
         End If
     End Sub
@@ -882,6 +881,46 @@ Public Class MELRADEXThrottle
                                             ByVal EncodedBytesWritten As Int32, _
                                              ByVal LogDetailLevel As LogDetailLevels, _
                                              ByVal TraceMsg As System.Text.StringBuilder)
+        Try
+            EncodedBytesWritten = Me.TCPTransmissionLoad(EncodedBytesWritten)
+            ' The write counters of the system, the job, its task and the destination go up; the
+            ' data length is not known here, so data bytes take the encoded count, as reads do.
+            Dim Counters As New List(Of TransmissionStatistics) From {m_TransStatsForSystem.TransStats}
+            SyncLock m_LockObj
+                Dim TransStats As TransmissionStats = Nothing
+                If JobId <> Guid.Empty Then
+                    If Not m_TransStatsByJob.TryGetValue(JobId, TransStats) Then
+                        TransStats = New TransmissionStats
+                        TransStats.TransStats.JobId = JobId
+                        TransStats.TransStats.JobDisplayId = ""
+                        TransStats.JobEndpointDict = New Dictionary(Of String, EndpointStatsForJob)(256, System.StringComparer.OrdinalIgnoreCase)
+                        m_TransStatsByJob.Add(JobId, TransStats)
+                    End If
+                    Counters.Add(TransStats.TransStats)
+                    Dim TaskStats As TransmissionStatistics = Nothing
+                    If TaskId <> Guid.Empty Then
+                        If Not TransStats.TransStatsByTask.TryGetValue(TaskId, TaskStats) Then
+                            TaskStats = New TransmissionStatistics With {.JobId = JobId, .JobDisplayId = TransStats.TransStats.JobDisplayId}
+                            TransStats.TransStatsByTask.Add(TaskId, TaskStats)
+                        End If
+                        Counters.Add(TaskStats)
+                    End If
+                End If
+                Dim EndpointStats As TransmissionStats = Nothing
+                If Len(DestMachine) > 0 AndAlso m_TransStatsByEndpoint.TryGetValue(DestMachine, EndpointStats) Then Counters.Add(EndpointStats.TransStats)
+                For Each Stats As TransmissionStatistics In Counters
+                    Stats.WriteCount += 1
+                    Stats.WriteEncodedBytes += EncodedBytesWritten
+                    Stats.WriteDataBytes += EncodedBytesWritten
+                Next
+            End SyncLock
+            If TraceMsg IsNot Nothing AndAlso (LogDetailLevel And LogDetailLevels.Throttle) <> 0 Then
+                TraceMsg.AppendFormat("MELRADEXThrottle.IncrementWriteStreamCounters JobId={0}, TaskId={1}, DestMachine={2}, EncodedBytesWritten={3:n0}", JobId, TaskId, DestMachine, EncodedBytesWritten)
+            End If
+        Catch ex As Exception
+            clsMELRADEX.MELRADEX_ErrAttach(0, "", True, False, -1, False, CType(0, EventSeverity), CType(0, EventCategory), ex, "")
+            Throw
+        End Try
     End Sub
 #End Region
 
@@ -1104,8 +1143,9 @@ Public Class MELRADEXThrottle
                 End If
             End If
             ' Timing is recorded on every write while a limit is set, even when no delay was
-            ' needed. Reads then add to LastWriteReadBytes until the next write.
-            EndpointLastWriteStartTime = CurrentTimer
+            ' needed, as the time the write goes out after the caller's sleep. Reads then add to
+            ' LastWriteReadBytes until the next write.
+            EndpointLastWriteStartTime = CurrentTimer + SleepInterval
             EndpointLastWriteReadBytes = EncodedBytesWritten
         End If
     End Sub
