@@ -7,5 +7,7 @@ Module Program
     DorleTraExample.Run(Common)
     ZendaTecExample.Run(Common)
     DalvaTixExample.Run(Common)
+    RalveTecExample.Run(Common)
+    JalviLiaExample.Run(Common)
   End Sub
 End Module

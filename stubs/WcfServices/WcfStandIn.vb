@@ -46,7 +46,7 @@ Public Class WcfStandIn
 
   Public Sub Dispose() Implements IDisposable.Dispose
     For Each H As ServiceHost In Hosts
-      H.Abort()
+      H.Close()
     Next
     Hosts.Clear()
   End Sub
