@@ -1,5 +1,5 @@
 Imports DorleTra.SPICommon
-Imports SPIComConfigLib
+Imports MELRADEXComConfigLib
 Imports DraviVex
 Imports System.Windows
 Imports System.Windows.Controls
@@ -23,11 +23,11 @@ Friend Class ServerAddForm
             g_WPFThemes.SetWindowToTheme(Me)
             g_WPFThemes.SetPanelToTheme(panelPage, Nothing, Nothing, Nothing, True, True, False)
 
-            If (ServiceSet.clsSPIComConfig.ProductCategory =
+            If (ServiceSet.clsMELRADEXComConfig.ProductCategory =
                 ProductCategories.FileMonitor OrElse
-                ServiceSet.clsSPIComConfig.ProductCategory =
+                ServiceSet.clsMELRADEXComConfig.ProductCategory =
                 ProductCategories.FBS3 OrElse
-                ServiceSet.clsSPIComConfig.ProductCategory =
+                ServiceSet.clsMELRADEXComConfig.ProductCategory =
                 ProductCategories.FBS2
                 ) Then
                 lblIntro1.Text = "You should only add machines that will be running a SureSync MFT Hub service. These are the machines that are running your jobs and, hence, have job status available. "
@@ -130,7 +130,7 @@ Friend Class ServerAddForm
             End If
 
             ' And let them add it if it's not a duplicate and is of the correct format.
-            Dim pCurConfig As DBAgentConfig = ServiceSet.clsSPIComConfig.CloneConfigDataset
+            Dim pCurConfig As DBAgentConfig = ServiceSet.clsMELRADEXComConfig.CloneConfigDataset
 
             With pCurConfig
                 ' Are we being asked to add a server that is already in the config file?

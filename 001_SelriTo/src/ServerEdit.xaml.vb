@@ -39,19 +39,19 @@ Partial Class ServerEdit
     ''' </summary>
     Public Property AutoDiscover As System.Nullable(Of Boolean)
         Get
-            Return ClientConfigGlobals.ServiceSet.LocalServiceItem.ServiceConfigsFlags And CInt(Server_ServiceConfigsFlags.AutoDiscovery)
+            Return ClientConfigGlobals.ServiceSet.LocalServiceItem.ServiceConfigsFlags And CInt(Server_ServiceConfigsFlags.DiscoverOtherServices)
 
         End Get
         Set(ByVal bval As System.Nullable(Of Boolean))
             Dim agentConfig As ServiceConfig
             ' Creates the local machine's service config if none exists yet, using default
             ' settings.
-            agentConfig = ClientConfigGlobals.ServiceSet.clsMELRADEXComConfig.FindOrCreateServiceConfig(MachineName.LocalMachine.ComputerName, "", AgentConfig_Flags.Source, BindingTypes.GUI_SERVICE, EncryptionTypes.Auto, 0, Server_ServiceConfigsFlags.None)
+            agentConfig = ClientConfigGlobals.ServiceSet.clsMELRADEXComConfig.FindOrCreateServiceConfig(MachineName.LocalMachine.ComputerName, "", AgentConfig_Flags.Source, BindingTypes.GUI_SERVICE, EncryptionTypes.UseDefault, 0, Server_ServiceConfigsFlags.None)
             ' A Nothing value is treated as False in the If, so it clears the flag.
             If bval Then
-                agentConfig.ConfigFlags = agentConfig.ConfigFlags Or Server_ServiceConfigsFlags.AutoDiscovery
+                agentConfig.Flags = agentConfig.Flags Or Server_ServiceConfigsFlags.DiscoverOtherServices
             Else
-                agentConfig.ConfigFlags = agentConfig.ConfigFlags And Not Server_ServiceConfigsFlags.AutoDiscovery
+                agentConfig.Flags = agentConfig.Flags And Not Server_ServiceConfigsFlags.DiscoverOtherServices
             End If
 
             SetButtonStates()
@@ -405,12 +405,12 @@ Partial Class ServerEdit
                     ' when another non-import GUI_SERVICE connection already exists there.
                     If cMELRADEX.IsSureSync7 AndAlso m_LastAgentConfig.BindingType = BindingTypes.GUI_SERVICE AndAlso
                                 ServerItem.ComService.MachineName.ComputerNameUpper <> MachineName.LocalMachine.ComputerNameUpper AndAlso
-                                (.Flags And ConnectionConfig_Flags.IsImport) = 0 Then
+                                (.Flags And AgentConfig_Flags.IsImport) = 0 Then
 
                         Dim CC = From config As ConnectionConfig In ServerItem.ServiceConfig.DestinationConfigs Where
                                   (config.BindingType = BindingTypes.GUI_SERVICE AndAlso
                                   config.AgentConfigId <> .AgentConfigId AndAlso
-                                  (config.Flags And ConnectionConfig_Flags.IsImport) = 0) Select config
+                                  (config.Flags And AgentConfig_Flags.IsImport) = 0) Select config
 
                         If CC.Count > 0 Then
 
@@ -620,7 +620,7 @@ Partial Class ServerEdit
                 Exit Sub
             End If
 
-            Dim myAgentConfig As ServiceConfig = ClientConfigGlobals.ServiceSet.clsMELRADEXComConfig.FindOrCreateServiceConfig(ScriptingMachineName, mName, AgentConfig_Flags.Source, BindingTypes.GUI_SERVICE, EncryptionTypes.Auto, 0, Server_ServiceConfigsFlags.UsingCustomConnection)
+            Dim myAgentConfig As ServiceConfig = ClientConfigGlobals.ServiceSet.clsMELRADEXComConfig.FindOrCreateServiceConfig(ScriptingMachineName, mName, AgentConfig_Flags.Source, BindingTypes.GUI_SERVICE, EncryptionTypes.UseDefault, 0, Server_ServiceConfigsFlags.UsingCustomConnection)
             ' These flags are also set here, so they end up on the returned config whether it was
             ' found or created.
             myAgentConfig.Flags = myAgentConfig.Flags Or Server_ServiceConfigsFlags.UsingCustomConnection

@@ -38,6 +38,8 @@ Public Class MFTEnums
         WS2007FederationHttp
         NetTcpMTOM
         UDP
+        GUI_SERVICE = 16                        ' The connection a client program uses to reach a service's status endpoint (net.tcp)
+        GUI_SERVICE_AUTO = 17                   ' The same, made automatically (not edited by the user)
     End Enum
 
     ''' <summary>
@@ -49,6 +51,7 @@ Public Class MFTEnums
         Basic256Rsa15 = 2                       ' 256-bit AES encryption, RSA V1.5 key exchange, SHA1 signature algorithm, exclusive XML canonicalization.
         Basic256Sha256 = 3                      ' 256-bit AES encryption, SHA256 digest algorithm, exclusive XML canonicalization.
         Basic256Sha256Rsa15 = 4                 ' 256-bit AES encryption, RSA V1.5 key exchange, SHA256 signature algorithm, exclusive XML canonicalization.
+        Passphrase = 5                          ' Message encryption with a shared passphrase.
         TripleDes = 10                          ' 3DES encryption, RSA key exchange, SHA1 signature algorithm, exclusive XML canonicalization.
         TripleDesRsa15 = 11                     ' 3DES encryption, RSA V1.5 key exchange, SHA1 signature algorithm, exclusive XML canonicalization.
         TripleDesSha256 = 12                    ' 3DES encryption, SHA256 digest algorithm, exclusive XML canonicalization.
@@ -382,6 +385,8 @@ Public Class MFTEnums
         ImportedConfigFile = &H400000 '4194304  Specific to request received on MFTHUb for RuleSetChange notification to Servers
         IncludeStandAloneJobs = &H800000 '8388608 Specific to request received on MFTHUb for RuleSetChange notification to Servers
         IsEndpointClient = &H1000000 '16777216 Specific to Servers with at least one RuleSet assigned as a Endpoint Client
+        UsingCustomConnection = &H2000000 '33554432 The user added or edited this server's connections
+        UsesCOM = &H4000000 '67108864 A client program reaches this server through its communication services
 
     End Enum
 
@@ -400,6 +405,10 @@ Public Class MFTEnums
         Defaulted = &H20                             ' &H00000020 / 32		                ** NEW FLAG EventNotify driver should detect and topost appropriate ETW trace message
         UseForConfiguration = &H40                             ' &H00000040 / 64		        The hostname specified here has been altered to get the live MFTHubService config and should be ignored in constructing hostnames
         OmitAsDefaultConnection = &H80                             ' &H00000080 / 128		        The tag for the given agent address should prevent this service endpoint from appearing in the connection context (no active endpoint attempted)
+        Source = &H100                             ' &H00000100 / 256		        The connection starts on this machine (client side)
+        Server = &H200                             ' &H00000200 / 512		        The connection reaches a server's service
+        IsUnsaved = &H400                          ' &H00000400 / 1024		        Added by the user and not yet checked and saved
+        IsImport = &H800                           ' &H00000800 / 2048		        Came from an imported configuration file
     End Enum
 
     <Flags()> Enum AgentConnnection_Flags

@@ -52,7 +52,7 @@ Module Globals
     ''' </summary>
     Private m_IdxLockStatus As New Dictionary(Of Guid, LockStatusRec)
 
-    Public WithEvents ServiceSet As SPIComServiceSetLib.ComServiceSet
+    Public WithEvents ServiceSet As MELRADEXComServiceSetLib.ComServiceSet
 
     Private _LockList As ObservableCollection(Of LockStatusRec) = New ObservableCollection(Of LockStatusRec)
     Public ReadOnly Property g_LockList As ObservableCollection(Of LockStatusRec)
@@ -78,7 +78,7 @@ Module Globals
     ''' </summary>
     ''' <param name="ServiceItem"></param>
     ''' <remarks></remarks>
-    Private Sub ServiceSet_AgentDiscovered(ServiceItem As SPIComServiceSetLib.ComServiceItem) Handles ServiceSet.AgentDiscovered
+    Private Sub ServiceSet_AgentDiscovered(ServiceItem As MELRADEXComServiceSetLib.ComServiceItem) Handles ServiceSet.AgentDiscovered
         Dim F As Integer
         Try
             F = SPIMsgManager4.cSPI.SPI_RoutinePush("Globals.ServiceSet_AgentDiscovered " & ServiceItem.DisplayName())
@@ -100,7 +100,7 @@ Module Globals
     ''' </summary>
     ''' <param name="ServiceItem"></param>
     ''' <remarks></remarks>
-    Private Sub ServiceSet_ConnectionEstablished(ServiceItem As SPIComServiceSetLib.ComServiceItem) Handles ServiceSet.ConnectionEstablished
+    Private Sub ServiceSet_ConnectionEstablished(ServiceItem As MELRADEXComServiceSetLib.ComServiceItem) Handles ServiceSet.ConnectionEstablished
         Dim F As Integer
         Try
             F = SPIMsgManager4.cSPI.SPI_RoutinePush("Globals.ServiceSet_ConnectionEstablished " & ServiceItem.DisplayName())
@@ -123,7 +123,7 @@ Module Globals
     ''' <param name="exSPI"></param>
     ''' <param name="ServiceName"></param>
     ''' <remarks></remarks>
-    Private Sub ServiceSet_ConnectionLost(ServiceItem As SPIComServiceSetLib.ComServiceItem, exSPI As DorleTra.SPIException, ServiceName As String) Handles ServiceSet.ConnectionLost
+    Private Sub ServiceSet_ConnectionLost(ServiceItem As MELRADEXComServiceSetLib.ComServiceItem, exSPI As DorleTra.SPIException, ServiceName As String) Handles ServiceSet.ConnectionLost
         Dim F As Integer
         Try
             F = SPIMsgManager4.cSPI.SPI_RoutinePush("Globals.ServiceSet_ConnectionLost")
@@ -147,14 +147,14 @@ Module Globals
         End Try
     End Sub
 
-    Private Sub ProcessServiceSet_ConnectionLost(ServiceItem As SPIComServiceSetLib.ComServiceItem)
+    Private Sub ProcessServiceSet_ConnectionLost(ServiceItem As MELRADEXComServiceSetLib.ComServiceItem)
         Dim F As Integer
         Try
             F = SPIMsgManager4.cSPI.SPI_RoutinePush("Globals.ProcessServiceSet_ConnectionLost")
             For Each info As SelriTo.SchedulerServiceItem In g_Servers
                 ' Matched by reference, and only the first matching item is updated.
                 If info.ComService Is ServiceItem Then
-                    If Not (info.ComService.ServiceConfigsFlags And PelneVex.MFTEnums.Server_ServiceConfigsFlags.SchedulerAgent) = 0 Then
+                    If Not (info.ComService.ServiceConfigsFlags And PelneVex.MFTEnums.Server_ServiceConfigsFlags.Scheduler) = 0 Then
                         info.ToolTipMessage = SPIMsgManager4.SPI_Msg(6184)
                     Else
                         info.ToolTipMessage = SPIMsgManager4.SPI_Msg(6185)
@@ -183,7 +183,7 @@ Module Globals
     ''' <param name="ServiceItem"></param>
     ''' <param name="ServiceName"></param>
     ''' <remarks></remarks>
-    Private Sub ServiceSet_ConnectionRecovered(ServiceItem As SPIComServiceSetLib.ComServiceItem, ServiceName As String) Handles ServiceSet.ConnectionRecovered
+    Private Sub ServiceSet_ConnectionRecovered(ServiceItem As MELRADEXComServiceSetLib.ComServiceItem, ServiceName As String) Handles ServiceSet.ConnectionRecovered
         If SPIMsgManager4.cSPI.cSPILog.LogIsActive Then
             SPIMsgManager4.cSPI.cSPILog.InsertMsg(String.Format("ServiceSet_ConnectionRecovered for {0}, ServiceName={1}", ServiceItem.DisplayName(), ServiceName))
         End If
@@ -369,12 +369,12 @@ Module Globals
         End Try
     End Sub
 
-    Private Sub ProcessServiceSet(ServiceItem As SPIComServiceSetLib.ComServiceItem, OnlyIfNew As Boolean)
+    Private Sub ProcessServiceSet(ServiceItem As MELRADEXComServiceSetLib.ComServiceItem, OnlyIfNew As Boolean)
         ' Static, so the list is shared by every call. It is locked because the two event handlers
         ' start this on separate tasks. A call for a ServiceItem that is already being processed
         ' is dropped, not queued. The exit comes before the Try, so the dropped call does not
         ' remove the entry that belongs to the running call.
-        Static InProcess As New List(Of SPIComServiceSetLib.ComServiceItem)
+        Static InProcess As New List(Of MELRADEXComServiceSetLib.ComServiceItem)
         SyncLock InProcess
             If InProcess.Contains(ServiceItem) Then
                 Exit Sub
@@ -396,12 +396,12 @@ Module Globals
 
             ' The service itself is added when its config has the SchedulerAgent flag, even if
             ' LocateSchedulers did not return it.
-            Dim SchedulersFound As List(Of SPIComServiceSetLib.ComServiceItem) = ServiceSet.LocateSchedulers()
+            Dim SchedulersFound As List(Of MELRADEXComServiceSetLib.ComServiceItem) = ServiceSet.LocateSchedulers()
 
             'Frequently an agent is configured as a scheduler and will be the same server that the agent is running on. But in the case of small systems,
             'this may not show up since we will use the agent's database instead of trying to access a scheduler. Only add a scheduler as opposed to an 
             'Agent if the configuration table entry has the SchedulerAgent flag set
-            If Not (ServiceItem.ServiceConfigsFlags And PelneVex.MFTEnums.Server_ServiceConfigsFlags.SchedulerAgent) = 0 AndAlso Not SchedulersFound.Contains(ServiceItem) Then
+            If Not (ServiceItem.ServiceConfigsFlags And PelneVex.MFTEnums.Server_ServiceConfigsFlags.Scheduler) = 0 AndAlso Not SchedulersFound.Contains(ServiceItem) Then
                 SchedulersFound.Add(ServiceItem)
             End If
 
@@ -436,7 +436,7 @@ Module Globals
     ''' <param name="MarkAsScheduler">If true, we will mark this config entry as a scheduler in case it is not</param>
     ''' <returns>SchedulerItem that is 'fed' from this service</returns>
     ''' <remarks></remarks>
-    Private Function ConnectToScheduler(ServiceItem As SPIComServiceSetLib.ComServiceItem, OnlyIfNew As Boolean, MarkAsScheduler As Boolean) As SelriTo.SchedulerServiceItem
+    Private Function ConnectToScheduler(ServiceItem As MELRADEXComServiceSetLib.ComServiceItem, OnlyIfNew As Boolean, MarkAsScheduler As Boolean) As SelriTo.SchedulerServiceItem
         Dim F As Integer
         Dim ExistingSchedItem As SelriTo.SchedulerServiceItem = Nothing
         Try
@@ -461,10 +461,10 @@ Module Globals
 
             If ExistingSchedItem Is Nothing Then
                 'If not mark as scheduler, then we may need to find the config record for later marking
-                Dim ServiceConfig As SPIComConfigLib.ServiceConfig = ServiceSet.clsSPIComConfig.FindOrCreateServiceConfig(ServiceItem.ComServerName)
+                Dim ServiceConfig As MELRADEXComConfigLib.ServiceConfig = ServiceSet.clsMELRADEXComConfig.FindOrCreateServiceConfig(ServiceItem.ComServerName)
 
                 If MarkAsScheduler Then
-                    ServiceConfig.Flags = ServiceConfig.Flags Or PelneVex.MFTEnums.Server_ServiceConfigsFlags.SchedulerAgent
+                    ServiceConfig.Flags = ServiceConfig.Flags Or PelneVex.MFTEnums.Server_ServiceConfigsFlags.Scheduler
                 End If
                 ExistingSchedItem = New SelriTo.SchedulerServiceItem(ServiceConfig, ServiceItem)
                 'We need to this to the replacements list so we can resort and rebuild the list
@@ -480,7 +480,7 @@ Module Globals
 
             ' Services with the SchedulerAgent flag subscribe on a background task. Other services
             ' only update the tooltip and give a one-time connected notice.
-            If Not ((ServiceItem.ServiceConfigsFlags And PelneVex.MFTEnums.Server_ServiceConfigsFlags.SchedulerAgent) = 0) Then
+            If Not ((ServiceItem.ServiceConfigsFlags And PelneVex.MFTEnums.Server_ServiceConfigsFlags.Scheduler) = 0) Then
                 'The UI thread is probably going to invoke this again, so invoke it as a thread. It is fine for this to run on a background thread instead of the scheduler thread
                 Task.Factory.StartNew(Sub()
                                           ConnectToSchedulerWorker(ExistingSchedItem)
@@ -571,7 +571,7 @@ Module Globals
         Try
             F = SPIMsgManager4.cSPI.SPI_RoutinePush("Globals.CreateClientsFromDB")
 
-            Dim Configs As List(Of SPIComConfigLib.ServiceConfig) = ServiceSet.clsSPIComConfig.ServiceConfigList()
+            Dim Configs As List(Of MELRADEXComConfigLib.ServiceConfig) = ServiceSet.clsMELRADEXComConfig.ServiceConfigList()
 
             For Each ServiceConfig In Configs
                 If ServiceConfig.HasScheduler Then

@@ -33,14 +33,14 @@ Public Class LockStatusWindow
             ' The getter and setter must pass the same arguments so they address the same config
             ' entry for this machine.
             Return ServiceSet.clsMELRADEXComConfig.FindOrCreateServiceConfig(Environment.MachineName, "",
-                                     AgentConfig_Flags.AgentConfig_NetworkServer,
-                                     BindingTypes.BindingType_NamedPipe, EncryptionTypes.Encryption_Passphrase, 0, Server_ServiceConfigsFlags.None).DiscoverOtherServices
+                                     AgentConfig_Flags.Server,
+                                     BindingTypes.NetNamedPipe, EncryptionTypes.Passphrase, 0, Server_ServiceConfigsFlags.None).DiscoverOtherServices
         End Get
         Set(value As Boolean)
             Dim NewConfig As ServiceConfig
             NewConfig = ServiceSet.clsMELRADEXComConfig.FindOrCreateServiceConfig(Environment.MachineName, "",
-                                     AgentConfig_Flags.AgentConfig_NetworkServer,
-                                     BindingTypes.BindingType_NamedPipe, EncryptionTypes.Encryption_Passphrase, 0, Server_ServiceConfigsFlags.None)
+                                     AgentConfig_Flags.Server,
+                                     BindingTypes.NetNamedPipe, EncryptionTypes.Passphrase, 0, Server_ServiceConfigsFlags.None)
             ' The XML database is rewritten only when the flag actually changes.
             If value <> NewConfig.DiscoverOtherServices Then
                 NewConfig.DiscoverOtherServices = value
