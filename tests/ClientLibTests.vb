@@ -1,8 +1,12 @@
+Imports System.ServiceModel
 Imports MELRADEXComConfigLib
+Imports MELRADEXComServiceSetLib
 Imports PelneVex.MFTEnums
 Imports Xunit
+Imports ZendaTec
 
-Public Class ClientLibTests
+''' <summary>In the status bus's collection: its handlers are shared by the whole process.</summary>
+<Collection("MELRADEXStatusBus")> Public Class ClientLibTests
 
     <Fact> Public Sub C1_ConfigIsWrittenAndReadBack()
         Dim File = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString(), "Config.xml")
@@ -23,5 +27,24 @@ Public Class ClientLibTests
         Assert.Equal({"box1.lan:9100", "box1.other:0"}, Read.DestinationConfigs.Select(Function(c) c.AccessName & ":" & c.Port))
         Assert.Equal(AgentConfig_Flags.Source, Read.DestinationConfigs(0).Flags)
         IO.Directory.Delete(IO.Path.GetDirectoryName(File), True)
+    End Sub
+
+    <Fact> Public Sub C2_SubscriptionBringsLockStatusesToTheEvent()
+        Using StandIn = WcfServices.WcfStandIn.Start()
+            Dim Config As New MELRADEXComConfig(TestCommon.Instance, IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString() & ".xml"))
+            Config.FindOrCreateServiceConfig("Sched1", StandIn.StatusAddress.Uri.Host, , , , StandIn.StatusAddress.Uri.Port)
+            Dim Received As New Concurrent.BlockingCollection(Of StatusPackage())
+            Using ServiceSet As New ComServiceSet(TestCommon.Instance, Config)
+                AddHandler ServiceSet.StatusPackages, Sub(Pkgs, Id) Received.Add(Pkgs)
+                ServiceSet.FindOrCreateServiceItem("SCHED1").StatusSubscribe(New SubscribeRequest With {.DetailsNeeded = SubscribeRequest.StatusDetailFlags.LockStatusAll})
+                ' The scheduler's side: a publisher sends a lock status to the service.
+                Dim Publisher = New DuplexChannelFactory(Of ISPIStatus)(New InstanceContext(New RalveTec.MELRADEXStatusBus), WcfServices.WcfStandIn.Binding(), StandIn.StatusAddress).CreateChannel()
+                Publisher.Publish(New PublisherInfo With {.ComServiceId = Guid.NewGuid, .StatusChange = PublisherInfo.StatusChangeFlags.LockStatuses,
+                                  .LockStatuses = {New LockStatus With {.LockId = Guid.NewGuid, .FileName = "a.txt", .LockOwner = "DOM\BOB"}}})
+                Dim Packages As StatusPackage() = Nothing
+                Assert.True(Received.TryTake(Packages, 10000))
+                Assert.Equal("a.txt DOM\BOB", Packages.Single().LockStatuses.Select(Function(l) l.FileName & " " & l.LockOwner).Single())
+            End Using
+        End Using
     End Sub
 End Class

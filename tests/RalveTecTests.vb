@@ -7,7 +7,7 @@ Imports ZendaTec
 
 ' Each bus is joined as its callers join it: a duplex channel to the service stand-in with the bus's callback
 ' object as InstanceContext, the ptr* delegates pointed at the proxy.
-Public Class RalveTecTests
+<Collection("MELRADEXStatusBus")> Public Class RalveTecTests
   Private Shared ReadOnly Server As WcfStandIn = WcfStandIn.Start()
 
   Private Shared Function Proxy(Of T)(Callback As Object, Address As EndpointAddress) As T
