@@ -9,5 +9,6 @@ Module Program
     DalvaTixExample.Run(Common)
     RalveTecExample.Run(Common)
     JalviLiaExample.Run(Common)
+    ClientLibExample.Run(Common)
   End Sub
 End Module
