@@ -179,6 +179,7 @@ Partial Public Class MELRADEXCommon
       AccountAuthentication = 145
       DeadlineMissed = 146
       MachineAuthentication = 147
+      Crash = 148
    End Enum
 
    Public Enum EventSeverity As Integer

@@ -56,6 +56,7 @@ Partial Public Class MELRADEXCommon
         Website = 21
         Communications = 22
         ClientAgentConfig = 23
+        WTScheduler = 24
     End Enum
 
     ''' <summary>
@@ -131,6 +132,13 @@ Partial Public Class MELRADEXCommon
         SyncEndpoint = 9
         MFTHub = 10
         MELRADEXSyncWeb = 11
+        PassivePlan = 12
+        ActivePlan = 13
+        TriggerPoint = 14
+        BiDirSync = 15
+        FileMonitor = 16
+        FBS3 = 17
+        FBS2 = 18
     End Enum
 
     Public Enum MELRADEXAppOption
