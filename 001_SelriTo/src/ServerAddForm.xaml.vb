@@ -1,4 +1,4 @@
-Imports DorleTra.SPICommon
+Imports DorleTra.MELRADEXCommon
 Imports MELRADEXComConfigLib
 Imports DraviVex
 Imports System.Windows
@@ -19,7 +19,7 @@ Friend Class ServerAddForm
         Const RoutineName As String = ModuleName & ".ServerAddForm_Loaded"
         Dim lRoutineActive As Integer
         Try
-            lRoutineActive = cSPI.SPI_RoutinePush(RoutineName, -2)
+            lRoutineActive = cMELRADEX.MELRADEX_RoutinePush(RoutineName, -2)
             g_WPFThemes.SetWindowToTheme(Me)
             g_WPFThemes.SetPanelToTheme(panelPage, Nothing, Nothing, Nothing, True, True, False)
 
@@ -36,9 +36,9 @@ Friend Class ServerAddForm
             txtComputerName.Focus()
 
         Catch ex As Exception
-            SPI_AssertNotify(ex, "", "", MsgBoxStyle.Critical)
+            MELRADEX_AssertNotify(ex, "", "", MsgBoxStyle.Critical)
         Finally
-            cSPI.SPI_RoutinePop(lRoutineActive)
+            cMELRADEX.MELRADEX_RoutinePop(lRoutineActive)
         End Try
     End Sub
 
@@ -48,14 +48,14 @@ Friend Class ServerAddForm
         AccessName = ""
 
         Try
-            lRoutineActive = cSPI.SPI_RoutinePush(RoutineName, -2)
+            lRoutineActive = cMELRADEX.MELRADEX_RoutinePush(RoutineName, -2)
             ShowDialog()
         Catch ex As Exception
-            SPI_AssertNotify(ex, "", "", MsgBoxStyle.Critical)
+            MELRADEX_AssertNotify(ex, "", "", MsgBoxStyle.Critical)
         Finally
             AddNewServer = m_ServerName
             AccessName = m_AccessName
-            cSPI.SPI_RoutinePop(lRoutineActive)
+            cMELRADEX.MELRADEX_RoutinePop(lRoutineActive)
         End Try
     End Function
 
@@ -66,7 +66,7 @@ Friend Class ServerAddForm
         Dim sDuplicateServerName As String
 
         Try
-            lRoutineActive = cSPI.SPI_RoutinePush(RoutineName, -2)
+            lRoutineActive = cMELRADEX.MELRADEX_RoutinePush(RoutineName, -2)
 
             txtComputerName.Text = txtComputerName.Text.Trim()
 
@@ -75,7 +75,7 @@ Friend Class ServerAddForm
             End If
 
             If Len(txtComputerName.Text) = 0 Then
-                g_WPFThemes.DisplayAlert(SPI_Msg(4672), Me, Nothing, WindowStartupLocation.CenterOwner, Nothing, 400)
+                g_WPFThemes.DisplayAlert(MELRADEX_Msg(4672), Me, Nothing, WindowStartupLocation.CenterOwner, Nothing, 400)
                 Exit Sub
             End If
 
@@ -91,15 +91,15 @@ Friend Class ServerAddForm
             Next
 
             If bDuplicateComputer Then
-                g_WPFThemes.DisplayAlert(SPI_Msg(6272) & SPI_Msg(6273), Nothing, Nothing, WindowStartupLocation.CenterOwner, Nothing, 400)
+                g_WPFThemes.DisplayAlert(MELRADEX_Msg(6272) & MELRADEX_Msg(6273), Nothing, Nothing, WindowStartupLocation.CenterOwner, Nothing, 400)
                 Exit Sub
             End If
 
             If txtComputerName.Text.Contains(".") Then
                 If Not g_WPFThemes.DisplayConfirm(
-                    SPI_Msg(6274) &
-                    SPI_Msg(6275) &
-                    SPI_Msg(6276), Me, Nothing, WindowStartupLocation.CenterOwner, Nothing, 400, True) Then
+                    MELRADEX_Msg(6274) &
+                    MELRADEX_Msg(6275) &
+                    MELRADEX_Msg(6276), Me, Nothing, WindowStartupLocation.CenterOwner, Nothing, 400, True) Then
                     Exit Sub
                 End If
             End If
@@ -121,7 +121,7 @@ Friend Class ServerAddForm
                 Dim testUri As New Uri(String.Format("net.tcp://{0}:{1}", Me.txtAccessName.Text, 80))
                 bValidAccessName = True
             Catch ex As Exception
-                cSPI.SPI_ErrAttach(0, "", True, False, -1, False, Nothing, Nothing, ex, "")
+                cMELRADEX.MELRADEX_ErrAttach(0, "", True, False, -1, False, Nothing, Nothing, ex, "")
             End Try
 
             If Not bValidAccessName Then
@@ -153,9 +153,9 @@ Friend Class ServerAddForm
 
             Me.Close()
         Catch ex As Exception
-            SPI_AssertNotify(ex, "", "", MsgBoxStyle.Critical)
+            MELRADEX_AssertNotify(ex, "", "", MsgBoxStyle.Critical)
         Finally
-            cSPI.SPI_RoutinePop(lRoutineActive)
+            cMELRADEX.MELRADEX_RoutinePop(lRoutineActive)
         End Try
     End Sub
 
@@ -164,12 +164,12 @@ Friend Class ServerAddForm
         Dim lRoutineActive As Integer
 
         Try
-            lRoutineActive = cSPI.SPI_RoutinePush(RoutineName, -2)
+            lRoutineActive = cMELRADEX.MELRADEX_RoutinePush(RoutineName, -2)
             Me.Close()
         Catch ex As Exception
-            SPI_AssertNotify(ex, "", "", MsgBoxStyle.Critical)
+            MELRADEX_AssertNotify(ex, "", "", MsgBoxStyle.Critical)
         Finally
-            cSPI.SPI_RoutinePop(lRoutineActive)
+            cMELRADEX.MELRADEX_RoutinePop(lRoutineActive)
         End Try
     End Sub
 
@@ -182,12 +182,12 @@ Friend Class ServerAddForm
         Dim lRoutineActive As Integer
 
         Try
-            lRoutineActive = cSPI.SPI_RoutinePush(RoutineName, -2)
+            lRoutineActive = cMELRADEX.MELRADEX_RoutinePush(RoutineName, -2)
             If Len(txtAccessName.Text) = 0 Then txtAccessName.Text = txtComputerName.Text
         Catch ex As Exception
             g_WPFThemes.DebugNotify(ex, Me, "", "")
         Finally
-            cSPI.SPI_RoutinePop(lRoutineActive)
+            cMELRADEX.MELRADEX_RoutinePop(lRoutineActive)
         End Try
     End Sub
 End Class

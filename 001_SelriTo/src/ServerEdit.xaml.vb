@@ -121,7 +121,7 @@ Partial Class ServerEdit
             SetButtonStates()
             ' The label text and the stand-alone jobs option depend on the product category and
             ' program id.
-            If ClientConfigGlobals.ServiceSet.clsMELRADEXComConfig.ProductCategory = DorleTra.MELRADEXCommon.ProductCategories.ScriptingAgent Then
+            If ClientConfigGlobals.ServiceSet.clsMELRADEXComConfig.ProductCategory = DorleTra.MELRADEXCommon.ProductCategories.SyncEndpoint Then
                 lblScheduler.Text = MELRADEX_Msg(6277)
             ElseIf ClientConfigGlobals.ServiceSet.clsMELRADEXComConfig.ProductCategory = DorleTra.MELRADEXCommon.ProductCategories.PassivePlan OrElse
               ClientConfigGlobals.ServiceSet.clsMELRADEXComConfig.ProductCategory = DorleTra.MELRADEXCommon.ProductCategories.ActivePlan OrElse
@@ -151,10 +151,10 @@ Partial Class ServerEdit
 
             ' Two product categories open a web help page. All others use the client's compiled
             ' help with topic id "2".
-            If ClientConfigGlobals.ServiceSet.clsMELRADEXComConfig.ProductCategory = DorleTra.MELRADEXCommon.ProductCategories.ScriptingAgent Then
+            If ClientConfigGlobals.ServiceSet.clsMELRADEXComConfig.ProductCategory = DorleTra.MELRADEXCommon.ProductCategories.SyncEndpoint Then
                 Process.Start(New ProcessStartInfo("http://help.example/suresync/HelpFile_v7/#endpoint/endpoint_client/communications.htm%3FTocPath%3DEndpoint|Endpoint%2520Client|_____1"))
             Else
-                If ClientConfigGlobals.ServiceSet.clsMELRADEXComConfig.ProductCategory = DorleTra.MELRADEXCommon.ProductCategories.LockStatusClient Then
+                If ClientConfigGlobals.ServiceSet.clsMELRADEXComConfig.ProductCategory = DorleTra.MELRADEXCommon.ProductCategories.SyncLockStatus Then
                     Process.Start(New ProcessStartInfo("http://help.example/suresync/HelpFile_v7/#suresync/suresync_add-ons/synclockstatus/synclockstatus_client/connections.htm%3FTocPath%3DSureSync|SureSync%2520Add-ons|SyncLockStatus|SyncLockStatus%2520Client|_____3"))
                 Else
 
@@ -749,7 +749,7 @@ Partial Class ServerEdit
 
     ''' <summary>
     ''' Queries the service status first and stops with a failure message if that throws. Otherwise
-    ''' it sends a HelloWorld command and appends whether it succeeded.
+    ''' it sends a Ping command and appends whether it succeeded.
     ''' </summary>
     Private Sub TestAgentConnection(ServerItem As SchedulerServiceItem)
         Dim MEService As ComServiceItem = Nothing
@@ -790,7 +790,7 @@ Partial Class ServerEdit
             End If
 
             Dim CommandReq As New CommandRequest
-            CommandReq.CommandType = CommandRequest.CommandTypes.HelloWorld
+            CommandReq.CommandType = CommandRequest.CommandTypes.Ping
 
             Try
                 MEService.StatusSendCommand(CommandReq)
