@@ -7,7 +7,7 @@ Imports System.Windows.Threading
 Imports System.Collections.ObjectModel
 Imports System.ComponentModel
 Imports System.Reflection
-Imports DorleTra.SPICommon
+Imports DorleTra.MELRADEXCommon
 Imports System.Threading
 Imports System.Runtime.InteropServices
 Imports PelneVex
@@ -23,15 +23,15 @@ Module Globals
 
     Private Const ModuleName As String = "Globals"
     ''' <summary>
-    ''' Taken by LockDBUpdates in ConnectToScheduler and released in that function's Finally. A
-    ''' Mutex belongs to the thread that acquired it, so the release must happen on that same
+    ''' Taken by LockDBUpdates in ConnectToScheduler and by ProcessServiceSet_StatusPackage, each
+    ''' releasing it in its Finally. A Mutex belongs to the thread that acquired it, so the release must happen on that same
     ''' thread.
     ''' </summary>
     Private m_LockDBUpdates As New System.Threading.Mutex(False)
 
 #Region "Global SPIEngine Variables"
 
-    Public g_ClientConfig As SelriTo.SPIClientConfig
+    Public g_ClientConfig As SelriTo.MELRADEXClientConfig
     Public g_WPFThemes As DraviVex.WPFTheme
     Public g_LockStatusWindow As LockStatusWindow
     Public ReadOnly g_RemoteDBGuid As Guid = New Guid("F72463E3-E975-40E7-848D-0FA39CCC9960")
@@ -81,7 +81,7 @@ Module Globals
     Private Sub ServiceSet_AgentDiscovered(ServiceItem As MELRADEXComServiceSetLib.ComServiceItem) Handles ServiceSet.AgentDiscovered
         Dim F As Integer
         Try
-            F = SPIMsgManager4.cSPI.SPI_RoutinePush("Globals.ServiceSet_AgentDiscovered " & ServiceItem.DisplayName())
+            F = MELRADEXMsgManager4.cMELRADEX.MELRADEX_RoutinePush("Globals.ServiceSet_AgentDiscovered " & ServiceItem.DisplayName())
             ' Runs on a long-running task so the event thread is not held up by LocateSchedulers.
             ' A discovered agent passes OnlyIfNew=True, so a scheduler that is already running is
             ' left alone.
@@ -91,7 +91,7 @@ Module Globals
         Catch ex As Exception
             g_WPFThemes.DebugNotify(ex)
         Finally
-            SPIMsgManager4.cSPI.SPI_RoutinePop(F)
+            MELRADEXMsgManager4.cMELRADEX.MELRADEX_RoutinePop(F)
         End Try
     End Sub
 
@@ -103,7 +103,7 @@ Module Globals
     Private Sub ServiceSet_ConnectionEstablished(ServiceItem As MELRADEXComServiceSetLib.ComServiceItem) Handles ServiceSet.ConnectionEstablished
         Dim F As Integer
         Try
-            F = SPIMsgManager4.cSPI.SPI_RoutinePush("Globals.ServiceSet_ConnectionEstablished " & ServiceItem.DisplayName())
+            F = MELRADEXMsgManager4.cMELRADEX.MELRADEX_RoutinePush("Globals.ServiceSet_ConnectionEstablished " & ServiceItem.DisplayName())
             ' OnlyIfNew=False here, so an established connection always subscribes again, even to
             ' a scheduler that is already running.
             Task.Factory.StartNew(Sub()
@@ -112,7 +112,7 @@ Module Globals
         Catch ex As Exception
             g_WPFThemes.DebugNotify(ex)
         Finally
-            SPIMsgManager4.cSPI.SPI_RoutinePop(F)
+            MELRADEXMsgManager4.cMELRADEX.MELRADEX_RoutinePop(F)
         End Try
     End Sub
 
@@ -123,12 +123,12 @@ Module Globals
     ''' <param name="exSPI"></param>
     ''' <param name="ServiceName"></param>
     ''' <remarks></remarks>
-    Private Sub ServiceSet_ConnectionLost(ServiceItem As MELRADEXComServiceSetLib.ComServiceItem, exSPI As DorleTra.SPIException, ServiceName As String) Handles ServiceSet.ConnectionLost
+    Private Sub ServiceSet_ConnectionLost(ServiceItem As MELRADEXComServiceSetLib.ComServiceItem, exSPI As DorleTra.MELRADEXException, ServiceName As String) Handles ServiceSet.ConnectionLost
         Dim F As Integer
         Try
-            F = SPIMsgManager4.cSPI.SPI_RoutinePush("Globals.ServiceSet_ConnectionLost")
-            If SPIMsgManager4.cSPI.cSPILog.LogIsActive Then
-                SPIMsgManager4.cSPI.cSPILog.InsertMsg(String.Format("Connection lost to {0}", ServiceItem.DisplayName()) & vbCrLf & DorleTra.SPIException.SPI_ExceptionMessage(exSPI))
+            F = MELRADEXMsgManager4.cMELRADEX.MELRADEX_RoutinePush("Globals.ServiceSet_ConnectionLost")
+            If MELRADEXMsgManager4.cMELRADEX.cMELRADEXLog.LogIsActive Then
+                MELRADEXMsgManager4.cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Connection lost to {0}", ServiceItem.DisplayName()) & vbCrLf & DorleTra.MELRADEXException.MELRADEX_ExceptionMessage(exSPI))
             End If
 
             ' The handler that follows changes g_Servers items and raises balloons. It runs inline
@@ -143,21 +143,21 @@ Module Globals
         Catch ex As Exception
             g_WPFThemes.DebugNotify(ex)
         Finally
-            SPIMsgManager4.cSPI.SPI_RoutinePop(F)
+            MELRADEXMsgManager4.cMELRADEX.MELRADEX_RoutinePop(F)
         End Try
     End Sub
 
     Private Sub ProcessServiceSet_ConnectionLost(ServiceItem As MELRADEXComServiceSetLib.ComServiceItem)
         Dim F As Integer
         Try
-            F = SPIMsgManager4.cSPI.SPI_RoutinePush("Globals.ProcessServiceSet_ConnectionLost")
+            F = MELRADEXMsgManager4.cMELRADEX.MELRADEX_RoutinePush("Globals.ProcessServiceSet_ConnectionLost")
             For Each info As SelriTo.SchedulerServiceItem In g_Servers
                 ' Matched by reference, and only the first matching item is updated.
                 If info.ComService Is ServiceItem Then
                     If Not (info.ComService.ServiceConfigsFlags And PelneVex.MFTEnums.Server_ServiceConfigsFlags.Scheduler) = 0 Then
-                        info.ToolTipMessage = SPIMsgManager4.SPI_Msg(6184)
+                        info.ToolTipMessage = MELRADEXMsgManager4.MELRADEX_Msg(6184)
                     Else
-                        info.ToolTipMessage = SPIMsgManager4.SPI_Msg(6185)
+                        info.ToolTipMessage = MELRADEXMsgManager4.MELRADEX_Msg(6185)
                     End If
 
                     info.ConnectionStatusChanged()
@@ -166,7 +166,7 @@ Module Globals
                     ' connected paths set the flag again, so the next loss is announced too.
                     If info.ReportedAsConnected Then
                         info.ReportedAsConnected = False
-                        g_ClientConfig.DisplayBalloonTip(String.Format(SPIMsgManager4.SPI_Msg(5715), ServiceItem.DisplayName()), g_LockStatusWindow.PopUpDisplayTime, SPIMsgManager4.SPI_Msg(6186), Forms.ToolTipIcon.Error)
+                        g_ClientConfig.DisplayBalloonTip(String.Format(MELRADEXMsgManager4.MELRADEX_Msg(5715), ServiceItem.DisplayName()), g_LockStatusWindow.PopUpDisplayTime, MELRADEXMsgManager4.MELRADEX_Msg(6186), Forms.ToolTipIcon.Error)
                     End If
                     Exit For
                 End If
@@ -174,7 +174,7 @@ Module Globals
         Catch ex As Exception
             g_WPFThemes.DebugNotify(ex)
         Finally
-            SPIMsgManager4.cSPI.SPI_RoutinePop(F)
+            MELRADEXMsgManager4.cMELRADEX.MELRADEX_RoutinePop(F)
         End Try
     End Sub
     ''' <summary>
@@ -184,8 +184,8 @@ Module Globals
     ''' <param name="ServiceName"></param>
     ''' <remarks></remarks>
     Private Sub ServiceSet_ConnectionRecovered(ServiceItem As MELRADEXComServiceSetLib.ComServiceItem, ServiceName As String) Handles ServiceSet.ConnectionRecovered
-        If SPIMsgManager4.cSPI.cSPILog.LogIsActive Then
-            SPIMsgManager4.cSPI.cSPILog.InsertMsg(String.Format("ServiceSet_ConnectionRecovered for {0}, ServiceName={1}", ServiceItem.DisplayName(), ServiceName))
+        If MELRADEXMsgManager4.cMELRADEX.cMELRADEXLog.LogIsActive Then
+            MELRADEXMsgManager4.cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("ServiceSet_ConnectionRecovered for {0}, ServiceName={1}", ServiceItem.DisplayName(), ServiceName))
         End If
     End Sub
 
@@ -213,22 +213,22 @@ Module Globals
 
     Private Sub ProcessServiceSet_StatusPackage(StatusPackage As ZendaTec.StatusPackage, ComServiceId As Guid)
         Dim F As Integer
-        Dim LockDBMutex As System.Threading.Mutex = New System.Threading.Mutex(False)
+        Dim LockDBMutex As System.Threading.Mutex = m_LockDBUpdates
         Try
             LockDBMutex.WaitOne()
 
-            F = SPIMsgManager4.cSPI.SPI_RoutinePush("Globals.ProcessServiceSet_StatusPackage")
+            F = MELRADEXMsgManager4.cMELRADEX.MELRADEX_RoutinePush("Globals.ProcessServiceSet_StatusPackage")
 
             Dim OldLockStatus As Dictionary(Of Guid, LockStatusRec) = Nothing
             Dim StatusPkg As ZendaTec.StatusPackage = StatusPackage
 
-            If SPIMsgManager4.cSPI.cSPILog.LogIsActive Then
-                SPIMsgManager4.cSPI.cSPILog.InsertMsg(StatusPkg.ToString)
+            If MELRADEXMsgManager4.cMELRADEX.cMELRADEXLog.LogIsActive Then
+                MELRADEXMsgManager4.cMELRADEX.cMELRADEXLog.InsertMsg(StatusPkg.ToString)
             End If
 
             ' Lock records change only when the package has lock statuses and its change flags
             ' include LockStatuses. Otherwise only messages and the tray text are updated.
-            If Not StatusPkg.LockStatuses Is Nothing AndAlso Not (StatusPkg.StatusChange And ZendaTec.StatusPackage.ChangeFlags.LockStatuses) = 0 Then
+            If Not StatusPkg.LockStatuses Is Nothing AndAlso Not (StatusPkg.StatusChange And ZendaTec.PublisherInfo.StatusChangeFlags.LockStatuses) = 0 Then
                 For Each LockStatus In StatusPkg.LockStatuses
                     ' An empty LockId resets everything from this ComService. All current records,
                     ' from every service, are saved in OldLockStatus before this service's records
@@ -297,7 +297,7 @@ Module Globals
                             ' alike before the blocked check below.
                             LockStatusRec.Owner = LockStatus.LockOwner
                             LockStatusRec.BlockedUsers = LockStatus.BlockedUsers
-                            SPIMsgManager4.cSPI.cSPILog.InsertMsg($"LockId={LockStatusRec.LockId}, MyAccessBlock={LockStatusRec.MyAccessBlocked}, PriorAccessBlocked={WasAccessBlocked}")
+                            MELRADEXMsgManager4.cMELRADEX.cMELRADEXLog.InsertMsg($"LockId={LockStatusRec.LockId}, MyAccessBlock={LockStatusRec.MyAccessBlocked}, PriorAccessBlocked={WasAccessBlocked}")
                             If LockStatusRec.MyAccessBlocked AndAlso Not WasAccessBlocked Then
                                 With LockStatusRec
                                     g_ClientConfig.DisplayBalloonTip($"'{ .FileName }' is locked by { .Owner } on { .ServerName } and cannot be opened for write access. ", g_LockStatusWindow.PopUpDisplayTime, "Access Blocked", Forms.ToolTipIcon.Warning, SelriTo.BalloonTip.TipTypes.Warning)
@@ -343,7 +343,7 @@ Module Globals
                 If Not SchedItem Is Nothing Then
                     SchedItem.ToolTipMessage = StatusPkg.Messages()
                 End If
-                g_ClientConfig.DisplayBalloonTip(StatusPkg.Messages, g_LockStatusWindow.PopUpDisplayTime, SPIMsgManager4.SPI_Msg(5359), Forms.ToolTipIcon.Error)
+                g_ClientConfig.DisplayBalloonTip(StatusPkg.Messages, g_LockStatusWindow.PopUpDisplayTime, MELRADEXMsgManager4.MELRADEX_Msg(5359), Forms.ToolTipIcon.Error)
             End If
 
             StatusPkg = Nothing
@@ -352,19 +352,19 @@ Module Globals
             ' messages for 0, 1, or more; for example, 3 is formatted into the third message.
             Dim IconCnt As Integer = (From Rec In g_LockList Where Rec.MyAccessBlocked).Count
             If IconCnt = 0 Then
-                g_LockStatusWindow.NotifyIcon.Text = SPIMsgManager4.SPI_Msg(5360)
+                g_LockStatusWindow.NotifyIcon.Text = MELRADEXMsgManager4.MELRADEX_Msg(5360)
             Else
                 If IconCnt = 1 Then
-                    g_LockStatusWindow.NotifyIcon.Text = SPIMsgManager4.SPI_Msg(5361)
+                    g_LockStatusWindow.NotifyIcon.Text = MELRADEXMsgManager4.MELRADEX_Msg(5361)
                 Else
-                    g_LockStatusWindow.NotifyIcon.Text = String.Format(SPIMsgManager4.SPI_Msg(5362), IconCnt)
+                    g_LockStatusWindow.NotifyIcon.Text = String.Format(MELRADEXMsgManager4.MELRADEX_Msg(5362), IconCnt)
                 End If
             End If
 
         Catch ex As Exception
             g_WPFThemes.DebugNotify(ex)
         Finally
-            SPIMsgManager4.cSPI.SPI_RoutinePop(F)
+            MELRADEXMsgManager4.cMELRADEX.MELRADEX_RoutinePop(F)
             LockDBMutex.ReleaseMutex()
         End Try
     End Sub
@@ -385,11 +385,11 @@ Module Globals
 
         Dim F As Integer
         Try
-            F = SPIMsgManager4.cSPI.SPI_RoutinePush("Globals.ProcessServiceSet")
+            F = MELRADEXMsgManager4.cMELRADEX.MELRADEX_RoutinePush("Globals.ProcessServiceSet")
 
-            If SPIMsgManager4.cSPI.cSPILog.LogIsActive Then
+            If MELRADEXMsgManager4.cMELRADEX.cMELRADEXLog.LogIsActive Then
                 With ServiceItem
-                    SPIMsgManager4.cSPI.cSPILog.InsertMsg(String.Format("{0} AutoDiscovered={1}, ServiceConfigsFlags={2}", .DisplayName(), .AutoDiscovered, .ServiceConfigsFlags.ToString()))
+                    MELRADEXMsgManager4.cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("{0} AutoDiscovered={1}, ServiceConfigsFlags={2}", .DisplayName(), .AutoDiscovered, .ServiceConfigsFlags.ToString()))
                 End With
             End If
 
@@ -406,8 +406,8 @@ Module Globals
             End If
 
             For Each SchedAgentItem In SchedulersFound
-                If SPIMsgManager4.cSPI.cSPILog.LogIsActive() Then
-                    SPIMsgManager4.cSPI.cSPILog.InsertMsg(String.Format("{0} was recognized as a scheduler by LocateSchedulers", SchedAgentItem.DisplayName()))
+                If MELRADEXMsgManager4.cMELRADEX.cMELRADEXLog.LogIsActive() Then
+                    MELRADEXMsgManager4.cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("{0} was recognized as a scheduler by LocateSchedulers", SchedAgentItem.DisplayName()))
                 End If
                 ' ConnectToScheduler rebuilds g_Servers, so it is always run on the window's
                 ' dispatcher thread.
@@ -423,7 +423,7 @@ Module Globals
             SyncLock InProcess
                 InProcess.Remove(ServiceItem)
             End SyncLock
-            SPIMsgManager4.cSPI.SPI_RoutinePop(F)
+            MELRADEXMsgManager4.cMELRADEX.MELRADEX_RoutinePop(F)
         End Try
     End Sub
 
@@ -440,7 +440,7 @@ Module Globals
         Dim F As Integer
         Dim ExistingSchedItem As SelriTo.SchedulerServiceItem = Nothing
         Try
-            F = SPIMsgManager4.cSPI.SPI_RoutinePush("Globals.ConnectToScheduler")
+            F = MELRADEXMsgManager4.cMELRADEX.MELRADEX_RoutinePush("Globals.ConnectToScheduler")
 
             ' Waits with no time limit, retrying every 500 ms. The Finally below releases the
             ' mutex on every path out of the Try.
@@ -487,18 +487,18 @@ Module Globals
                                       End Sub)
 
             Else
-                ExistingSchedItem.ToolTipMessage = SPIMsgManager4.SPI_Msg(6189)
+                ExistingSchedItem.ToolTipMessage = MELRADEXMsgManager4.MELRADEX_Msg(6189)
                 If ExistingSchedItem.ComService.StatusConnected AndAlso Not ExistingSchedItem.ReportedAsConnected Then
                     ExistingSchedItem.ReportedAsConnected = True
-                    g_ClientConfig.DisplayBalloonTip(String.Format(SPIMsgManager4.SPI_Msg(6190), ServiceItem.DisplayName()), 0, SPIMsgManager4.SPI_Msg(5355), Forms.ToolTipIcon.Info)
+                    g_ClientConfig.DisplayBalloonTip(String.Format(MELRADEXMsgManager4.MELRADEX_Msg(6190), ServiceItem.DisplayName()), 0, MELRADEXMsgManager4.MELRADEX_Msg(5355), Forms.ToolTipIcon.Info)
                 End If
                 ExistingSchedItem.ConnectionStatusChanged()
             End If
 
         Catch Ex As Exception
-            SPIMsgManager4.SPI_AssertNotify(Ex)
+            MELRADEXMsgManager4.MELRADEX_AssertNotify(Ex)
         Finally
-            SPIMsgManager4.cSPI.SPI_RoutinePop(F)
+            MELRADEXMsgManager4.cMELRADEX.MELRADEX_RoutinePop(F)
             m_LockDBUpdates.ReleaseMutex()
         End Try
 
@@ -513,13 +513,13 @@ Module Globals
     Private Sub ConnectToSchedulerWorker(SchedItem As SelriTo.SchedulerServiceItem)
         Dim F As Integer
         Try
-            F = SPIMsgManager4.cSPI.SPI_RoutinePush("Globals.ConnectToSchedulerWorker")
+            F = MELRADEXMsgManager4.cMELRADEX.MELRADEX_RoutinePush("Globals.ConnectToSchedulerWorker")
 
             ' An empty DBGuid and an empty JobId are sent. RequestorUserId is the comma-joined
             ' list built by UpdateConnectionUsers.
             Dim SubReq As New ZendaTec.SubscribeRequest
             SubReq.DBGuid = Guid.Empty
-            SubReq.DetailsNeeded = ZendaTec.SubscribeRequest.StatusDetailFlags.NeedInJobLocks
+            SubReq.DetailsNeeded = ZendaTec.SubscribeRequest.StatusDetailFlags.LockStatusAll
             SubReq.JobId = Guid.Empty
             SubReq.RequestorGroups = "" 'will be overridden by Scheduler
             SubReq.RequestorUserId = g_ConnectionsUsers
@@ -527,7 +527,7 @@ Module Globals
             SchedItem.ComService.StatusSubscribe(SubReq)
 
             SchedItem.Licensed = True
-            SchedItem.ToolTipMessage = SPIMsgManager4.SPI_Msg(6187)
+            SchedItem.ToolTipMessage = MELRADEXMsgManager4.MELRADEX_Msg(6187)
             ' RequestorGroups is read after StatusSubscribe returns. Any groups it holds by then
             ' are appended to the tooltip.
             If Len(SubReq.RequestorGroups) > 0 Then
@@ -537,26 +537,26 @@ Module Globals
             ' is announced again.
             If Not SchedItem.ReportedAsConnected Then
                 SchedItem.ReportedAsConnected = True
-                g_ClientConfig.DisplayBalloonTip(String.Format(SPIMsgManager4.SPI_Msg(5358), SchedItem.ComService.DisplayName()), g_LockStatusWindow.PopUpDisplayTime, SPIMsgManager4.SPI_Msg(5355), Forms.ToolTipIcon.Info)
+                g_ClientConfig.DisplayBalloonTip(String.Format(MELRADEXMsgManager4.MELRADEX_Msg(5358), SchedItem.ComService.DisplayName()), g_LockStatusWindow.PopUpDisplayTime, MELRADEXMsgManager4.MELRADEX_Msg(5355), Forms.ToolTipIcon.Info)
             End If
 
-        Catch ExSPI As DorleTra.SPIException
+        Catch ExSPI As DorleTra.MELRADEXException
             Dim SPIEx = ExSPI
-            SchedItem.ToolTipMessage = DorleTra.SPIException.SPI_ExceptionMessage(ExSPI)
+            SchedItem.ToolTipMessage = DorleTra.MELRADEXException.MELRADEX_ExceptionMessage(ExSPI)
             SchedItem.ReportedAsConnected = False
-            g_ClientConfig.DisplayBalloonTip(DorleTra.SPIException.SPI_ExceptionMessage(SPIEx), g_LockStatusWindow.PopUpDisplayTime, SPIMsgManager4.SPI_Msg(5714), Forms.ToolTipIcon.Warning)
+            g_ClientConfig.DisplayBalloonTip(DorleTra.MELRADEXException.MELRADEX_ExceptionMessage(SPIEx), g_LockStatusWindow.PopUpDisplayTime, MELRADEXMsgManager4.MELRADEX_Msg(5714), Forms.ToolTipIcon.Warning)
 
         Catch Ex As Exception
-            SPIMsgManager4.cSPI.SPI_ErrAttach(0, "", True, False, -1, False, EventSeverity.Fatal, EventCategory.Crash, Ex, "")
-            SchedItem.ToolTipMessage = SPIMsgManager4.SPI_Msg(6188) & DorleTra.SPIException.SPI_ExceptionMessage(Ex)
+            MELRADEXMsgManager4.cMELRADEX.MELRADEX_ErrAttach(0, "", True, False, -1, False, EventSeverity.Event_Fatal, EventCategory.Crash, Ex, "")
+            SchedItem.ToolTipMessage = MELRADEXMsgManager4.MELRADEX_Msg(6188) & DorleTra.MELRADEXException.MELRADEX_ExceptionMessage(Ex)
             SchedItem.ReportedAsConnected = False
 
-            g_ClientConfig.DisplayBalloonTip(String.Format(SPIMsgManager4.SPI_Msg(5717), SchedItem.ComService.DisplayName()) & DorleTra.SPIException.SPI_ExceptionMessage(Ex), g_LockStatusWindow.PopUpDisplayTime, SPIMsgManager4.SPI_Msg(5357), Forms.ToolTipIcon.Warning)
+            g_ClientConfig.DisplayBalloonTip(String.Format(MELRADEXMsgManager4.MELRADEX_Msg(5717), SchedItem.ComService.DisplayName()) & DorleTra.MELRADEXException.MELRADEX_ExceptionMessage(Ex), g_LockStatusWindow.PopUpDisplayTime, MELRADEXMsgManager4.MELRADEX_Msg(5357), Forms.ToolTipIcon.Warning)
         Finally
             ' Queued back to the window thread because this worker runs on a pool thread. It runs
             ' after both success and failure.
             g_LockStatusWindow.Dispatcher.BeginInvoke(Sub() SchedItem.ConnectionStatusChanged())
-            SPIMsgManager4.cSPI.SPI_RoutinePop(F)
+            MELRADEXMsgManager4.cMELRADEX.MELRADEX_RoutinePop(F)
         End Try
     End Sub
 
@@ -569,7 +569,7 @@ Module Globals
         Dim F As Integer
 
         Try
-            F = SPIMsgManager4.cSPI.SPI_RoutinePush("Globals.CreateClientsFromDB")
+            F = MELRADEXMsgManager4.cMELRADEX.MELRADEX_RoutinePush("Globals.CreateClientsFromDB")
 
             Dim Configs As List(Of MELRADEXComConfigLib.ServiceConfig) = ServiceSet.clsMELRADEXComConfig.ServiceConfigList()
 
@@ -581,10 +581,10 @@ Module Globals
             Next
 
         Catch Ex As Exception
-            SPIMsgManager4.SPI_AssertErrAttach(Ex)
+            MELRADEXMsgManager4.MELRADEX_AssertErrAttach(Ex)
             Throw
         Finally
-            SPIMsgManager4.cSPI.SPI_RoutinePop(F)
+            MELRADEXMsgManager4.cMELRADEX.MELRADEX_RoutinePop(F)
         End Try
     End Sub
 
@@ -596,7 +596,7 @@ Module Globals
             If m_LockDBUpdates.WaitOne(500) Then
                 Exit Do
             End If
-            SPIMsgManager4.cSPI.SPI_Sleep()
+            MELRADEXMsgManager4.cMELRADEX.MELRADEX_Sleep(0)
         Loop
     End Sub
 
@@ -613,7 +613,7 @@ Module Globals
         Dim addInfo As WinAPIs.NETRESOURCE = Nothing
 
         Try
-            F = SPIMsgManager4.cSPI.SPI_RoutinePush("Globals.UpdateConnectionUsers")
+            F = MELRADEXMsgManager4.cMELRADEX.MELRADEX_RoutinePush("Globals.UpdateConnectionUsers")
 
             'While we show current user initially in ConnectedUsers, other users can be added by connecting and disconnecting
             Dim NewConnectedUsers As New List(Of String)
@@ -643,7 +643,7 @@ Module Globals
                     g_ConnectionsUsers = UserIdUppercase
                     GoTo Exit_Function
                 Else
-                    Throw New DorleTra.SPIException(SPIMsgManager4.cSPI, ErrMsg)
+                    Throw New DorleTra.MELRADEXException(MELRADEXMsgManager4.cMELRADEX, ErrMsg)
                 End If
             End If
 
@@ -651,7 +651,7 @@ Module Globals
             ' A 16 KB buffer is used, and cEntries = -1 asks for as many entries as fit. The loop
             ' ends on either of the two codes below, or throws on any other non-zero code.
             Dim cbBuffer As Integer = 16384
-            lpBuffer = SPIMsgManager4.cSPI.SPI_MemoryAllocate(cbBuffer)
+            lpBuffer = MELRADEXMsgManager4.cMELRADEX.MELRADEX_MemoryAllocate(cbBuffer)
             Do
                 Dim cEntries As Integer = -1    'enumerate all possible resources
                 rc = WinAPIs.WNetEnumResource(hEnumerator, cEntries, lpBuffer, cbBuffer)
@@ -660,10 +660,10 @@ Module Globals
                 ElseIf rc = 259 Then
                     Exit Do
                 ElseIf Not rc = 0 Then
-                    Throw New DorleTra.SPIException(SPIMsgManager4.cSPI, String.Format("WNetEnumResource Error={0} 0x{0:x}", rc))
+                    Throw New DorleTra.MELRADEXException(MELRADEXMsgManager4.cMELRADEX, String.Format("WNetEnumResource Error={0} 0x{0:x}", rc))
                 Else
-                    If SPIMsgManager4.cSPI.cSPILog.LogIsActive() Then
-                        SPIMsgManager4.cSPI.cSPILog.InsertMsg("WNetEnumResource returned " & cEntries.ToString & " NETRESOURCE structures")
+                    If MELRADEXMsgManager4.cMELRADEX.cMELRADEXLog.LogIsActive() Then
+                        MELRADEXMsgManager4.cMELRADEX.cMELRADEXLog.InsertMsg("WNetEnumResource returned " & cEntries.ToString & " NETRESOURCE structures")
                     End If
                 End If
 
@@ -673,8 +673,8 @@ Module Globals
                     ' Entries lie next to each other in the buffer. Entry 2, for example, starts
                     ' at lpBuffer + 2 × SizeOf(NETRESOURCE).
                     nr = CType(Marshal.PtrToStructure(New IntPtr(lpBuffer.ToInt64() + Marshal.SizeOf(nr) * Idx), GetType(WinAPIs.NETRESOURCE)), WinAPIs.NETRESOURCE)
-                    If SPIMsgManager4.cSPI.cSPILog.LogIsActive() Then
-                        SPIMsgManager4.cSPI.cSPILog.InsertMsg(nr.ToString)
+                    If MELRADEXMsgManager4.cMELRADEX.cMELRADEXLog.LogIsActive() Then
+                        MELRADEXMsgManager4.cMELRADEX.cMELRADEXLog.InsertMsg(nr.ToString)
                     End If
                     MyConnections.Add(nr)
                 Next
@@ -690,7 +690,7 @@ Module Globals
                 If String.IsNullOrEmpty(LocalName) Then
                     LocalName = ConnResource.lpRemoteName
                 End If
-                WinAPIs.WNetGetUser(LocalName, sb, bufsize)
+                If Not WinAPIs.WNetGetUser(LocalName, sb, bufsize) = 0 Then Continue For
                 'Turn the user name into upper case
                 Dim UserName = sb.ToString().ToUpperInvariant()
                 Dim UserSplit() = UserName.Split("\"c)
@@ -725,23 +725,23 @@ Module Globals
 
             If UpdateRequired Then
                 g_ConnectionsUsers = String.Join(",", NewConnectedUsers.ToArray())
-                If SPIMsgManager4.cSPI.cSPILog.LogIsActive Then
-                    SPIMsgManager4.cSPI.cSPILog.InsertMsg(String.Format("ConnectedUsers set to {0}", g_ConnectionsUsers))
+                If MELRADEXMsgManager4.cMELRADEX.cMELRADEXLog.LogIsActive Then
+                    MELRADEXMsgManager4.cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("ConnectedUsers set to {0}", g_ConnectionsUsers))
                 End If
             End If
 
         Catch ex As Exception
-            SPIMsgManager4.SPI_AssertNotify(ex)
+            MELRADEXMsgManager4.MELRADEX_AssertNotify(ex)
         Finally
             ' Runs on every exit, including the early GoTo exit, so the buffer and the enumeration
             ' handle are freed.
             If Not lpBuffer = IntPtr.Zero Then
-                SPIMsgManager4.cSPI.SPI_MemoryFree(lpBuffer)
+                MELRADEXMsgManager4.cMELRADEX.MELRADEX_MemoryFree(lpBuffer)
             End If
             If Not hEnumerator = IntPtr.Zero Then
                 WinAPIs.WNetCloseEnum(hEnumerator)
             End If
-            SPIMsgManager4.cSPI.SPI_RoutinePop(F)
+            MELRADEXMsgManager4.cMELRADEX.MELRADEX_RoutinePop(F)
         End Try
 Exit_Function:
         Return UpdateRequired
@@ -754,13 +754,13 @@ Exit_Function:
     Public Sub ReSubscribeToStatus()
         Dim F As Integer
         Try
-            F = SPIMsgManager4.cSPI.SPI_RoutinePush("Globals.ReSubscribeToStatus")
+            F = MELRADEXMsgManager4.cMELRADEX.MELRADEX_RoutinePush("Globals.ReSubscribeToStatus")
 
             For Each TmpSchedulerItem As SelriTo.SchedulerServiceItem In g_Servers
                 If Not TmpSchedulerItem.ComService Is Nothing AndAlso TmpSchedulerItem.ComService.StatusConnected AndAlso TmpSchedulerItem.SchedulerRunning Then
                     Dim SubReq As New ZendaTec.SubscribeRequest
                     SubReq.DBGuid = Guid.Empty
-                    SubReq.DetailsNeeded = ZendaTec.SubscribeRequest.StatusDetailFlags.NeedInJobLocks
+                    SubReq.DetailsNeeded = ZendaTec.SubscribeRequest.StatusDetailFlags.LockStatusAll
                     SubReq.JobId = Guid.Empty
                     SubReq.RequestorGroups = "" 'will be overridden by Scheduler
                     SubReq.RequestorUserId = g_ConnectionsUsers
@@ -769,9 +769,9 @@ Exit_Function:
                 End If
             Next
         Catch ex As Exception
-            SPIMsgManager4.SPI_AssertNotify(ex)
+            MELRADEXMsgManager4.MELRADEX_AssertNotify(ex)
         Finally
-            SPIMsgManager4.cSPI.SPI_RoutinePop(F)
+            MELRADEXMsgManager4.cMELRADEX.MELRADEX_RoutinePop(F)
         End Try
     End Sub
 

@@ -8,7 +8,6 @@ Imports System.Windows.Input
 Imports Telerik.Windows.Controls
 Imports Telerik.Windows.Controls.GridView
 Imports DorleTra
-Imports DorleTra.MELRADEXMsgManager4
 Imports DalvaTix
 
 ''' <summary>
@@ -88,8 +87,8 @@ Public Class LockStatusWindow
     Public Sub New()
         ' A thread name can be set only once. A second assignment on this thread throws, and this
         ' line runs outside the Try.
-        Threading.Thread.CurrentThread.Name = "Main Thread"
-        cMELRADEX = New MELRADEXCommon("SyncLockStatus", MELRADEXCommon.ProductIds.SyncLockStatus, MELRADEX_ProductVersion, MELRADEX_AssemblyFileVersion, True, MELRADEXCommon.MELRADEXProgramIds.SyncLockStatus)
+        System.Threading.Thread.CurrentThread.Name = "Main Thread"
+        cMELRADEX = New MELRADEXCommon("SyncLockStatus", MELRADEXCommon.ProductIds.SyncLockStatus9, MELRADEX_ProductVersion, MELRADEX_AssemblyFileVersion, True, MELRADEXCommon.MELRADEXProgramIds.SyncLockStatus)
         ' With no date and a fixed prefix, every run logs to the same file name.
         cMELRADEX.cMELRADEXLog.StartFileNameWithDate = False
         cMELRADEX.cMELRADEXLog.LogFileNamePrefix = "SyncLockStatus"
@@ -113,8 +112,9 @@ Public Class LockStatusWindow
                 End If
             Else
                 ' If AppInit fails, the rest of setup is skipped, including the taskbar, icon and
-                ' DataContext settings.
-                Me.Close()
+                ' DataContext settings, and the program ends as through Shutdown.
+                ShutDown = True
+                Application.Current.Shutdown()
                 Return
             End If
             Me.ShowInTaskbar = False
@@ -238,6 +238,7 @@ Public Class LockStatusWindow
             End If
             tabLocks.IsSelected = True
             Me.Visibility = Visibility.Visible
+            Me.WindowState = WindowState.Normal
             Me.Activate()
         Catch ex As System.Exception
             Call MELRADEXMsgManager4.MELRADEX_AssertNotify(ex, "", "", MsgBoxStyle.Critical)
@@ -255,6 +256,7 @@ Public Class LockStatusWindow
             End If
             tabOptions.IsSelected = True
             Me.Visibility = Visibility.Visible
+            Me.WindowState = WindowState.Normal
             Me.Activate()
         Catch ex As System.Exception
             Call MELRADEXMsgManager4.MELRADEX_AssertNotify(ex, "", "", MsgBoxStyle.Critical)
@@ -366,6 +368,7 @@ Public Class LockStatusWindow
             End If
             tabLocks.IsSelected = True
             Me.Visibility = Visibility.Visible
+            Me.WindowState = WindowState.Normal
             Me.Activate()
         Catch ex As System.Exception
             Call MELRADEXMsgManager4.MELRADEX_AssertNotify(ex, "", "", MsgBoxStyle.Critical)

@@ -284,7 +284,7 @@ Module MELRADEXMsgManager4
   Friend Sub MELRADEX_AssertErrAttach(Exception As Exception, Optional Desc As String = "", Optional Suffix As String = "")
     cMELRADEX.MELRADEX_ErrAttach(0, Desc, True, False, -1, False, CType(0, MELRADEXCommon.EventSeverity), CType(0, MELRADEXCommon.EventCategory), Exception, Suffix)
     ' Buffered lines from all threads are written out only for errors and worse.
-    If cMELRADEX.MELRADEX_ThreadException.EventSeverity >= MELRADEXCommon.EventSeverity.esError Then
+    If cMELRADEX.MELRADEX_ThreadException.EventSeverity >= MELRADEXCommon.EventSeverity.Event_Exception Then
       cMELRADEX.cMELRADEXLog.FlushBufferedLinesAllThreads()
     End If
   End Sub
@@ -334,17 +334,17 @@ Module MELRADEXMsgManager4
         ' In debug mode the path is replaced by a fixed path chosen by product id.
         If clsMELRADEX.DebugMode Then
           Select Case clsMELRADEX.MELRADEX_productId
-            Case MELRADEXCommon.ProductIds.SyncLockStatus, MELRADEXCommon.ProductIds.SCM
+            Case MELRADEXCommon.ProductIds.SyncLockStatus6, MELRADEXCommon.ProductIds.MELRADEXComService6
               m_MELRADEX_AppPath = "c:\SourceSafe\SyncLockStatus\NextRelease\"
-            Case MELRADEXCommon.ProductIds.SureSync, MELRADEXCommon.ProductIds.SSAdmin, MELRADEXCommon.ProductIds.SureSyncAdmin, MELRADEXCommon.ProductIds.SSMmcSnapIn, MELRADEXCommon.ProductIds.SSService, MELRADEXCommon.ProductIds.SSTray, MELRADEXCommon.ProductIds.SSReports
+            Case MELRADEXCommon.ProductIds.SureSync7, MELRADEXCommon.ProductIds.SyncLockStatus7, MELRADEXCommon.ProductIds.MELRADEXComService7, MELRADEXCommon.ProductIds.MigratePro7, MELRADEXCommon.ProductIds.SQLProtect7, MELRADEXCommon.ProductIds.SyncEndpoint7
               m_MELRADEX_AppPath = "c:\SourceSafe\SureSync 7\NextRelease\"
-            Case MELRADEXCommon.ProductIds.SureSync8, MELRADEXCommon.ProductIds.SureSync8_COM, MELRADEXCommon.ProductIds.SureSync8_Scheduler, MELRADEXCommon.ProductIds.SureSync8_Tray, MELRADEXCommon.ProductIds.SureSync8_Simulator, MELRADEXCommon.ProductIds.SureSync8_OpsMgr
+            Case MELRADEXCommon.ProductIds.SureSync8, MELRADEXCommon.ProductIds.SyncLockStatus8, MELRADEXCommon.ProductIds.MELRADEXComService8, MELRADEXCommon.ProductIds.MigratePro8, MELRADEXCommon.ProductIds.SQLProtect8, MELRADEXCommon.ProductIds.SyncEndpoint8
               m_MELRADEX_AppPath = "c:\SourceSafe\SureSync 8\Release\"
-            Case MELRADEXCommon.ProductIds.SureSync9, MELRADEXCommon.ProductIds.SureSync9_Tray, MELRADEXCommon.ProductIds.SureSync9_Admin, MELRADEXCommon.ProductIds.SureSync9_Tray_Elevation_Helper, MELRADEXCommon.ProductIds.SureSync9_TrayElevated
+            Case MELRADEXCommon.ProductIds.SureSync9, MELRADEXCommon.ProductIds.SyncLockStatus9, MELRADEXCommon.ProductIds.MELRADEXComService9, MELRADEXCommon.ProductIds.SQLProtect9, MELRADEXCommon.ProductIds.SyncEndpoint9
               m_MELRADEX_AppPath = "c:\SourceSafe\SureSync 9\Release\"
-            Case MELRADEXCommon.ProductIds.MetaFrame, MELRADEXCommon.ProductIds.MFT, MELRADEXCommon.ProductIds.MFT_NET, MELRADEXCommon.ProductIds.MFT_OEM
+            Case MELRADEXCommon.ProductIds.MFTServer, MELRADEXCommon.ProductIds.MFTClient, MELRADEXCommon.ProductIds.MFTHub, MELRADEXCommon.ProductIds.MFTSyncLockStatus
               m_MELRADEX_AppPath = "c:\SourceSafe\MFT\Release\"
-            Case MELRADEXCommon.ProductIds.MELRADEXWeb
+            Case MELRADEXCommon.ProductIds.MELRADEXSyncWeb
               m_MELRADEX_AppPath = "c:\SourceSafe\Web\Release\"
             Case Else
               If IO.Directory.GetCurrentDirectory().Contains("SureSync 8") Then

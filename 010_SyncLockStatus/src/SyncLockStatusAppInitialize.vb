@@ -45,7 +45,7 @@ Public Class SyncLockStatusAppInitialize
       CreateClientsFromDB()
 
       '  Make servers list from configured componets
-      LoadServersList()
+      g_ClientConfig.LoadServersList()
 
       ' Set before the background tasks start, so their later failures do not change the result.
       result = True
@@ -66,64 +66,5 @@ Public Class SyncLockStatusAppInitialize
     End Try
     Return result
   End Function
-
-  ''' <summary>
-  ''' Rebuilds g_Servers from configured services that have a scheduler. Existing entries are
-  ''' reused, so their state is kept.
-  ''' </summary>
-  Private Sub LoadServersList()
-
-    Dim MELRADEX_Routine As Integer
-
-    Try
-      MELRADEX_Routine = cMELRADEX.MELRADEX_RoutinePush(ModuleName & "." & "LoadServersList", -2)
-
-      '  Make servers list from configured components
-      Dim MyServersList As List(Of SchedulerServiceItem) = New List(Of SchedulerServiceItem)
-
-      Dim ServiceConfigList As List(Of MELRADEXComConfigLib.ServiceConfig) = ServiceSet.clsMELRADEXComConfig.ServiceConfigList
-
-      For Each config As ServiceConfig In ServiceConfigList
-        If config.HasScheduler Then
-          ' Look for existing configured service in SchedulerServiceItem List .Component.ComServerName
-          Dim bAdd As Boolean = False
-          SyncLock g_Servers
-          For Each Scheduler As SchedulerServiceItem In g_Servers
-            ' Matches on upper-case computer name, so names differing only in case map to one
-            ' entry.
-            If Scheduler.ComService.ComServerNameUpper = config.ComputerName.ToUpperInvariant() Then
-              MyServersList.Add(Scheduler)
-              bAdd = True
-              Exit For
-            End If
-          Next
-          End SyncLock
-          '  If not in list then add to list as untested
-          If bAdd = False Then
-            Dim Scheduler As SchedulerServiceItem
-            Dim Service As ComServiceItem = ServiceSet.FindOrCreateServiceItem(config.ComputerName, "", PelneVex.MFTEnums.AgentConfig_Flags.Server)
-            Scheduler = New SchedulerServiceItem(config, Service)
-            MyServersList.Add(Scheduler)
-            If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg("Adding Scheduler: " & Scheduler.ToString, True, True)
-          End If
-        End If
-      Next
-
-      MyServersList.Sort()
-
-      g_Servers.Clear()
-      For Each scheduler As SchedulerServiceItem In MyServersList
-        g_Servers.Add(scheduler)
-      Next
-
-      ServiceSet.clsMELRADEXComConfig.WriteXMLDatabase()
-    Catch ex As Exception
-      MELRADEX_AssertErrAttach(ex)
-      ' Logged here and then rethrown, so AppInit notifies the user and returns False.
-      Throw
-    Finally
-      cMELRADEX.MELRADEX_RoutinePop(MELRADEX_Routine)
-    End Try
-  End Sub
 
 End Class
