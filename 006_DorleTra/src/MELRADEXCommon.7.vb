@@ -56,7 +56,7 @@ Partial Public Class MELRADEXCommon
         Website = 21
         Communications = 22
         ClientAgentConfig = 23
-        WTScheduler = 24
+        WTScheduler = 26
     End Enum
 
     ''' <summary>
