@@ -58,6 +58,7 @@ Partial Public Class MELRADEXCommon
         ClientAgentConfig = 23
         PowershellClient = 24
         ManagedClient = 25
+        WTScheduler = 26
     End Enum
 
     ''' <summary>
@@ -133,6 +134,13 @@ Partial Public Class MELRADEXCommon
         SyncEndpoint = 9
         MFTHub = 10
         MELRADEXSyncWeb = 11
+        PassivePlan = 12
+        ActivePlan = 13
+        TriggerPoint = 14
+        BiDirSync = 15
+        FileMonitor = 16
+        FBS3 = 17
+        FBS2 = 18
     End Enum
 
     Public Enum MELRADEXAppOption
