@@ -124,7 +124,7 @@ Partial Public Class MELRADEXAdoNet
             End If
             ' The wrapper is thrown instead of the SqlException, so the failure lands in the
             ' MELRADEXException handler below, not the SqlException one.
-            Dim NewException As New DorleTra.MELRADEXException(cMELRADEX, ex, 0, TimerMessage, DorleTra.MELRADEXCommon.EventSeverity.Error, DorleTra.MELRADEXCommon.EventCategory.Database, ExceptionMessage)
+            Dim NewException As New DorleTra.MELRADEXException(cMELRADEX, ex, 0, TimerMessage, DorleTra.MELRADEXCommon.EventSeverity.Event_Exception, DorleTra.MELRADEXCommon.EventCategory.DBError, ExceptionMessage)
 
             ' 20,21,22 are death exceptions that can be caused by this thread's data transfer overloading the connection buffer. 
             '     Retry until 5 minute timer runsout. Otherwise throw the exception.
@@ -240,7 +240,7 @@ Partial Public Class MELRADEXAdoNet
     Catch ex As TransactionManagerCommunicationException
       ' This handler must stay ahead of the general Exception handler. It rethrows the recorded
       ' last exception, not ex.
-      cMELRADEX.MELRADEX_ErrAttach(1010, "Probably a DB Open/Close within a transaction. ", True, , , , DorleTra.MELRADEXCommon.EventSeverity.CriticalError, , ex)
+      cMELRADEX.MELRADEX_ErrAttach(1010, "Probably a DB Open/Close within a transaction. ", True, , , , DorleTra.MELRADEXCommon.EventSeverity.Event_Fatal, , ex)
       DBOpenFails += 1
       If Me.SQLDBConnection IsNot Nothing Then
         Me.SQLDBConnection.Dispose()

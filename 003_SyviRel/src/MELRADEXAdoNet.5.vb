@@ -132,6 +132,12 @@ Partial Public Class MELRADEXAdoNet
             ClassLock.ReleaseMutex()
         End Try
     End Sub
+    ''' <summary>Marks every date column of the table as UTC, so that its XML holds UTC times.</summary>
+    Private Shared Sub ForceAllUTCTimes(ByVal Table As DataTable)
+        For Each Column As DataColumn In Table.Columns
+            If Column.DataType Is GetType(DateTime) Then Column.DateTimeMode = DataSetDateTime.Utc
+        Next
+    End Sub
 #Region " Transaction Processing "
 
     Public Sub BeginTransaction(Optional ByVal IsolationLevel As System.Transactions.IsolationLevel = System.Transactions.IsolationLevel.Unspecified, _

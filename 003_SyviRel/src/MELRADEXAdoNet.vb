@@ -52,7 +52,7 @@ Partial Public Class MELRADEXAdoNet
   ''' the caller's OriginalValue no longer matches the stored value; OriginalValue then holds the
   ''' stored value.
   ''' </summary>
-  Public Function ControlValueSet(ByVal ItemName As String, ByVal NewValue As Date, _
+  Public Overloads Function ControlValueSet(ByVal ItemName As String, ByVal NewValue As Date, _
                                   Optional ByRef OriginalValue As Date = #2/1/1900#, _
                                   Optional ByVal NetUserId As String = "") As Boolean
 
@@ -119,7 +119,7 @@ Partial Public Class MELRADEXAdoNet
 
   End Function
 
-  Public Function ControlValueSet(ByVal ItemName As String, ByVal NewValue As Double, _
+  Public Overloads Function ControlValueSet(ByVal ItemName As String, ByVal NewValue As Double, _
                                   Optional ByRef OriginalValue As Double = Double.MinValue, _
                                   Optional ByVal NetUserId As String = "") As Boolean
 
@@ -175,7 +175,7 @@ Partial Public Class MELRADEXAdoNet
 
   End Function
 
-  Public Function ControlValueSet(ByVal ItemName As String, ByVal NewValue As Decimal, _
+  Public Overloads Function ControlValueSet(ByVal ItemName As String, ByVal NewValue As Decimal, _
                                   Optional ByRef OriginalValue As Decimal = Decimal.MinValue, _
                                   Optional ByVal NetUserId As String = "") As Boolean
 
@@ -235,7 +235,7 @@ Partial Public Class MELRADEXAdoNet
   ''' <summary>
   ''' Sets a control entry in the database, creating it if missing.
   ''' </summary>
-  Public Function ControlValueSet(ByVal ItemName As String, ByVal NewValue As Int64, _
+  Public Overloads Function ControlValueSet(ByVal ItemName As String, ByVal NewValue As Int64, _
                                   Optional ByRef OriginalValue As Int64 = Int64.MinValue, _
                                   Optional ByVal NetUserId As String = "") As Boolean
 

@@ -3,12 +3,12 @@ Imports System.Data.OleDb
 Imports System.Data.SqlClient
 Imports System.Reflection
 Imports System.Transactions
-Imports DorleTra.SPICommon
-Imports DorleTra.SPIDelegates
-Imports DorleTra.SPIException
+Imports DorleTra.MELRADEXCommon
+Imports DorleTra.MELRADEXDelegates
+Imports DorleTra.MELRADEXException
 Imports DalvaTix.SPILicensing
 
-Partial Public Class SPIAdoNet
+Partial Public Class MELRADEXAdoNet
    Implements IDisposable
 
 #Region "Member Variables"
@@ -27,7 +27,7 @@ Partial Public Class SPIAdoNet
       Try
          ClassLock.WaitOne()
 
-         MsgID = cSPI.SPI_RoutinePush("SPIAdoNet.DataAdapterInit " & Tbl.TableName, -2)
+         MsgID = cMELRADEX.MELRADEX_RoutinePush("MELRADEXAdoNet.DataAdapterInit " & Tbl.TableName, -2)
 
          If Len(DBConnString) = 0 Then
             SaveConnectionInfo("", "", "")
@@ -76,17 +76,17 @@ Partial Public Class SPIAdoNet
             End If
             If LoadSchema Then
                daOle.FillSchema(Tbl, SchemaType.Mapped)
-               cSPI.cSPILog.InsertMsg("Schema loaded for " & Tbl.TableName, True, True)
+               cMELRADEX.cMELRADEXLog.InsertMsg("Schema loaded for " & Tbl.TableName, True, True)
             End If
          End If
 
       Catch ex As Exception
-         Throw ' Throw and not SPI_AssertErrAttach since this is more of an internal problem.
+         Throw ' Throw and not MELRADEX_AssertErrAttach since this is more of an internal problem.
       Finally
          If TempConnection Then
             CloseDB(False)
          End If
-         cSPI.SPI_RoutinePop(MsgID)
+         cMELRADEX.MELRADEX_RoutinePop(MsgID)
          ClassLock.ReleaseMutex()
       End Try
 
@@ -105,7 +105,7 @@ Partial Public Class SPIAdoNet
       Try
          ClassLock.WaitOne()
 
-         MsgID = cSPI.SPI_RoutinePush("SPIAdoNet.DataAdapterFill " & Tbl.TableName, -2)
+         MsgID = cMELRADEX.MELRADEX_RoutinePush("MELRADEXAdoNet.DataAdapterFill " & Tbl.TableName, -2)
 
          If Tables IsNot Nothing Then
             EnfConst = Tables.EnforceConstraints
@@ -119,7 +119,7 @@ Partial Public Class SPIAdoNet
                Tables.EnforceConstraints = False
             End If
             Tbl.Clear()
-            cSPI.cSPILog.InsertMsg(Tbl.TableName & " cleared of all records. ", True, True)
+            cMELRADEX.cMELRADEXLog.InsertMsg(Tbl.TableName & " cleared of all records. ", True, True)
          End If
 
          TempConnection = SetConnection(Tbl, daSQL, daOle)
@@ -134,8 +134,8 @@ Partial Public Class SPIAdoNet
             daOle.SelectCommand.Transaction = OLETransaction
             RecordsLoaded = daOle.Fill(Tbl)
          End If
-         If cSPI.cSPILog.LogIsActive Then
-            cSPI.cSPILog.InsertMsg(RecordsLoaded & " records added or replaced. TransactionNestingLevel=" & TransactionNestingLevel, True, True)
+         If cMELRADEX.cMELRADEXLog.LogIsActive Then
+            cMELRADEX.cMELRADEXLog.InsertMsg(RecordsLoaded & " records added or replaced. TransactionNestingLevel=" & TransactionNestingLevel, True, True)
          End If
 
          If TempConnection Then
@@ -143,12 +143,12 @@ Partial Public Class SPIAdoNet
          End If
 
       Catch ex As Exception
-         Throw ' Throw and not SPI_AssertErrAttach since this is more of an internal problem.
+         Throw ' Throw and not MELRADEX_AssertErrAttach since this is more of an internal problem.
       Finally
          If Tables IsNot Nothing Then
             Tables.EnforceConstraints = EnfConst
          End If
-         cSPI.SPI_RoutinePop(MsgID)
+         cMELRADEX.MELRADEX_RoutinePop(MsgID)
          ClassLock.ReleaseMutex()
       End Try
 
@@ -238,7 +238,7 @@ Partial Public Class SPIAdoNet
             End If
          End If
       Catch ex As Exception
-         Throw ' Throw and not SPI_AssertErrAttach since this is more of an internal problem.
+         Throw ' Throw and not MELRADEX_AssertErrAttach since this is more of an internal problem.
       End Try
       Return TempConnection
    End Function
@@ -271,7 +271,7 @@ Partial Public Class SPIAdoNet
       Try
          ClassLock.WaitOne()
 
-         MsgID = cSPI.SPI_RoutinePush("SPIAdoNet.DataAdapterUpdate " & Tbl.TableName, -2)
+         MsgID = cMELRADEX.MELRADEX_RoutinePush("MELRADEXAdoNet.DataAdapterUpdate " & Tbl.TableName, -2)
 
          While RetryNeeded
             Try
@@ -308,8 +308,8 @@ Partial Public Class SPIAdoNet
                      RecordsAffected = .Update(Tbl)
                   End With
                End If
-               If cSPI.cSPILog.LogIsActive Then
-                  cSPI.cSPILog.InsertMsg(String.Format("{0} rows updated in {1}. TransactionNestingLevel={2}", RecordsAffected, Tbl.TableName, TransactionNestingLevel), True, True)
+               If cMELRADEX.cMELRADEXLog.LogIsActive Then
+                  cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("{0} rows updated in {1}. TransactionNestingLevel={2}", RecordsAffected, Tbl.TableName, TransactionNestingLevel), True, True)
                End If
 
             Catch ex As Exception
@@ -340,7 +340,7 @@ Partial Public Class SPIAdoNet
                   End If
                Else
                   ' Data exceptions are expected to be passed back up so the SPI can handle them. Add debugging info in case there is some other problem.
-                  SPI_AssertErrAttach(ex, "", "")
+                  MELRADEX_AssertErrAttach(ex, "", "")
                   ' For an exception HandleDataException does not handle, the local transaction is
                   ' rolled back here before the rethrow, so the Finally does not commit it.
                   If EndSQLTransaction Then
@@ -384,7 +384,7 @@ Partial Public Class SPIAdoNet
       Catch ex As Exception
          Throw
       Finally
-         cSPI.SPI_RoutinePop(MsgID)
+         cMELRADEX.MELRADEX_RoutinePop(MsgID)
          ClassLock.ReleaseMutex()
       End Try
 
@@ -496,10 +496,10 @@ Partial Public Class SPIAdoNet
             If Retry >= 10 Then
                Throw
             End If
-            cSPI.SPI_Sleep(1000, False)
+            cMELRADEX.MELRADEX_Sleep(1000, False)
             Retry += 1
          Catch ex As Exception
-            Throw ' Throw and not SPI_AssertErrAttach since this is more of an internal problem.
+            Throw ' Throw and not MELRADEX_AssertErrAttach since this is more of an internal problem.
          End Try
       Loop
    End Sub
@@ -515,7 +515,7 @@ Partial Public Class SPIAdoNet
             DestRow(ColumnName) = SourceRow(DC)
          Next
       Catch ex As Exception
-         SPI_AssertErrAttach(ex, "", "")
+         MELRADEX_AssertErrAttach(ex, "", "")
          Throw
       End Try
    End Sub
@@ -542,7 +542,7 @@ Partial Public Class SPIAdoNet
             DestTable.Rows.Add(NewRow)
          Next
       Catch ex As Exception
-         SPI_AssertErrAttach(ex, "", "")
+         MELRADEX_AssertErrAttach(ex, "", "")
          Throw
       End Try
    End Sub
@@ -582,7 +582,7 @@ Partial Public Class SPIAdoNet
       ' Returns true if presented error is handled, based on RetryNeeded and other properties passed in and set here.
 
       Dim ok As Boolean
-      Dim MsgId As Integer = cSPI.SPI_RoutinePush("SPIAdoNet.HandleDataException", -2)
+      Dim MsgId As Integer = cMELRADEX.MELRADEX_RoutinePush("MELRADEXAdoNet.HandleDataException", -2)
 
       RetryNeeded = False
       ok = False
@@ -595,9 +595,9 @@ Partial Public Class SPIAdoNet
       If ex.GetType Is GetType(DBConcurrencyException) Then
          ok = True
          Dim dbEx As DBConcurrencyException = CType(ex, DBConcurrencyException)
-         If cSPI.cSPILog.LogIsActive Then
-            cSPI.cSPILog.InsertMsg("DBConcurrencyException " & SPI_ExceptionMessage(ex), True, True)
-            cSPI.cSPILog.InsertMsg(DisplayErrorRows(Tbl), True, True)
+         If cMELRADEX.cMELRADEXLog.LogIsActive Then
+            cMELRADEX.cMELRADEXLog.InsertMsg("DBConcurrencyException " & MELRADEX_ExceptionMessage(ex), True, True)
+            cMELRADEX.cMELRADEXLog.InsertMsg(DisplayErrorRows(Tbl), True, True)
          End If
          ' A deleted row is dropped and may be retried within the window. Any other row is
          ' reverted to its original values with RetryNeeded left False, so DataAdapterUpdate
@@ -609,7 +609,7 @@ Partial Public Class SPIAdoNet
             Try
                Tbl.Rows.Remove(dbEx.Row)
             Catch iex As Exception
-               SPI_AssertErrAttach(iex, "Failed to remove row from table. ", "")
+               MELRADEX_AssertErrAttach(iex, "Failed to remove row from table. ", "")
             End Try
             RetryNeeded = Date.UtcNow < RetryEndTime
          Else
@@ -622,10 +622,10 @@ Partial Public Class SPIAdoNet
          ok = True
          Dim dbEx As SqlException = CType(ex, SqlException)
          Dim InnerMessage As String = DisplayDataException(dbEx, SQLState, NativeError)
-         If cSPI.cSPILog.LogIsActive Then
-            cSPI.SPI_ErrAttach(0, "", True, False, -1, False, EventSeverity.Exception, EventCategory.Exception, dbEx, InnerMessage)
+         If cMELRADEX.cMELRADEXLog.LogIsActive Then
+            cMELRADEX.MELRADEX_ErrAttach(0, "", True, False, -1, False, MELRADEXCommon.EventSeverity.Event_Exception, MELRADEXCommon.EventCategory.Exception, dbEx, InnerMessage)
             If Tbl IsNot Nothing Then
-               cSPI.cSPILog.InsertMsg(DisplayErrorRows(Tbl), True, True)
+               cMELRADEX.cMELRADEXLog.InsertMsg(DisplayErrorRows(Tbl), True, True)
             End If
          End If
 
@@ -646,7 +646,7 @@ Partial Public Class SPIAdoNet
                ' Matches on the error text, not on a code. An Added row marked Modified makes the
                ' retry send an UPDATE for a key that already exists instead of a second INSERT.
                If Row.RowState = DataRowState.Added AndAlso Row.RowError.Contains("PRIMARY KEY") Then
-                  cSPI.cSPILog.InsertMsg("Record altered from Add to Modified due to Primary Key error. ", True, True)
+                  cMELRADEX.cMELRADEXLog.InsertMsg("Record altered from Add to Modified due to Primary Key error. ", True, True)
                   PrimaryKeyError = True
                   Row.ClearErrors()
                   Row.SetModified()
@@ -669,7 +669,7 @@ Partial Public Class SPIAdoNet
                ' Int(3501 * Rnd() + 500) waits 500 to 4000 ms, since Rnd stays below 1. Randomize
                ' reseeds from the timer, so processes that failed together do not reconnect in
                ' step.
-               cSPI.SPI_Sleep(CInt(Int(3501 * Rnd() + 500)), False)
+               cMELRADEX.MELRADEX_Sleep(CInt(Int(3501 * Rnd() + 500)), False)
                OpenDatabase("", False, True)
                RetryNeeded = True
             End If
@@ -686,7 +686,7 @@ Partial Public Class SPIAdoNet
                   ' Close and re-open the connection.
                   CloseDB(False)
                   Randomize()
-                  cSPI.SPI_Sleep(CInt(Int(3501 * Rnd() + 500)), False)
+                  cMELRADEX.MELRADEX_Sleep(CInt(Int(3501 * Rnd() + 500)), False)
                   OpenDatabase("", False, True)
                   RetryNeeded = Date.UtcNow < RetryEndTime
             End Select
@@ -696,10 +696,10 @@ Partial Public Class SPIAdoNet
          ok = True
          Dim dbEx As OleDbException = CType(ex, OleDbException)
          Dim InnerMessage As String = DisplayDataException(dbEx, SQLState, NativeError)
-         If cSPI.cSPILog.LogIsActive Then
-            cSPI.SPI_ErrAttach(0, "", True, False, -1, False, EventSeverity.Exception, EventCategory.Exception, dbEx, InnerMessage)
+         If cMELRADEX.cMELRADEXLog.LogIsActive Then
+            cMELRADEX.MELRADEX_ErrAttach(0, "", True, False, -1, False, MELRADEXCommon.EventSeverity.Event_Exception, MELRADEXCommon.EventCategory.Exception, dbEx, InnerMessage)
             If Tbl IsNot Nothing Then
-               cSPI.cSPILog.InsertMsg(DisplayErrorRows(Tbl), True, True)
+               cMELRADEX.cMELRADEXLog.InsertMsg(DisplayErrorRows(Tbl), True, True)
             End If
          End If
 
@@ -724,7 +724,7 @@ Partial Public Class SPIAdoNet
                   End If
                   CloseDB(False)
                   Randomize()
-                  cSPI.SPI_Sleep(CInt(Int(3501 * Rnd() + 500)), False)
+                  cMELRADEX.MELRADEX_Sleep(CInt(Int(3501 * Rnd() + 500)), False)
                   OpenDatabase("", False, True)
                   ' Don't want to stop the process due to retry count.
                   RetryNeeded = Date.UtcNow < RetryEndTime
@@ -732,7 +732,7 @@ Partial Public Class SPIAdoNet
          End If
       End If
 
-      cSPI.SPI_RoutinePop(MsgId)
+      cMELRADEX.MELRADEX_RoutinePop(MsgId)
 
       Return ok
 
@@ -746,7 +746,7 @@ Partial Public Class SPIAdoNet
       Try
          ClassLock.WaitOne()
 
-         MsgId = cSPI.SPI_RoutinePush("SPIAdoNet.EnlistTransaction", -2)
+         MsgId = cMELRADEX.MELRADEX_RoutinePush("MELRADEXAdoNet.EnlistTransaction", -2)
 
          ' Only an open connection is enlisted; a closed or missing one is left out without any
          ' message.
@@ -760,9 +760,9 @@ Partial Public Class SPIAdoNet
             End If
          End If
       Catch ex As Exception
-         SPI_AssertErrAttach(ex, "", "")
+         MELRADEX_AssertErrAttach(ex, "", "")
       Finally
-         cSPI.SPI_RoutinePop(MsgId)
+         cMELRADEX.MELRADEX_RoutinePop(MsgId)
          ClassLock.ReleaseMutex()
       End Try
 

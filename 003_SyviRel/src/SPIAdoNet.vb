@@ -3,89 +3,40 @@ Imports System.Data.Sql
 Imports System.Data.SqlClient
 Imports System.Data.SqlTypes
 Imports DorleTra
-Imports DorleTra.SPICommon.EventSeverity
-Imports DorleTra.SPICommon.EventCategory
-Imports SPIMsgManager4.SPIMsgManager.cSPI
-Imports SPIMsgManager4.SPIMsgManager
+Imports DorleTra.MELRADEXCommon.EventSeverity
+Imports DorleTra.MELRADEXCommon.EventCategory
+Imports MELRADEXMsgManager4
 
 
 #Region "SPIAdoNet"
 ''' <summary>SPI AdoNet (SQL Server or MS Access) Class. This class handles AdoNet SQL Server and Access connections for SPI. This class implements several methods for accessing and working with the database.
 ''' <para>Usually one instance of SPIDB is created for each thread that requires database access. The reason for this is that a database cursor should not be shared between threads.</para>
 ''' </summary>
-Partial Public Class SPIAdoNet
+Partial Public Class MELRADEXAdoNet
     Implements IDisposable
-    Private Const ModuleName As String = "SPIAdoNet"
     Private Const RetryLimit As Integer = 300
-    Public DBOpenCount As Integer ' Number of times the db opens have been called.
-    Public DBOpenFails As Integer ' Number of times db open fails
-    Public OleDBConnection As System.Data.OleDb.OleDbConnection
-    Public SQLDBConnection As SqlClient.SqlConnection
     '=========================================================================================================================================================
     '   Class Globals
     '=========================================================================================================================================================
-    Public AllowSQLPrepares As Boolean
-    Private m_SQLServer As Boolean ' TRUE = SQLServer, FALSE = Jet Database (this flag determines if SQL is needed, ie. SPROCS and "@" style parameter's)
-    Private m_SqlVersionNum As Integer  ' major version
-    Private m_JetPath As String ' DB Path
-    Private m_SQLServerName As String
-    Private m_SQLDBName As String
-    Private m_NoConnPooling As Boolean
-    Private m_DBConnString As String
-    Private m_UseTransactionScope As Boolean
-    Private m_SQLTransaction As List(Of SqlClient.SqlTransaction)
-    Private m_OLETransaction As Stack(Of OleDb.OleDbTransaction)
-    Private m_TransactionScope As Stack(Of System.Transactions.TransactionScope)
-    Private m_TransNestIndex As Integer  ' used in Begin/Commit/Rollback Trans, when Begin increments this, Commit and Rollback decrements this
     Private m_TransStartTime As DateTime ' when m_TransNestIndex is incremented to 1, this records the time, when m_TransNestIndex is decremented to zero, this is cleared
-    Private m_AllowTruncate As Boolean
-    Private m_ConnectionThreadId As Integer ' DBOpen saves the current thread id.
-    Private m_ConnectionThreadName As String ' DBOpen Saves the current thread name if not blank
     ''' <summary>
     ''' One Mutex is shared by all db classes. Every public method here waits on it and releases it
     ''' in Finally. A Mutex is re-entrant for the thread that owns it, and it must be released on
     ''' that same thread.
     ''' </summary>
     Public Property ClassLock As System.Threading.Mutex ' this is assigned during SPI start and passed to all dB classes so all dB access can be done single threaded
-    Private m_TransactionThreadId As Integer ' DBBeginTransaction saves the current thread id.
     '=========================================================================================================================================================
     '   Class Global SQLCommand's
     '=========================================================================================================================================================
-#Region "SPI_Control"
-    Const m_SQLGetInt As String = "SELECT IntegerValue FROM SPI_Control WHERE ItemName = @ItemName"
-    Dim m_CmdSQLGetInt As SqlClient.SqlCommand
-    Dim m_CmdOleGetInt As OleDb.OleDbCommand
-    Const m_SQLGetDate As String = "SELECT DateValue FROM SPI_Control WHERE ItemName = @ItemName"
-    Dim m_CmdSQLGetDate As SqlClient.SqlCommand
-    Dim m_CmdOleGetDate As OleDb.OleDbCommand
-    Const m_SQLGetDec As String = "SELECT CurrencyValue FROM SPI_Control WHERE ItemName = @ItemName"
-    Dim m_CmdSQLGetDec As SqlClient.SqlCommand
-    Dim m_CmdOleGetDec As OleDb.OleDbCommand
-    Const m_SQLGetFloat As String = "SELECT FloatValue FROM SPI_Control WHERE ItemName = @ItemName"
-    Const m_SQLGetString As String = "SELECT StringValue FROM SPI_Control WHERE ItemName = @ItemName"
+#Region "MELRADEX_Control"
+    Const m_SQLGetString As String = "SELECT StringValue FROM MELRADEX_Control WHERE ItemName = @ItemName"
     Dim m_CmdSQLGetString As SqlClient.SqlCommand
     Dim m_CmdOleGetString As OleDb.OleDbCommand
-    ''' <summary>
-    ''' Every column is given a value so that a new row never has nulls. Unused value columns get 0,
-    ''' 0.0, 1/1/1900 or an empty string.
-    ''' </summary>
-    Const m_SQLInsertCtl As String = "INSERT INTO [SPI_Control] ([CurrencyValue], [DateValue], [FloatValue], [IntegerValue], [ItemDescription], [ItemName], [LastAltered], [LastUser], [StringValue]) VALUES (@CurrencyValue, @DateValue, @FloatValue, @IntegerValue, @ItemDescription, @ItemName, @LastAltered, @LastUser, @StringValue)"
-    Const m_SQLUpdateCtl As String = "UPDATE SPI_Control SET CurrencyValue = @CurrencyValue, DateValue = @DateValue, FloatValue = @FloatValue, IntegerValue = @IntegerValue, ItemDescription = @ItemDescription, LastAltered = @LastAltered, LastUser = @LastUser, StringValue = @StringValue WHERE (ItemName = @ItemName)"
+    Const m_SQLUpdateCtl As String = "UPDATE MELRADEX_Control SET CurrencyValue = @CurrencyValue, DateValue = @DateValue, FloatValue = @FloatValue, IntegerValue = @IntegerValue, ItemDescription = @ItemDescription, LastAltered = @LastAltered, LastUser = @LastUser, StringValue = @StringValue WHERE (ItemName = @ItemName)"
     Dim m_CmdSQLUpdateCtl As SqlClient.SqlCommand
     Dim m_CmdOleUpdateCtl As OleDb.OleDbCommand
-    Const m_SQLIncrCtl As String = "UPDATE SPI_Control SET IntegerValue = @IntegerValue, LastAltered = @LastAltered, LastUser = @LastUser WHERE ItemName = @ItemName and IntegerValue = @Original_IntegerValue"
-    Dim m_CmdSQLIncrCtl As SqlClient.SqlCommand
-    Dim m_CmdOleIncrCtl As OleDb.OleDbCommand
-    Const m_SQLIncrDecCtl As String = "UPDATE SPI_Control SET CurrencyValue = @CurrencyValue, LastAltered = @LastAltered, LastUser = @LastUser WHERE ItemName = @ItemName and CurrencyValue = @Original_CurrencyValue"
-    Dim m_CmdSQLIncrDecCtl As SqlClient.SqlCommand
-    Dim m_CmdOleIncrDecCtl As OleDb.OleDbCommand
 #End Region
-    Dim m_StmtCache As System.Text.StringBuilder   ' for debugging to see what codegen has run
-    Private m_DBInfoFolder As String ' Defaults to cSPI.SharedDataFolderForProductVersion
-    Private m_DBInfoFileName As String ' set to SPIAdoNet.xml when assigned an empty name
-    Private _SQLFailoverPartner As String
-    Private _Register1 As String
-    Private _Register2 As String
+    Private m_DBInfoFolder As String ' Defaults to cMELRADEX.SharedDataFolderForProductVersion
     Public Property SQLFailoverPartner As String
         Get
             Return _SQLFailoverPartner
@@ -94,7 +45,7 @@ Partial Public Class SPIAdoNet
             ' VB's string <> treats Nothing and "" as equal, so changing between them does not
             ' rebuild the connection string. Any other change rebuilds it at once.
             If value <> _SQLFailoverPartner Then
-                If cSPILog.LogIsActive Then cSPILog.InsertMsg(String.Format("SPIAdoNet Set SQLFailoverPartner={0}", value))
+                If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("SPIAdoNet Set SQLFailoverPartner={0}", value))
 
                 _SQLFailoverPartner = value  ' when changed - build the connectionstring
                 BuildConnectionString()
@@ -102,17 +53,17 @@ Partial Public Class SPIAdoNet
 
         End Set
     End Property
-    ' DBInfoFolder is where SPIAdoNet.xml will be read from (or copied to during DBInfo setup screen). This defaults to the cSPI.SharedDataFolderForProductVersion. The caller can set with their own path (normally the same). This must be called before creating an instance of SPIAdoNet.
+    ' DBInfoFolder is where SPIAdoNet.xml will be read from (or copied to during DBInfo setup screen). This defaults to the cMELRADEX.SharedDataFolderForProductVersion. The caller can set with their own path (normally the same). This must be called before creating an instance of SPIAdoNet.
     Public Property DBInfoFolder As String
         Get
             ' Len(Nothing) is 0 in VB, so an unset folder falls back to the shared data folder on
             ' first read and keeps that value.
-            If Len(m_DBInfoFolder) = 0 Then m_DBInfoFolder = cSPI.SharedDataFolderForProductVersion
+            If Len(m_DBInfoFolder) = 0 Then m_DBInfoFolder = cMELRADEX.SharedDataFolderForProductVersion
             Return m_DBInfoFolder
         End Get
         Set(value As String)
             ' always keep a backslash at the end
-            m_DBInfoFolder = cSPI.SPI_BackslashAtEnd(value)
+            m_DBInfoFolder = cMELRADEX.MELRADEX_BackslashAtEnd(value)
         End Set
     End Property
     Public Property DBInfoFileName As String
@@ -124,7 +75,7 @@ Partial Public Class SPIAdoNet
             If iLen > 0 Then
                 m_DBInfoFileName = value
             Else
-                ' Both Nothing and "" give "SPIAdoNet.xml". Until the setter runs, the getter
+                ' Both Nothing and "" give "MELRADEXAdoNet.xml". Until the setter runs, the getter
                 ' returns Nothing.
                 m_DBInfoFileName = ModuleName & ".xml"
             End If
@@ -156,7 +107,7 @@ Partial Public Class SPIAdoNet
             ' WaitOne has no timeout, so a call blocks for as long as another thread holds the
             ' lock.
             ClassLock.WaitOne()
-            iStk = SPI_RoutinePush("SPIAdoNet.ControlValueGet")
+            iStk = cMELRADEX.MELRADEX_RoutinePush("MELRADEXAdoNet.ControlValueGet")
             Dim objValue As Object = Nothing
             Me.ExecutePreparedCmd(m_SQLGetString, m_CmdSQLGetString, m_CmdOleGetString, 60,
                                   New Object() {ItemName}, New String() {"@ItemName"}, objValue)
@@ -164,16 +115,16 @@ Partial Public Class SPIAdoNet
             If objValue Is Nothing OrElse IsDBNull(objValue) Then
                 result = DefaultValue
             Else
-                result = cSPI.SPI_StringFromObj(objValue)
+                result = cMELRADEX.MELRADEX_StringFromObj(objValue)
             End If
-            If cSPILog.LogIsActive Then cSPILog.InsertMsg("Returning value=" & result)
+            If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg("Returning value=" & result)
             Return result
         Catch ex As Exception
-            SPI_AssertErrAttach(ex)
+            MELRADEX_AssertErrAttach(ex)
             Throw
 
         Finally
-            SPI_RoutinePop(iStk)
+            cMELRADEX.MELRADEX_RoutinePop(iStk)
             ' The release is in Finally so that an exception or an early Return False cannot leave
             ' the shared lock held.
             ClassLock.ReleasemUtex()
@@ -188,7 +139,7 @@ Partial Public Class SPIAdoNet
 
         Try
             ClassLock.WaitOne()
-            iStk = SPI_RoutinePush("SPIAdoNet.ControlValueGet")
+            iStk = cMELRADEX.MELRADEX_RoutinePush("MELRADEXAdoNet.ControlValueGet")
             Dim objValue As Object = Nothing
             Me.ExecutePreparedCmd(m_SQLGetInt, m_CmdSQLGetInt, m_CmdOleGetInt, 60,
                                   New Object() {ItemName}, New String() {"@ItemName"}, objValue)
@@ -200,14 +151,14 @@ Partial Public Class SPIAdoNet
                 ' not fit in an Integer.
                 result = objValue
             End If
-            If cSPILog.LogIsActive Then cSPILog.InsertMsg("Returning value=" & result)
+            If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg("Returning value=" & result)
             Return result
         Catch ex As Exception
-            SPI_AssertErrAttach(ex)
+            MELRADEX_AssertErrAttach(ex)
             Throw
 
         Finally
-            SPI_RoutinePop(iStk)
+            cMELRADEX.MELRADEX_RoutinePop(iStk)
             ClassLock.ReleasemUtex()
         End Try
     End Function
@@ -221,7 +172,7 @@ Partial Public Class SPIAdoNet
 
         Try
             ClassLock.WaitOne()
-            iStk = SPI_RoutinePush("SPIAdoNet.ControlValueGet")
+            iStk = cMELRADEX.MELRADEX_RoutinePush("MELRADEXAdoNet.ControlValueGet")
             Dim objValue As Object = Nothing
             Me.ExecutePreparedCmd(m_SQLGetInt, m_CmdSQLGetInt, m_CmdOleGetInt, 60,
                                   New Object() {ItemName}, New String() {"@ItemName"}, objValue)
@@ -234,14 +185,14 @@ Partial Public Class SPIAdoNet
                 ' stored 2 returns True.
                 result = CBool(objValue)
             End If
-            If cSPILog.LogIsActive Then cSPILog.InsertMsg("Returning value=" & result)
+            If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg("Returning value=" & result)
             Return result
         Catch ex As Exception
-            SPI_AssertErrAttach(ex)
+            MELRADEX_AssertErrAttach(ex)
             Throw
 
         Finally
-            SPI_RoutinePop(iStk)
+            cMELRADEX.MELRADEX_RoutinePop(iStk)
             ClassLock.ReleasemUtex()
         End Try
     End Function
@@ -253,7 +204,7 @@ Partial Public Class SPIAdoNet
         Dim iStk As Integer
         Try
             ClassLock.WaitOne()
-            iStk = SPI_RoutinePush("SPIAdoNet.ControlValueGet")
+            iStk = cMELRADEX.MELRADEX_RoutinePush("MELRADEXAdoNet.ControlValueGet")
             Dim objValue As Object = Nothing
             Me.ExecutePreparedCmd(m_SQLGetDate, m_CmdSQLGetDate, m_CmdOleGetDate, 60,
                                   New Object() {ItemName}, New String() {"@ItemName"}, objValue)
@@ -263,14 +214,14 @@ Partial Public Class SPIAdoNet
             Else
                 result = objValue
             End If
-            If cSPILog.LogIsActive Then cSPILog.InsertMsg("Returning value=" & result)
+            If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg("Returning value=" & result)
             Return result
         Catch ex As Exception
-            SPI_AssertErrAttach(ex)
+            MELRADEX_AssertErrAttach(ex)
             Throw
 
         Finally
-            SPI_RoutinePop(iStk)
+            cMELRADEX.MELRADEX_RoutinePop(iStk)
             ClassLock.ReleasemUtex()
         End Try
     End Function
@@ -283,7 +234,7 @@ Partial Public Class SPIAdoNet
 
         Try
             ClassLock.WaitOne()
-            iStk = SPI_RoutinePush("SPIAdoNet.ControlValueGet")
+            iStk = cMELRADEX.MELRADEX_RoutinePush("MELRADEXAdoNet.ControlValueGet")
             Dim objValue As Object = Nothing
             ' There is no cached command for FloatValue, so this read goes through ExecuteCmd with
             ' the SQL text each time instead of a prepared command.
@@ -296,14 +247,14 @@ Partial Public Class SPIAdoNet
             Else
                 result = objValue
             End If
-            If cSPILog.LogIsActive Then cSPILog.InsertMsg("Returning value=" & result)
+            If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg("Returning value=" & result)
             Return result
         Catch ex As Exception
-            SPI_AssertErrAttach(ex)
+            MELRADEX_AssertErrAttach(ex)
             Throw
 
         Finally
-            SPI_RoutinePop(iStk)
+            cMELRADEX.MELRADEX_RoutinePop(iStk)
             ClassLock.ReleasemUtex()
         End Try
     End Function
@@ -316,7 +267,7 @@ Partial Public Class SPIAdoNet
 
         Try
             ClassLock.WaitOne()
-            iStk = SPI_RoutinePush("SPIAdoNet.ControlValueGet")
+            iStk = cMELRADEX.MELRADEX_RoutinePush("MELRADEXAdoNet.ControlValueGet")
             Dim objValue As Object = Nothing
             Me.ExecutePreparedCmd(m_SQLGetDec, m_CmdSQLGetDec, m_CmdOleGetDec, 60,
                                   New Object() {ItemName}, New String() {"@ItemName"}, objValue)
@@ -327,14 +278,14 @@ Partial Public Class SPIAdoNet
             Else
                 result = objValue
             End If
-            If cSPILog.LogIsActive Then cSPILog.InsertMsg("Returning value=" & result)
+            If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg("Returning value=" & result)
             Return result
         Catch ex As Exception
-            SPI_AssertErrAttach(ex)
+            MELRADEX_AssertErrAttach(ex)
             Throw
 
         Finally
-            SPI_RoutinePop(iStk)
+            cMELRADEX.MELRADEX_RoutinePop(iStk)
             ClassLock.ReleasemUtex()
         End Try
     End Function
@@ -347,11 +298,11 @@ Partial Public Class SPIAdoNet
         Dim dtDest As New DataTable
         Dim SQL As String
         ' make SQL
-        SQL = "SELECT CurrencyValue, IntegerValue, LastAltered FROM SPI_Control WHERE ItemName=@ItemName"
+        SQL = "SELECT CurrencyValue, IntegerValue, LastAltered FROM MELRADEX_Control WHERE ItemName=@ItemName"
         ' The SQL is built before the Try so the Catch can log it.
         Try
             ClassLock.WaitOne()
-            iStk = SPI_RoutinePush("SPIAdoNet.ControlValueGet")
+            iStk = cMELRADEX.MELRADEX_RoutinePush("MELRADEXAdoNet.ControlValueGet")
             FillDataTable(SQL, Nothing, CommandType.Text, 600, {ItemName}, {"@ItemName"},
                            False, dtDest, 0, Nothing, Nothing, False)
             With dtDest
@@ -359,7 +310,7 @@ Partial Public Class SPIAdoNet
                 If .Rows.Count > 0 Then
                     ' The Long is built from both IntegerValue and CurrencyValue of the same row.
                     ' Both come from this single read, so they cannot come from different writes.
-                    Result = SPI_IntegersToLong(.Rows(0).Item("IntegerValue"), .Rows(0).Item("CurrencyValue"))
+                    Result = MELRADEX_IntegersToLong(.Rows(0).Item("IntegerValue"), .Rows(0).Item("CurrencyValue"))
                     LastAltered = .Rows(0).Item("LastAltered")
                 Else
                     ' return default value and 1/1/1900 for datetime
@@ -368,11 +319,11 @@ Partial Public Class SPIAdoNet
                     ' returned.
                     LastAltered = #1/1/1900#
                 End If
-                If cSPILog.LogIsActive Then cSPILog.InsertMsg("Returning value=" & Result)
+                If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg("Returning value=" & Result)
                 Return Result
             End With
         Catch ex As Exception
-            cSPI.SPI_ErrAttach(0, "SQL=" & SQL, True, False, -1, False, SPICommon.EventSeverity.sevError, SPICommon.EventCategory.General, ex)
+            cMELRADEX.MELRADEX_ErrAttach(0, "SQL=" & SQL, True, False, -1, False, MELRADEXCommon.EventSeverity.Event_Exception, MELRADEXCommon.EventCategory.None, ex)
             Throw
         Finally
             ' The DataTable is only scratch space for this read, so it is disposed on every path.
@@ -380,7 +331,7 @@ Partial Public Class SPIAdoNet
                 dtDest.Dispose()
                 dtDest = Nothing
             End If
-            SPI_RoutinePop(iStk)
+            cMELRADEX.MELRADEX_RoutinePop(iStk)
             ClassLock.ReleasemUtex()
         End Try
     End Function
@@ -388,7 +339,7 @@ Partial Public Class SPIAdoNet
     '=========================================================================================================================================================
     'SUB:            SPIAdoNet.ControlValueSet(
     'DESCRIPTION:    Set the value in the db. If the caller passes the original value, the value is only changed if the db still holds that original value.
-    '                Looked up by SPI_Control record name "key" to find value.
+    '                Looked up by MELRADEX_Control record name "key" to find value.
     '                Setting Value OVERLOADED subs --> Alpha, Integer, Boolean
     '=========================================================================================================================================================
 #Region "ControlValueSet"
@@ -405,17 +356,17 @@ Partial Public Class SPIAdoNet
         Dim iStk As Integer
         Try
             ClassLock.WaitOne()
-            iStk = SPI_RoutinePush("SPIAdoNet.ControlValueSet")
+            iStk = cMELRADEX.MELRADEX_RoutinePush("MELRADEXAdoNet.ControlValueSet")
 
             If Len(NetUserId) = 0 Then
-                NetUserId = cSPI.SPI_GetLogonId
+                NetUserId = cMELRADEX.MELRADEX_GetLogonId
             End If
             ' Nothing is stored as an empty string rather than passed as a null parameter.
             If NewValue Is Nothing Then NewValue = ""
             ' StringValue is capped at 255 characters. A 300-character value is logged and cut to
             ' its first 255 characters before it is written.
             If Len(NewValue) > 255 Then
-                cSPILog.InsertMsg(String.Format("String is too long ({0} bytes) and is being truncated to {1} bytes. ", Len(NewValue), 255), True, True)
+                cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("String is too long ({0} bytes) and is being truncated to {1} bytes. ", Len(NewValue), 255), True, True)
                 NewValue = Left(NewValue, 255)
             End If
 
@@ -429,7 +380,7 @@ TryAgain:
             If objValue Is Nothing Then
                 ' insert anyway
                 Rows = ExecuteCmd(m_SQLInsertCtl, CommandType.Text, 600,
-                                  New Object() {0D, #1/1/1900#, 0.0, 0, "", ItemName, Date.UtcNow, cSPI.SPI_GetLogonId, NewValue},
+                                  New Object() {0D, #1/1/1900#, 0.0, 0, "", ItemName, Date.UtcNow, cMELRADEX.MELRADEX_GetLogonId, NewValue},
                                   New String() {"@CurrencyValue", "@DateValue", "@FloatValue", "@IntegerValue", "@ItemDescription", "@ItemName", "@LastAltered", "@LastUser", "@StringValue"},
                                   Nothing, False)
                 ' The row count from the insert is ignored and forced to 1. The insert path
@@ -439,16 +390,16 @@ TryAgain:
                 ' Convert DbNull to empty string
                 If DBNull.Value.Equals(objValue) Then objValue = ""
                 ' Before updating the existing row - check the original value if the caller specified it
-                If Len(OriginalValue) > 0 AndAlso cSPI.SPI_StringFromObj(objValue) <> OriginalValue Then
+                If Len(OriginalValue) > 0 AndAlso cMELRADEX.MELRADEX_StringFromObj(objValue) <> OriginalValue Then
                     ' something changed - don't do the update - and return the actual value
-                    OriginalValue = cSPI.SPI_StringFromObj(objValue)
+                    OriginalValue = cMELRADEX.MELRADEX_StringFromObj(objValue)
                     Return False
                 End If
                 ' The WHERE also needs StringValue to equal the value just read. If another writer
                 ' changed it between the read and this update, 0 rows are affected and the loop
                 ' reads again.
-                Rows = ExecuteCmd("UPDATE SPI_Control SET StringValue = @StringValue, LastAltered = @LastAltered, LastUser = @LastUser WHERE ItemName = @ItemName and StringValue = @Original_StringValue", CommandType.Text, 600,
-                                  New Object() {NewValue, Date.UtcNow, cSPI.SPI_GetLogonId, ItemName, cSPI.SPI_StringFromObj(objValue)},
+                Rows = ExecuteCmd("UPDATE MELRADEX_Control SET StringValue = @StringValue, LastAltered = @LastAltered, LastUser = @LastUser WHERE ItemName = @ItemName and StringValue = @Original_StringValue", CommandType.Text, 600,
+                                  New Object() {NewValue, Date.UtcNow, cMELRADEX.MELRADEX_GetLogonId, ItemName, cMELRADEX.MELRADEX_StringFromObj(objValue)},
                                   New String() {"@StringValue", "@LastAltered", "@LastUser", "@ItemName", "@Original_StringValue"},
                                   Nothing, False)
 
@@ -462,10 +413,10 @@ TryAgain:
                 GoTo TryAgain
             End If
         Catch ex As Exception
-            SPI_AssertErrAttach(ex)
+            MELRADEX_AssertErrAttach(ex)
             Throw
         Finally
-            SPI_RoutinePop(iStk)
+            cMELRADEX.MELRADEX_RoutinePop(iStk)
             ClassLock.ReleasemUtex()
         End Try
     End Function
@@ -481,10 +432,10 @@ TryAgain:
         Dim iStk As Integer
         Try
             ClassLock.WaitOne()
-            iStk = SPI_RoutinePush("SPIAdoNet.ControlValueSet")
+            iStk = cMELRADEX.MELRADEX_RoutinePush("MELRADEXAdoNet.ControlValueSet")
 
             If Len(NetUserId) = 0 Then
-                NetUserId = cSPI.SPI_GetLogonId
+                NetUserId = cMELRADEX.MELRADEX_GetLogonId
             End If
 
 TryAgain:
@@ -496,7 +447,7 @@ TryAgain:
             If objValue Is Nothing Then
                 ' insert anyway
                 Rows = ExecuteCmd(m_SQLInsertCtl, CommandType.Text, 600,
-                                  New Object() {0D, #1/1/1900#, 0.0, NewValue, "", ItemName, Date.UtcNow, cSPI.SPI_GetLogonId, ""},
+                                  New Object() {0D, #1/1/1900#, 0.0, NewValue, "", ItemName, Date.UtcNow, cMELRADEX.MELRADEX_GetLogonId, ""},
                                   New String() {"@CurrencyValue", "@DateValue", "@FloatValue", "@IntegerValue", "@ItemDescription", "@ItemName", "@LastAltered", "@LastUser", "@StringValue"},
                                   Nothing, False)
                 ' Insert result forced to 1, as in the string overload.
@@ -512,11 +463,11 @@ TryAgain:
                 End If
                 ' Test whether value isn't changing
                 If CInt(objValue) = NewValue Then
-                    cSPILog.InsertMsg("No change in value. NewValue=" & NewValue)
+                    cMELRADEX.cMELRADEXLog.InsertMsg("No change in value. NewValue=" & NewValue)
                     Rows = 1
                 Else
                     Rows = ExecutePreparedCmd(m_SQLIncrCtl, m_CmdSQLIncrCtl, m_CmdOleIncrCtl, 60,
-                                              {NewValue, Date.UtcNow, cSPI.SPI_GetLogonId, ItemName, CInt(objValue)},
+                                              {NewValue, Date.UtcNow, cMELRADEX.MELRADEX_GetLogonId, ItemName, CInt(objValue)},
                                               {"@IntegerValue", "@LastAltered", "@LastUser", "@ItemName", "@Original_IntegerValue"},
                                               Nothing, False)
                 End If
@@ -530,11 +481,11 @@ TryAgain:
                 GoTo TryAgain
             End If
         Catch ex As Exception
-            SPI_AssertErrAttach(ex)
+            MELRADEX_AssertErrAttach(ex)
             Throw
 
         Finally
-            SPI_RoutinePop(iStk)
+            cMELRADEX.MELRADEX_RoutinePop(iStk)
             ClassLock.ReleasemUtex()
         End Try
     End Function
@@ -548,10 +499,10 @@ TryAgain:
         Dim iStk As Integer
         Try
             ClassLock.WaitOne()
-            iStk = SPI_RoutinePush("SPIAdoNet.ControlValueSet")
+            iStk = cMELRADEX.MELRADEX_RoutinePush("MELRADEXAdoNet.ControlValueSet")
 
             If Len(NetUserId) = 0 Then
-                NetUserId = cSPI.SPI_GetLogonId
+                NetUserId = cMELRADEX.MELRADEX_GetLogonId
             End If
 
 TryAgain:
@@ -563,7 +514,7 @@ TryAgain:
             If objValue Is Nothing Then
                 ' insert anyway
                 Rows = ExecuteCmd(m_SQLInsertCtl, CommandType.Text, 600,
-                     New Object() {0D, #1/1/1900#, 0.0, Math.Abs(CInt(NewValue)), "", ItemName, Date.UtcNow, cSPI.SPI_GetLogonId, ""},
+                     New Object() {0D, #1/1/1900#, 0.0, Math.Abs(CInt(NewValue)), "", ItemName, Date.UtcNow, cMELRADEX.MELRADEX_GetLogonId, ""},
                      New String() {"@CurrencyValue", "@DateValue", "@FloatValue", "@IntegerValue", "@ItemDescription", "@ItemName", "@LastAltered", "@LastUser", "@StringValue"},
                      Nothing, False)
                 ' Insert result forced to 1, as in the string overload.
@@ -579,14 +530,14 @@ TryAgain:
                 End If
                 ' Test whether value isn't changing
                 If CBool(objValue) = NewValue Then
-                    cSPILog.InsertMsg("No change in value. NewValue=" & NewValue)
+                    cMELRADEX.cMELRADEXLog.InsertMsg("No change in value. NewValue=" & NewValue)
                     Rows = 1
                 Else
                     ' CInt(True) is -1 in VB, so Math.Abs stores True as 1 and False as 0. The
                     ' original value is passed back as CInt(objValue) so that the WHERE matches
                     ' the stored number exactly, e.g. a stored 5 is sent as 5, not as 1.
                     Rows = ExecutePreparedCmd(m_SQLIncrCtl, m_CmdSQLIncrCtl, m_CmdOleIncrCtl, 60,
-                                            {Math.Abs(CInt(NewValue)), Date.UtcNow, cSPI.SPI_GetLogonId, ItemName, CInt(objValue)},
+                                            {Math.Abs(CInt(NewValue)), Date.UtcNow, cMELRADEX.MELRADEX_GetLogonId, ItemName, CInt(objValue)},
                                             {"@IntegerValue", "@LastAltered", "@LastUser", "@ItemName", "@Original_IntegerValue"},
                                             Nothing, False)
 
@@ -600,11 +551,11 @@ TryAgain:
                 GoTo TryAgain
             End If
         Catch ex As Exception
-            SPI_AssertErrAttach(ex)
+            MELRADEX_AssertErrAttach(ex)
             Throw
 
         Finally
-            SPI_RoutinePop(iStk)
+            cMELRADEX.MELRADEX_RoutinePop(iStk)
             ClassLock.ReleasemUtex()
         End Try
     End Function
