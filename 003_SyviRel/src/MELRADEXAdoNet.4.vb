@@ -77,6 +77,7 @@ Partial Public Class MELRADEXAdoNet
             '   to 120. Note, however, that the timer is not paused during Backoff pauses,
             '   so we will eventually run out of time during a busy situation.
             If Not ConnectionString.ToLower.Contains("connecttimeout") AndAlso
+            Not ConnectionString.ToLower.Contains("connect timeout") AndAlso
             Not ConnectionString.ToLower.Contains("connection timeout") Then
               ' On a retry pass the string already holds the appended timeout key, so it is not
               ' added twice.

@@ -282,6 +282,8 @@ Partial Public Class MELRADEXAdoNet
         ' neither change the nesting level nor release a mutex they do not own, since ReleaseMutex
         ' from a non-owning thread would throw.
         If m_TransactionThreadId <> Thread.CurrentThread.ManagedThreadId Then Exit Sub
+        ' BeginTransaction holds ClassLock once per level, so it is released once per level closed.
+        Dim LevelsHeld As Integer = m_TransNestIndex
         Try
             RoutineEntries = cMELRADEX.MELRADEX_RoutinePush("MELRADEXAdoNet." & RoutineName, -2)
 
@@ -350,7 +352,9 @@ Partial Public Class MELRADEXAdoNet
                                     )
             If m_TransNestIndex < 0 Then m_TransactionThreadId = 0
             cMELRADEX.MELRADEX_RoutinePop(RoutineEntries)
-            ClassLock.ReleaseMutex()
+            For Level As Integer = 1 To Math.Max(1, LevelsHeld - m_TransNestIndex)
+                ClassLock.ReleaseMutex()
+            Next
         End Try
     End Sub
 
@@ -363,6 +367,8 @@ Partial Public Class MELRADEXAdoNet
         Dim OleTrans As OleDbTransaction
 
         If m_TransactionThreadId <> Thread.CurrentThread.ManagedThreadId Then Exit Sub
+        ' BeginTransaction holds ClassLock once per level, so it is released once per level closed.
+        Dim LevelsHeld As Integer = m_TransNestIndex
         Try
             RoutineEntries = cMELRADEX.MELRADEX_RoutinePush("MELRADEXAdoNet." & RoutineName, -2)
 
@@ -420,7 +426,9 @@ Partial Public Class MELRADEXAdoNet
                                         TransactionNestingLevel.ToString)
             If m_TransNestIndex < 0 Then m_TransactionThreadId = 0
             cMELRADEX.MELRADEX_RoutinePop(RoutineEntries)
-            ClassLock.ReleaseMutex()
+            For Level As Integer = 1 To Math.Max(1, LevelsHeld - m_TransNestIndex)
+                ClassLock.ReleaseMutex()
+            Next
         End Try
     End Sub
 

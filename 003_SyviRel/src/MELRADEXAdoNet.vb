@@ -78,7 +78,7 @@ Partial Public Class MELRADEXAdoNet
           ' The insert path treats its result as one row either way, so the loop ends after a
           ' single insert attempt.
           rows = ExecuteCmd(m_SQLInsertCtl, CommandType.Text, 600, _
-                            New Object() {0D, NewValue, 0.0, 0, "", ItemName, Date.UtcNow, MELRADEXMsgManager4.cMELRADEX.MELRADEX_GetLogonId, ""}, _
+                            New Object() {0D, NewValue, 0.0, 0, "", ItemName, Date.UtcNow, NetUserId, ""}, _
                             New String() {"@CurrencyValue", "@DateValue", "@FloatValue", "@IntegerValue", "@ItemDescription", "@ItemName", "@LastAltered", "@LastUser", "@StringValue"}, _
                             Nothing, False)
           rows = 1
@@ -101,7 +101,7 @@ Partial Public Class MELRADEXAdoNet
           Else
             rows = ExecuteCmd("UPDATE MELRADEX_Control SET DateValue = @DateValue, LastAltered = @LastAltered, LastUser = @LastUser WHERE ItemName = @ItemName and DateValue = @Original_DateValue", _
                               CommandType.Text, 600, _
-                              New Object() {NewValue, Date.UtcNow, MELRADEXMsgManager4.cMELRADEX.MELRADEX_GetLogonId, ItemName, CDate(Value)}, _
+                              New Object() {NewValue, Date.UtcNow, NetUserId, ItemName, CDate(Value)}, _
                               New String() {"@DateValue", "@LastAltered", "@LastUser", "@ItemName", "@Original_DateValue"}, _
                               Nothing, False)
           End If
@@ -140,7 +140,7 @@ Partial Public Class MELRADEXAdoNet
         ExecuteCmd(m_SQLGetFloat, CommandType.Text, 600, New Object() {ItemName}, New String() {"@ItemName"}, Value, True)
         If Value Is Nothing Then
           rows = ExecuteCmd(m_SQLInsertCtl, CommandType.Text, 600, _
-                            New Object() {0D, #1/1/1900#, NewValue, 0I, "", ItemName, Date.UtcNow, MELRADEXMsgManager4.cMELRADEX.MELRADEX_GetLogonId, ""}, _
+                            New Object() {0D, #1/1/1900#, NewValue, 0I, "", ItemName, Date.UtcNow, NetUserId, ""}, _
                             New String() {"@CurrencyValue", "@DateValue", "@FloatValue", "@IntegerValue", "@ItemDescription", "@ItemName", "@LastAltered", "@LastUser", "@StringValue"}, Nothing, False)
           rows = 1
         Else
@@ -158,7 +158,7 @@ Partial Public Class MELRADEXAdoNet
           Else
             rows = ExecuteCmd("UPDATE MELRADEX_Control SET FloatValue = @FloatValue, LastAltered = @LastAltered, LastUser = @LastUser WHERE ItemName = @ItemName and FloatValue = @Original_FloatValue", _
                               CommandType.Text, 600, _
-                              New Object() {NewValue, Date.UtcNow, MELRADEXMsgManager4.cMELRADEX.MELRADEX_GetLogonId, ItemName, CDbl(Value)}, _
+                              New Object() {NewValue, Date.UtcNow, NetUserId, ItemName, CDbl(Value)}, _
                               New String() {"@FloatValue", "@LastAltered", "@LastUser", "@ItemName", "@Original_FloatValue"}, Nothing, False)
           End If
         End If
@@ -195,7 +195,7 @@ Partial Public Class MELRADEXAdoNet
         ExecutePreparedCmd(m_SQLGetDec, m_CmdSQLGetDec, m_CmdOleGetDec, 60, New Object() {ItemName}, New String() {"@ItemName"}, Value, True)
         If Value Is Nothing Then
           rows = ExecuteCmd(m_SQLInsertCtl, CommandType.Text, 600, _
-                            New Object() {NewValue, #1/1/1900#, 0.0, 0I, "", ItemName, Date.UtcNow, MELRADEXMsgManager4.cMELRADEX.MELRADEX_GetLogonId, ""}, _
+                            New Object() {NewValue, #1/1/1900#, 0.0, 0I, "", ItemName, Date.UtcNow, NetUserId, ""}, _
                             New String() {"@CurrencyValue", "@DateValue", "@FloatValue", "@IntegerValue", "@ItemDescription", "@ItemName", "@LastAltered", "@LastUser", "@StringValue"}, Nothing, False)
           rows = 1
         Else
@@ -215,7 +215,7 @@ Partial Public Class MELRADEXAdoNet
                                       m_CmdSQLIncrDecCtl, _
                                       m_CmdOleIncrDecCtl, _
                                       60, _
-                                      New Object() {NewValue, Date.UtcNow, MELRADEXMsgManager4.cMELRADEX.MELRADEX_GetLogonId, ItemName, CDec(Value)}, _
+                                      New Object() {NewValue, Date.UtcNow, NetUserId, ItemName, CDec(Value)}, _
                                       New String() {"@CurrencyValue", "@LastAltered", "@LastUser", "@ItemName", "@Original_CurrencyValue"}, Nothing, False)
 
           End If
@@ -265,7 +265,7 @@ Partial Public Class MELRADEXAdoNet
 
         With CurrDataTable
           If .Rows.Count = 0 Then
-            rows = ExecuteCmd(m_SQLInsertCtl, CommandType.Text, 600, New Object() {CurrencyVal, #1/1/1900#, 0.0, IntVal, "", ItemName, Date.UtcNow, MELRADEXMsgManager4.cMELRADEX.MELRADEX_GetLogonId, ""}, New String() {"@CurrencyValue", "@DateValue", "@FloatValue", "@IntegerValue", "@ItemDescription", "@ItemName", "@LastAltered", "@LastUser", "@StringValue"}, Nothing, False)
+            rows = ExecuteCmd(m_SQLInsertCtl, CommandType.Text, 600, New Object() {CurrencyVal, #1/1/1900#, 0.0, IntVal, "", ItemName, Date.UtcNow, NetUserId, ""}, New String() {"@CurrencyValue", "@DateValue", "@FloatValue", "@IntegerValue", "@ItemDescription", "@ItemName", "@LastAltered", "@LastUser", "@StringValue"}, Nothing, False)
             rows = 1
           Else
             ' The stored pair is joined back into one Long before it is compared with
@@ -283,7 +283,7 @@ Partial Public Class MELRADEXAdoNet
               rows = 1
             Else
               ' The update succeeds only if both stored parts are unchanged since the read.
-              rows = ExecuteCmd("UPDATE MELRADEX_Control SET IntegerValue = @IntegerValue, CurrencyValue = @CurrencyValue, LastAltered = @LastAltered, LastUser = @LastUser WHERE ItemName = @ItemName and IntegerValue = @Original_IntegerValue and CurrencyValue = @Original_CurrencyValue", CommandType.Text, 600, New Object() {IntVal, CDec(CurrencyVal), Date.UtcNow, MELRADEXMsgManager4.cMELRADEX.MELRADEX_GetLogonId, ItemName, CInt(.Rows(0)("IntegerValue")), CDec(.Rows(0)("CurrencyValue"))}, New String() {"@IntegerValue", "@CurrencyValue", "@LastAltered", "@LastUser", "@ItemName", "@Original_IntegerValue", "@Original_CurrencyValue"}, Nothing, False)
+              rows = ExecuteCmd("UPDATE MELRADEX_Control SET IntegerValue = @IntegerValue, CurrencyValue = @CurrencyValue, LastAltered = @LastAltered, LastUser = @LastUser WHERE ItemName = @ItemName and IntegerValue = @Original_IntegerValue and CurrencyValue = @Original_CurrencyValue", CommandType.Text, 600, New Object() {IntVal, CDec(CurrencyVal), Date.UtcNow, NetUserId, ItemName, CInt(.Rows(0)("IntegerValue")), CDec(.Rows(0)("CurrencyValue"))}, New String() {"@IntegerValue", "@CurrencyValue", "@LastAltered", "@LastUser", "@ItemName", "@Original_IntegerValue", "@Original_CurrencyValue"}, Nothing, False)
             End If
           End If
         End With
@@ -364,13 +364,15 @@ Partial Public Class MELRADEXAdoNet
         Else
           If IsDBNull(Value) Then Value = 0I
           ' CDec makes the subtraction Decimal, so a negative Increment cannot overflow Integer
-          ' here.
-          If CInt(Value) >= Integer.MaxValue - CDec(Increment) Then Value = 1
+          ' here. Near the limit the count restarts after 1, while Value keeps the number read
+          ' for the guarded update, as in the Decimal version.
+          Dim Last As Integer = CInt(Value)
+          If Last >= Integer.MaxValue - CDec(Increment) Then Last = 1
 
           If Mod11 Then
-            rtv = CheckDigitMod11Next(CInt(Value))
+            rtv = CheckDigitMod11Next(Last)
           Else
-            rtv = CInt(Value) + 1
+            rtv = Last + 1
           End If
           EndOfRange = rtv + Increment - 1
 

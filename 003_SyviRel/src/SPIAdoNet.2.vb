@@ -566,7 +566,7 @@ Partial Public Class MELRADEXAdoNet
 
       Dim SQLState As String = ""
       Dim NativeError As Integer
-      Return HandleDataException(ex, Tbl, RetryNeeded, RetryEndTime, False, SQLState, NativeError, PreparedRetry, False)
+      Return HandleDataException(ex, Tbl, RetryNeeded, RetryEndTime, IgnorePrimaryKeyErrors, SQLState, NativeError, PreparedRetry, TransactionStarted)
    End Function
 
    ''' <summary>

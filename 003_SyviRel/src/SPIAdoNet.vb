@@ -110,7 +110,7 @@ Partial Public Class MELRADEXAdoNet
             iStk = cMELRADEX.MELRADEX_RoutinePush("MELRADEXAdoNet.ControlValueGet")
             Dim objValue As Object = Nothing
             Me.ExecutePreparedCmd(m_SQLGetString, m_CmdSQLGetString, m_CmdOleGetString, 60,
-                                  New Object() {ItemName}, New String() {"@ItemName"}, objValue)
+                                  New Object() {ItemName}, New String() {"@ItemName"}, objValue, True)
             Dim result As String
             If objValue Is Nothing OrElse IsDBNull(objValue) Then
                 result = DefaultValue
@@ -142,7 +142,7 @@ Partial Public Class MELRADEXAdoNet
             iStk = cMELRADEX.MELRADEX_RoutinePush("MELRADEXAdoNet.ControlValueGet")
             Dim objValue As Object = Nothing
             Me.ExecutePreparedCmd(m_SQLGetInt, m_CmdSQLGetInt, m_CmdOleGetInt, 60,
-                                  New Object() {ItemName}, New String() {"@ItemName"}, objValue)
+                                  New Object() {ItemName}, New String() {"@ItemName"}, objValue, True)
             Dim result As Integer
             If objValue Is Nothing OrElse IsDBNull(objValue) Then
                 result = DefaultValue
@@ -175,7 +175,7 @@ Partial Public Class MELRADEXAdoNet
             iStk = cMELRADEX.MELRADEX_RoutinePush("MELRADEXAdoNet.ControlValueGet")
             Dim objValue As Object = Nothing
             Me.ExecutePreparedCmd(m_SQLGetInt, m_CmdSQLGetInt, m_CmdOleGetInt, 60,
-                                  New Object() {ItemName}, New String() {"@ItemName"}, objValue)
+                                  New Object() {ItemName}, New String() {"@ItemName"}, objValue, True)
 
             Dim result As Boolean
             If objValue Is Nothing OrElse IsDBNull(objValue) Then
@@ -207,7 +207,7 @@ Partial Public Class MELRADEXAdoNet
             iStk = cMELRADEX.MELRADEX_RoutinePush("MELRADEXAdoNet.ControlValueGet")
             Dim objValue As Object = Nothing
             Me.ExecutePreparedCmd(m_SQLGetDate, m_CmdSQLGetDate, m_CmdOleGetDate, 60,
-                                  New Object() {ItemName}, New String() {"@ItemName"}, objValue)
+                                  New Object() {ItemName}, New String() {"@ItemName"}, objValue, True)
             Dim result As DateTime
             If objValue Is Nothing OrElse IsDBNull(objValue) Then
                 result = DefaultValue
@@ -270,7 +270,7 @@ Partial Public Class MELRADEXAdoNet
             iStk = cMELRADEX.MELRADEX_RoutinePush("MELRADEXAdoNet.ControlValueGet")
             Dim objValue As Object = Nothing
             Me.ExecutePreparedCmd(m_SQLGetDec, m_CmdSQLGetDec, m_CmdOleGetDec, 60,
-                                  New Object() {ItemName}, New String() {"@ItemName"}, objValue)
+                                  New Object() {ItemName}, New String() {"@ItemName"}, objValue, True)
 
             Dim result As Decimal
             If objValue Is Nothing OrElse IsDBNull(objValue) Then
@@ -373,14 +373,14 @@ Partial Public Class MELRADEXAdoNet
 TryAgain:
             ' First attempt to Update existing rows
             Dim objValue As Object = Nothing
-            Me.ExecutePreparedCmd(m_SQLGetString, m_CmdSQLGetString, m_CmdOleGetString, 60, {ItemName}, {"@ItemName"}, objValue)
+            Me.ExecutePreparedCmd(m_SQLGetString, m_CmdSQLGetString, m_CmdOleGetString, 60, {ItemName}, {"@ItemName"}, objValue, True)
             Dim Rows As Integer
             ' Nothing means no row was found, so a row is inserted. DBNull means the row exists
             ' but the column is null, and that case is handled below.
             If objValue Is Nothing Then
                 ' insert anyway
                 Rows = ExecuteCmd(m_SQLInsertCtl, CommandType.Text, 600,
-                                  New Object() {0D, #1/1/1900#, 0.0, 0, "", ItemName, Date.UtcNow, cMELRADEX.MELRADEX_GetLogonId, NewValue},
+                                  New Object() {0D, #1/1/1900#, 0.0, 0, "", ItemName, Date.UtcNow, NetUserId, NewValue},
                                   New String() {"@CurrencyValue", "@DateValue", "@FloatValue", "@IntegerValue", "@ItemDescription", "@ItemName", "@LastAltered", "@LastUser", "@StringValue"},
                                   Nothing, False)
                 ' The row count from the insert is ignored and forced to 1. The insert path
@@ -399,7 +399,7 @@ TryAgain:
                 ' changed it between the read and this update, 0 rows are affected and the loop
                 ' reads again.
                 Rows = ExecuteCmd("UPDATE MELRADEX_Control SET StringValue = @StringValue, LastAltered = @LastAltered, LastUser = @LastUser WHERE ItemName = @ItemName and StringValue = @Original_StringValue", CommandType.Text, 600,
-                                  New Object() {NewValue, Date.UtcNow, cMELRADEX.MELRADEX_GetLogonId, ItemName, cMELRADEX.MELRADEX_StringFromObj(objValue)},
+                                  New Object() {NewValue, Date.UtcNow, NetUserId, ItemName, cMELRADEX.MELRADEX_StringFromObj(objValue)},
                                   New String() {"@StringValue", "@LastAltered", "@LastUser", "@ItemName", "@Original_StringValue"},
                                   Nothing, False)
 
@@ -442,12 +442,12 @@ TryAgain:
             ' First attempt to Update existing rows
             Dim objValue As Object = Nothing
             ' Re-read on each pass, so a retry compares against the latest stored value.
-            Me.ExecutePreparedCmd(m_SQLGetInt, m_CmdSQLGetInt, m_CmdOleGetInt, 60, {ItemName}, {"@ItemName"}, objValue)
+            Me.ExecutePreparedCmd(m_SQLGetInt, m_CmdSQLGetInt, m_CmdOleGetInt, 60, {ItemName}, {"@ItemName"}, objValue, True)
             Dim Rows As Integer
             If objValue Is Nothing Then
                 ' insert anyway
                 Rows = ExecuteCmd(m_SQLInsertCtl, CommandType.Text, 600,
-                                  New Object() {0D, #1/1/1900#, 0.0, NewValue, "", ItemName, Date.UtcNow, cMELRADEX.MELRADEX_GetLogonId, ""},
+                                  New Object() {0D, #1/1/1900#, 0.0, NewValue, "", ItemName, Date.UtcNow, NetUserId, ""},
                                   New String() {"@CurrencyValue", "@DateValue", "@FloatValue", "@IntegerValue", "@ItemDescription", "@ItemName", "@LastAltered", "@LastUser", "@StringValue"},
                                   Nothing, False)
                 ' Insert result forced to 1, as in the string overload.
@@ -467,7 +467,7 @@ TryAgain:
                     Rows = 1
                 Else
                     Rows = ExecutePreparedCmd(m_SQLIncrCtl, m_CmdSQLIncrCtl, m_CmdOleIncrCtl, 60,
-                                              {NewValue, Date.UtcNow, cMELRADEX.MELRADEX_GetLogonId, ItemName, CInt(objValue)},
+                                              {NewValue, Date.UtcNow, NetUserId, ItemName, CInt(objValue)},
                                               {"@IntegerValue", "@LastAltered", "@LastUser", "@ItemName", "@Original_IntegerValue"},
                                               Nothing, False)
                 End If
@@ -509,12 +509,12 @@ TryAgain:
             ' First attempt to Update existing rows
             Dim objValue As Object = Nothing
             ' Reads the same IntegerValue column that the Integer overload writes.
-            Me.ExecutePreparedCmd(m_SQLGetInt, m_CmdSQLGetInt, m_CmdOleGetInt, 60, {ItemName}, {"@ItemName"}, objValue)
+            Me.ExecutePreparedCmd(m_SQLGetInt, m_CmdSQLGetInt, m_CmdOleGetInt, 60, {ItemName}, {"@ItemName"}, objValue, True)
             Dim Rows As Integer
             If objValue Is Nothing Then
                 ' insert anyway
                 Rows = ExecuteCmd(m_SQLInsertCtl, CommandType.Text, 600,
-                     New Object() {0D, #1/1/1900#, 0.0, Math.Abs(CInt(NewValue)), "", ItemName, Date.UtcNow, cMELRADEX.MELRADEX_GetLogonId, ""},
+                     New Object() {0D, #1/1/1900#, 0.0, Math.Abs(CInt(NewValue)), "", ItemName, Date.UtcNow, NetUserId, ""},
                      New String() {"@CurrencyValue", "@DateValue", "@FloatValue", "@IntegerValue", "@ItemDescription", "@ItemName", "@LastAltered", "@LastUser", "@StringValue"},
                      Nothing, False)
                 ' Insert result forced to 1, as in the string overload.
@@ -537,7 +537,7 @@ TryAgain:
                     ' original value is passed back as CInt(objValue) so that the WHERE matches
                     ' the stored number exactly, e.g. a stored 5 is sent as 5, not as 1.
                     Rows = ExecutePreparedCmd(m_SQLIncrCtl, m_CmdSQLIncrCtl, m_CmdOleIncrCtl, 60,
-                                            {Math.Abs(CInt(NewValue)), Date.UtcNow, cMELRADEX.MELRADEX_GetLogonId, ItemName, CInt(objValue)},
+                                            {Math.Abs(CInt(NewValue)), Date.UtcNow, NetUserId, ItemName, CInt(objValue)},
                                             {"@IntegerValue", "@LastAltered", "@LastUser", "@ItemName", "@Original_IntegerValue"},
                                             Nothing, False)
 
