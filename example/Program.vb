@@ -7,5 +7,6 @@ Module Program
     DorleTraExample.Run(Common)
     ZendaTecExample.Run(Common)
     DalvaTixExample.Run(Common)
+    SyviRelExample.Run(Common)
   End Sub
 End Module
