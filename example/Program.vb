@@ -10,5 +10,6 @@ Module Program
     RalveTecExample.Run(Common)
     JalviLiaExample.Run(Common)
     ClientLibExample.Run(Common)
+    SyviRelExample.Run(Common)
   End Sub
 End Module

@@ -77,6 +77,7 @@ Partial Public Class MELRADEXAdoNet
             '   to 120. Note, however, that the timer is not paused during Backoff pauses,
             '   so we will eventually run out of time during a busy situation.
             If Not ConnectionString.ToLower.Contains("connecttimeout") AndAlso
+            Not ConnectionString.ToLower.Contains("connect timeout") AndAlso
             Not ConnectionString.ToLower.Contains("connection timeout") Then
               ' On a retry pass the string already holds the appended timeout key, so it is not
               ' added twice.
@@ -124,7 +125,7 @@ Partial Public Class MELRADEXAdoNet
             End If
             ' The wrapper is thrown instead of the SqlException, so the failure lands in the
             ' MELRADEXException handler below, not the SqlException one.
-            Dim NewException As New DorleTra.MELRADEXException(cMELRADEX, ex, 0, TimerMessage, DorleTra.MELRADEXCommon.EventSeverity.Error, DorleTra.MELRADEXCommon.EventCategory.Database, ExceptionMessage)
+            Dim NewException As New DorleTra.MELRADEXException(cMELRADEX, ex, 0, TimerMessage, DorleTra.MELRADEXCommon.EventSeverity.Event_Exception, DorleTra.MELRADEXCommon.EventCategory.DBError, ExceptionMessage)
 
             ' 20,21,22 are death exceptions that can be caused by this thread's data transfer overloading the connection buffer. 
             '     Retry until 5 minute timer runsout. Otherwise throw the exception.
@@ -240,7 +241,7 @@ Partial Public Class MELRADEXAdoNet
     Catch ex As TransactionManagerCommunicationException
       ' This handler must stay ahead of the general Exception handler. It rethrows the recorded
       ' last exception, not ex.
-      cMELRADEX.MELRADEX_ErrAttach(1010, "Probably a DB Open/Close within a transaction. ", True, , , , DorleTra.MELRADEXCommon.EventSeverity.CriticalError, , ex)
+      cMELRADEX.MELRADEX_ErrAttach(1010, "Probably a DB Open/Close within a transaction. ", True, , , , DorleTra.MELRADEXCommon.EventSeverity.Event_Fatal, , ex)
       DBOpenFails += 1
       If Me.SQLDBConnection IsNot Nothing Then
         Me.SQLDBConnection.Dispose()

@@ -132,6 +132,12 @@ Partial Public Class MELRADEXAdoNet
             ClassLock.ReleaseMutex()
         End Try
     End Sub
+    ''' <summary>Marks every date column of the table as UTC, so that its XML holds UTC times.</summary>
+    Private Shared Sub ForceAllUTCTimes(ByVal Table As DataTable)
+        For Each Column As DataColumn In Table.Columns
+            If Column.DataType Is GetType(DateTime) Then Column.DateTimeMode = DataSetDateTime.Utc
+        Next
+    End Sub
 #Region " Transaction Processing "
 
     Public Sub BeginTransaction(Optional ByVal IsolationLevel As System.Transactions.IsolationLevel = System.Transactions.IsolationLevel.Unspecified, _
@@ -276,6 +282,8 @@ Partial Public Class MELRADEXAdoNet
         ' neither change the nesting level nor release a mutex they do not own, since ReleaseMutex
         ' from a non-owning thread would throw.
         If m_TransactionThreadId <> Thread.CurrentThread.ManagedThreadId Then Exit Sub
+        ' BeginTransaction holds ClassLock once per level, so it is released once per level closed.
+        Dim LevelsHeld As Integer = m_TransNestIndex
         Try
             RoutineEntries = cMELRADEX.MELRADEX_RoutinePush("MELRADEXAdoNet." & RoutineName, -2)
 
@@ -344,7 +352,9 @@ Partial Public Class MELRADEXAdoNet
                                     )
             If m_TransNestIndex < 0 Then m_TransactionThreadId = 0
             cMELRADEX.MELRADEX_RoutinePop(RoutineEntries)
-            ClassLock.ReleaseMutex()
+            For Level As Integer = 1 To Math.Max(1, LevelsHeld - m_TransNestIndex)
+                ClassLock.ReleaseMutex()
+            Next
         End Try
     End Sub
 
@@ -357,6 +367,8 @@ Partial Public Class MELRADEXAdoNet
         Dim OleTrans As OleDbTransaction
 
         If m_TransactionThreadId <> Thread.CurrentThread.ManagedThreadId Then Exit Sub
+        ' BeginTransaction holds ClassLock once per level, so it is released once per level closed.
+        Dim LevelsHeld As Integer = m_TransNestIndex
         Try
             RoutineEntries = cMELRADEX.MELRADEX_RoutinePush("MELRADEXAdoNet." & RoutineName, -2)
 
@@ -414,7 +426,9 @@ Partial Public Class MELRADEXAdoNet
                                         TransactionNestingLevel.ToString)
             If m_TransNestIndex < 0 Then m_TransactionThreadId = 0
             cMELRADEX.MELRADEX_RoutinePop(RoutineEntries)
-            ClassLock.ReleaseMutex()
+            For Level As Integer = 1 To Math.Max(1, LevelsHeld - m_TransNestIndex)
+                ClassLock.ReleaseMutex()
+            Next
         End Try
     End Sub
 
