@@ -7,9 +7,9 @@ Module Program
     DorleTraExample.Run(Common)
     ZendaTecExample.Run(Common)
     DalvaTixExample.Run(Common)
+    SyviRelExample.Run(Common)
     RalveTecExample.Run(Common)
     JalviLiaExample.Run(Common)
     ClientLibExample.Run(Common)
-    SyviRelExample.Run(Common)
   End Sub
 End Module

@@ -11,7 +11,16 @@ Public Class SyviRelTests
   Private Shared ReadOnly ServerName As String = "127.0.0.1," & Server.Port
   Private Shared ReadOnly ConnString As String = "Server=" & ServerName & ";Initial Catalog=SyviRel;User ID=sa;Password=sa"
 
+  ''' <summary>
+  ''' Mono's net.tcp channels leave an ambient transaction on the thread that opens them: a WCF test run earlier on
+  ''' this thread must not enlist these connections in it.
+  ''' </summary>
+  Public Sub New()
+    Transactions.Transaction.Current = Nothing
+  End Sub
+
   Shared Sub New()
+    Transactions.Transaction.Current = Nothing
     Using Db As MELRADEXAdoNet = Open()
       Db.ExecuteCmd(File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "MELRADEX_Control.sql")))
       Db.ExecuteCmd("CREATE TABLE Items (Id int NOT NULL PRIMARY KEY, Name nvarchar(50) NULL)")
