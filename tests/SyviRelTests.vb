@@ -163,7 +163,7 @@ Public Class SyviRelTests
   <Fact>
   Public Sub S7_DataAdapterSyncsATable()
     Using Db As MELRADEXAdoNet = Open()
-      Db.ExecuteCmd("INSERT INTO Items (Id, Name) VALUES (1, 'one')")
+      Db.ExecuteCmd("INSERT INTO Items (Id, Name) VALUES (@Id, @Name)", , , {1, "one"}, {"@Id", "@Name"})
       Dim Items As New DataTable("Items"), Adapter As SqlDataAdapter = Nothing
       Db.DataAdapterInit(Items, True, Adapter, , True)
       Db.DataAdapterFill(Items, Nothing, Adapter)
@@ -171,7 +171,7 @@ Public Class SyviRelTests
       Items.Rows.Add(2, "two")
       Assert.Equal(2, Db.DataAdapterUpdate(Items, Adapter))
       Dim Name As Object = Nothing
-      Db.ExecuteCmd("SELECT Name FROM Items WHERE Id = 1", , , , , Name, True)
+      Db.ExecuteCmd("SELECT Name FROM Items WHERE Id = @Id", , , {1}, {"@Id"}, Name, True)
       Assert.Equal("uno", Name)
     End Using
   End Sub
