@@ -75,7 +75,7 @@ Public Class FormatByteCountConverter
                 returnValue = CLng(CDec(Trim(Left(stringvalue, pos - 1))) * 1073741824)
             Else
                 ' Text with no recognised unit converts to zero bytes.
-                returnValue = 0
+                returnValue = 0L
             End If
         End If
         Return returnValue

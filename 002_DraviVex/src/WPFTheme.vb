@@ -5,22 +5,16 @@ Imports System.Windows.Media
 Imports Telerik.Windows.Controls
 
 ''' <summary>
-''' The look shared by the program's windows (system colours, or a stock WPF theme named at start), and the alerts,
+''' The look shared by the program's windows (system colours), and the alerts,
 ''' confirmations and error notices, shown through DialogWindow.
 ''' </summary>
 Public Class WPFTheme
     Private m_Application As Application
 
-    ''' <summary>
-    ''' MELRADEXCommon becomes this library's shared instance. A ThemeName such as "Aero.NormalColor" merges that stock
-    ''' theme into the application's resources; an empty name keeps the system look.
-    ''' </summary>
+    ''' <summary>MELRADEXCommon becomes this library's shared instance. The look is the system's (the caller names no theme).</summary>
     Public Sub New(ByVal MELRADEXCommon As DorleTra.MELRADEXCommon, ByVal Application As Application, ByVal ThemeName As String)
         cMELRADEX = MELRADEXCommon
         m_Application = Application
-        If Len(ThemeName) > 0 AndAlso Application IsNot Nothing Then
-            Application.Resources.MergedDictionaries.Add(New ResourceDictionary With {.Source = New Uri("/PresentationFramework." & ThemeName.Split("."c)(0) & ";component/themes/" & ThemeName & ".xaml", UriKind.Relative)})
-        End If
     End Sub
 
     ' Nothing follows the theme's resource, so a change of system colours shows at once; any other value is set as given.

@@ -52,7 +52,7 @@ Public Class ServiceConfig
 
     Public ReadOnly Property HasScheduler As Boolean
         Get
-            Return (Flags And Server_ServiceConfigsFlags.Scheduler) <> 0
+            Return (Flags And (Server_ServiceConfigsFlags.Scheduler Or Server_ServiceConfigsFlags.UsesCOM)) <> 0
         End Get
     End Property
 

@@ -112,7 +112,7 @@ Public Class ComServiceItem
         Dim Result As T
         Try
             Result = ServiceCall(StatusChannel())
-        Catch ex As Exception When TypeOf ex Is CommunicationException OrElse TypeOf ex Is TimeoutException OrElse TypeOf ex Is ObjectDisposedException
+        Catch ex As Exception When (TypeOf ex Is CommunicationException AndAlso Not TypeOf ex Is FaultException) OrElse TypeOf ex Is TimeoutException OrElse TypeOf ex Is ObjectDisposedException
             Lost(ex)
             Throw New MELRADEXException(m_Set.Common, ex)
         End Try

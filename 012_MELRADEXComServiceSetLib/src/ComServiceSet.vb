@@ -15,7 +15,7 @@ Public Class ComServiceSet
     ''' <summary>The status service's port when a connection's Port is 0.</summary>
     Public Const DefaultStatusPort As Integer = 9502
     ''' <summary>Seconds between ListenForAnnouncements rounds.</summary>
-    Public Property AnnouncementSeconds As Integer = 10
+    Public Const AnnouncementSeconds As Integer = 10
 
     Public Event AgentDiscovered(ServiceItem As ComServiceItem)
     Public Event ConnectionEstablished(ServiceItem As ComServiceItem)
@@ -125,11 +125,9 @@ Public Class ComServiceSet
     End Sub
 
     Friend Sub OnConnected(ServiceItem As ComServiceItem, Recovered As Boolean)
-        If Recovered Then
-            RaiseEvent ConnectionRecovered(ServiceItem, ComServiceItem.StatusServiceName)
-        Else
-            RaiseEvent ConnectionEstablished(ServiceItem)
-        End If
+        ' A new channel holds no subscription yet, so each connection is an established one.
+        If Recovered Then RaiseEvent ConnectionRecovered(ServiceItem, ComServiceItem.StatusServiceName)
+        RaiseEvent ConnectionEstablished(ServiceItem)
     End Sub
 
     Friend Sub OnConnectionLost(ServiceItem As ComServiceItem, MELRADEXEx As MELRADEXException)

@@ -1,6 +1,6 @@
 ' Stands in for the product's file-IO service (IFileIOService), which this code talks to over WCF but does not hold.
 ' It does the plain work with what it is sent: a file-IO request comes back to its sender through FileIOResponse, a
-' browse through BrowseResponse; connection status and copy-block pings go to every connected client.
+' browse through BrowseResponse, a response sent via the service to its job's client; connection status and copy-block pings go to every connected client.
 Imports System.ServiceModel
 Imports DorleTra
 Imports ZendaTec
@@ -30,7 +30,9 @@ Public Class FileIOServiceStandIn
     Caller(Of IFileIOCallback)().FileIOResponse(Request)
   End Sub
 
+  ''' <summary>A response sent through the service reaches the client connected for its job.</summary>
   Public Sub FileIOResponseViaService(Request As FileTaskRequest) Implements IFileIOService.FileIOResponseViaService
+    Send(Clients, Sub(Id, C) If Id = Request.JobId Then C.FileIOResponse(Request))
   End Sub
 
   Public Sub Browse(BrowseRequest As BrowseRequest) Implements IFileIOService.Browse
