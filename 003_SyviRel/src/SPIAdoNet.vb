@@ -53,7 +53,7 @@ Partial Public Class MELRADEXAdoNet
 
         End Set
     End Property
-    ' DBInfoFolder is where SPIAdoNet.xml will be read from (or copied to during DBInfo setup screen). This defaults to the cMELRADEX.SharedDataFolderForProductVersion. The caller can set with their own path (normally the same). This must be called before creating an instance of SPIAdoNet.
+    ' DBInfoFolder is where MELRADEXAdoNet.xml will be read from (or copied to during DBInfo setup screen). This defaults to the cMELRADEX.SharedDataFolderForProductVersion. The caller can set with their own path (normally the same). This must be called before creating an instance of MELRADEXAdoNet.
     Public Property DBInfoFolder As String
         Get
             ' Len(Nothing) is 0 in VB, so an unset folder falls back to the shared data folder on

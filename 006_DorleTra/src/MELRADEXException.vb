@@ -266,8 +266,8 @@ Public Class MELRADEXException
                 End If
                 MELRADEXEx = Nothing
                 ' *****************************************************************************************************************
-                ' The following exceptions are in the System namespace, ordered to match
-                ' the .NET documentation, http://msdn.microsoft.com/en-us/library/system%28v=vs.71%29.aspx.
+                ' The following exceptions are in the System namespace, each derived type ahead of
+                ' its base type.
                 ' *****************************************************************************************************************
             ElseIf TypeOf Exception Is UnauthorizedAccessException Then
                 ' UnauthorizedAccessException, Access denied.
@@ -286,9 +286,6 @@ Public Class MELRADEXException
             ElseIf TypeOf Exception Is ArgumentOutOfRangeException Then
                 ' Argument value is out of range.
                 MELRADEXExceptionNumber = 1030
-            ElseIf TypeOf Exception Is ArgumentException Then
-                ' Non-null argument that is passed to a method.
-                MELRADEXExceptionNumber = 1028
             ElseIf TypeOf Exception Is ArrayTypeMismatchException Then
                 ' Attempting to store the wrong type of object in an array.
                 MELRADEXExceptionNumber = 1032
@@ -307,6 +304,9 @@ Public Class MELRADEXException
             ElseIf TypeOf Exception Is DuplicateWaitObjectException Then
                 ' An object appears more than once in an array of synchronization objects.
                 MELRADEXExceptionNumber = 1038
+            ElseIf TypeOf Exception Is ArgumentException Then
+                ' Non-null argument that is passed to a method.
+                MELRADEXExceptionNumber = 1028
             ElseIf TypeOf Exception Is FormatException Then
                 ' Argument or parameter has invalid format.
                 MELRADEXExceptionNumber = 1039
@@ -316,15 +316,15 @@ Public Class MELRADEXException
             ElseIf TypeOf Exception Is InvalidCastException Then
                 ' Explicit conversion from data type to another is not valid.
                 MELRADEXExceptionNumber = 1041
-            ElseIf TypeOf Exception Is InvalidOperationException Then
-                ' Method call is invalid for object's current state.
-                MELRADEXExceptionNumber = 1042
             ElseIf TypeOf Exception Is NotFiniteNumberException Then
                 ' Floating point value is positive infinity, negative infinity, or Not a Number (NaN).
                 MELRADEXExceptionNumber = 1043
             ElseIf TypeOf Exception Is ObjectDisposedException Then
                 ' Operation is performed on a disposed object.
                 MELRADEXExceptionNumber = 1044
+            ElseIf TypeOf Exception Is InvalidOperationException Then
+                ' Method call is invalid for object's current state.
+                MELRADEXExceptionNumber = 1042
             ElseIf TypeOf Exception Is OverflowException Then
                 ' Arithmetic, casting, or conversion operation results in an overflow.
                 MELRADEXExceptionNumber = 1045
@@ -389,7 +389,6 @@ Public Class MELRADEXException
             ElseIf TypeOf Exception Is System.Data.InvalidConstraintException Then
                 ' System.Data.InvalidConstraintException, When relationships are non-existance.
                 MELRADEXExceptionNumber = 1054
-                ' System.Data.InvalidExpressionException, Expression is invalid.
 
             ElseIf TypeOf Exception Is System.Data.MissingPrimaryKeyException Then
                 ' System.Data.MissingPrimaryKeyException, Accesses a row that does not have primary key defined.
@@ -407,8 +406,8 @@ Public Class MELRADEXException
                 ' System.Data.RowNotInTableException, Edits a row that does not exist in a table.
                 MELRADEXExceptionNumber = 1059
 
-            ElseIf TypeOf Exception Is System.Data.StrongTypingException Then
-                ' System.Data.StrongTypingException, Accesses a DBNull value in a strongly typed DataSet.
+            ElseIf TypeOf Exception Is System.Data.SyntaxErrorException Then
+                ' System.Data.SyntaxErrorException, Error in a syntax.
                 MELRADEXExceptionNumber = 1060
 
             ElseIf TypeOf Exception Is System.Data.SyntaxErrorException Then
@@ -416,6 +415,7 @@ Public Class MELRADEXException
                 MELRADEXExceptionNumber = 1061
 
             ElseIf TypeOf Exception Is System.Data.InvalidExpressionException Then
+                ' System.Data.InvalidExpressionException, Expression is invalid.
                 MELRADEXExceptionNumber = 1055
 
             ElseIf TypeOf Exception Is System.Data.TypedDataSetGeneratorException Then

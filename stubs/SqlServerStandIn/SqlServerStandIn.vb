@@ -332,7 +332,7 @@ Public Class SqlServerStandIn
                     Done(&H1, 0, 0, DoneToken)
                     Return True
                 End If
-                Using Cmd As New SqliteCommand(Regex.Replace(Sql, "\bN'", "'"), Db)
+                Using Cmd As New SqliteCommand(Regex.Replace(Sql, "(?:\bN)?('(?:[^']|'')*')", "$1"), Db)
                     If Params IsNot Nothing Then
                         For Each P As KeyValuePair(Of String, Object) In Params
                             Cmd.Parameters.AddWithValue(P.Key, ToSqlite(P.Value))

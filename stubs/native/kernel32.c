@@ -1,5 +1,5 @@
 /* Stand-in for the Windows kernel32.dll: the functions the back end declares from it, doing the
-   same work with POSIX calls. What Linux has no counterpart for (the system message tables)
+   same work with POSIX calls. What Linux has no counterpart for (the system message tables, a Windows version)
    fails with the Windows error code that says so. */
 #define _GNU_SOURCE
 #include <dlfcn.h>
@@ -11,7 +11,6 @@
 #include <stdio.h>
 #include <stdlib.h>
 #include <string.h>
-#include <sys/utsname.h>
 #include <time.h>
 #include <unistd.h>
 
@@ -19,6 +18,7 @@
 #define ERROR_INSUFFICIENT_BUFFER 122
 #define ERROR_INVALID_FLAGS 1004
 #define ERROR_MR_MID_NOT_FOUND 317
+#define ERROR_NOT_SUPPORTED 50
 
 static int64_t monotonic_ns(void) {
     struct timespec ts;
@@ -63,23 +63,11 @@ int32_t FormatMessage(int32_t flags, void *source, int32_t id, int32_t lang, voi
     return 0;
 }
 
-/* OSVERSIONINFOEXW: the kernel's release numbers from uname. */
-typedef struct {
-    int32_t size, major, minor, build, platform;
-    uint16_t csd[128];
-    uint16_t spMajor, spMinor, suiteMask;
-    uint8_t productType, reserved;
-} OSVERSIONINFOEXW;
-
-int32_t GetVersionEx(OSVERSIONINFOEXW *vi) {
-    struct utsname u;
-    int major = 0, minor = 0, build = 0;
-    if (uname(&u) != 0) return 0;
-    sscanf(u.release, "%d.%d.%d", &major, &minor, &build);
-    vi->major = major; vi->minor = minor; vi->build = build;
-    vi->platform = 2;      /* VER_PLATFORM_WIN32_NT */
-    vi->productType = 1;   /* VER_NT_WORKSTATION */
-    return 1;
+/* GetVersionEx: Linux has no Windows version to report, so the call fails and leaves the structure as it was. */
+int32_t GetVersionEx(void *versionInfo) {
+    (void)versionInfo;
+    errno = ERROR_NOT_SUPPORTED;
+    return 0;
 }
 
 /* TIME_ZONE_INFORMATION from the C library's time zone. */
