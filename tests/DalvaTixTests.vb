@@ -3,16 +3,13 @@ Imports Xunit
 
 Public Class DalvaTixTests
 
-    ''' <summary>
-    ''' Mono reads application settings from the entry program's config (here the test host's), so the licence
-    ''' service address this test project's App.config gives (this machine) is put into DalvaTix's settings.
-    ''' </summary>
-    Shared Sub New()
-        Const Name As String = "DalvaTix_MELRADEXLicServ_MELRADEXLicenseService"
-        Dim Section = CType(Configuration.ConfigurationManager.GetSection("applicationSettings/DalvaTix.My.MySettings"), Configuration.ClientSettingsSection)
+    ''' <summary>Starts the licence service's stand-in and puts its address (a free port on this machine) into DalvaTix's settings.</summary>
+    Private Shared Function StartLicenceService() As LicenseService.LicenseServiceStandIn
+        Dim StandIn As New LicenseService.LicenseServiceStandIn()
         Dim Settings = CType(GetType(MELRADEXLicense).Assembly.GetType("DalvaTix.My.MySettings").GetProperty("Default").GetValue(Nothing), Configuration.SettingsBase)
-        Settings(Name) = Section.Settings.Get(Name).Value.ValueXml.InnerText
-    End Sub
+        Settings("DalvaTix_MELRADEXLicServ_MELRADEXLicenseService") = StandIn.Url
+        Return StandIn
+    End Function
 
     <Fact> Public Sub L1_ProductLeadsToItsLicencesAndActivations()
         Dim Db As New DBLicense()
@@ -28,7 +25,7 @@ Public Class DalvaTixTests
     End Sub
 
     <Fact> Public Sub L2_LatestVersionIsRefusedByTheLicenceService()
-        Using StandIn As New LicenseService.LicenseServiceStandIn(New MELRADEXLicServ.MELRADEXLicenseService().Url),
+        Using StandIn As LicenseService.LicenseServiceStandIn = StartLicenceService(),
               Licence As New MELRADEXLicense(TestCommon.Instance)
             Dim NewVersionAvailable As Boolean
             Assert.Throws(Of Web.Services.Protocols.SoapException)(Function() Licence.ReportOnLatestVersion(NewVersionAvailable, "1.0", False))

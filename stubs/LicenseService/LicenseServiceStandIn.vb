@@ -1,17 +1,25 @@
 ' Stands in for the licence web service (LicenseService.asmx) that DalvaTix.MELRADEXLicServ.MELRADEXLicenseService
-' calls, which can't be had here. It serves this machine (loopback) only and refuses every request with a SOAP fault.
+' calls, which can't be had here. It serves this machine (loopback) only, on a free port, and refuses every request
+' with a SOAP fault.
 Imports System.Net
+Imports System.Net.Sockets
 
 Public Class LicenseServiceStandIn
     Implements IDisposable
 
     Private ReadOnly Listener As New HttpListener()
 
-    ''' <summary>Listens at Url, the service address the settings hold; it must name this machine.</summary>
-    Public Sub New(Url As String)
-        Dim Address As New Uri(Url)
-        If Not Address.IsLoopback Then Throw New ArgumentException("Not an address of this machine: " & Url)
-        Listener.Prefixes.Add(Address.GetLeftPart(UriPartial.Authority) & "/")
+    ''' <summary>The service address it listens at, for DalvaTix's licence service setting.</summary>
+    Public ReadOnly Property Url As String
+
+    ''' <summary>Listens on a free loopback port.</summary>
+    Public Sub New()
+        Dim Free As New TcpListener(IPAddress.Loopback, 0)
+        Free.Start()
+        Dim Port As Integer = CType(Free.LocalEndpoint, IPEndPoint).Port
+        Free.Stop()
+        Listener.Prefixes.Add(String.Format("http://127.0.0.1:{0}/", Port))
+        Url = String.Format("http://127.0.0.1:{0}/LicenseService.asmx", Port)
         Listener.Start()
         Listener.BeginGetContext(AddressOf Refuse, Nothing)
     End Sub
