@@ -410,11 +410,10 @@ Partial Public Class MELRADEXCommon
         <FieldOffset(24)> Public UserBuffSize As Integer ' 4 bytes
         <FieldOffset(28)> Public MarkerInt As Integer
         ''' <summary>
-        ''' With CharSet.Unicode this is 16 UTF-16 characters, or 32 bytes. The marshaller keeps
-        ''' room for a null terminator, so at most 15 characters survive a round trip and longer
-        ''' text is cut off.
+        ''' With CharSet.Unicode this is 21 UTF-16 characters, or 42 bytes. The marshaller keeps
+        ''' room for a null terminator, so the 20-character marker survives a round trip.
         ''' </summary>
-        <FieldOffset(32), MarshalAs(UnmanagedType.ByValTStr, SizeConst:=16)> Public MarkerString As String
+        <FieldOffset(32), MarshalAs(UnmanagedType.ByValTStr, SizeConst:=21)> Public MarkerString As String
     End Structure
 
     ''' <summary>
