@@ -206,6 +206,8 @@ Partial Public Class MELRADEXCommon
         Dim s As System.Text.StringBuilder = New System.Text.StringBuilder(128)
 
         MELRADEX_LocaleInitialize()
+        ' Rounded to what is shown before the split, so 119.6 seconds gives "0:02:00", not "0:01:60".
+        Duration = Math.Round(Duration, If(ShowMilliSeconds, 3, 0), MidpointRounding.AwayFromZero)
         ' Days are shown only when the duration is strictly more than a day. So exactly 86400
         ' seconds gives "24:00:00" even with ShowDays.
         If Duration > SECONDS_PER_DAY AndAlso ShowDays Then
