@@ -603,7 +603,7 @@ Partial Public Class MELRADEXCommon
 
             ' The stack trace is added only after the box is shown and the reply logged, so it
             ' reaches the event log but not the user.
-            If (Buttons And MsgBoxStyle.Critical) <> 0 Then
+            If (Buttons And &H70) = MsgBoxStyle.Critical Then
                 EventSeverity = EventLogEntryType.Error
                 If Not MELRADEXMsgManager4.MELRADEX_MsgEnabled Then
                     ' Text resources aren't available yet, hard-code a message for this function
@@ -616,7 +616,7 @@ Partial Public Class MELRADEXCommon
                             MELRADEXMsgManager4.MELRADEX_Msg(MELRADEXMsgNums.MELRADEXMsg_StackTrace) & StackTrace(DebugMode, 2)
                     End If
                 End If
-            ElseIf (Buttons And MsgBoxStyle.Exclamation) = MsgBoxStyle.Exclamation Then
+            ElseIf (Buttons And &H70) = MsgBoxStyle.Exclamation Then
                 EventSeverity = EventLogEntryType.Warning
                 If Not MELRADEXMsgManager4.MELRADEX_MsgEnabled Then
                     ' Text resources aren't available yet, hard-code a message for this function
