@@ -793,7 +793,8 @@ Partial Public Class MELRADEXCommon : Implements IDisposable
             ' The path is cached after the first call, so the UNC argument only has effect on that
             ' first call.
             If Len(AppPath) > 0 Then Return AppPath
-            If Len(AppPath) = 0 Then AppPath = MELRADEX_BackslashAtEnd(System.IO.Path.GetDirectoryName(Diagnostics.Process.GetCurrentProcess.MainModule.FileName), "\")
+            ' The entry assembly's folder comes first: under Mono MainModule is the mono binary.
+            If Len(AppPath) = 0 Then AppPath = MELRADEX_BackslashAtEnd(System.IO.Path.GetDirectoryName(If(Reflection.Assembly.GetEntryAssembly()?.Location, Diagnostics.Process.GetCurrentProcess.MainModule.FileName)), "\")
             If UNC Then
                 AppPath = MELRADEX_UNCPath(AppPath)
             End If

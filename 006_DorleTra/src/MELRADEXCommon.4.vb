@@ -690,9 +690,10 @@ Partial Public Class MELRADEXCommon
       m_NoUserInterface = Not HasUserInterface
 
       Try
-         ' The program name is the executable's file name without its extension. A name with no
-         ' dot makes Substring throw, which also falls back to "MELRADEX".
-         m_ProgramName = MELRADEX_GetFileFromPath(Process.GetCurrentProcess.MainModule.FileName)
+         ' The program name is the executable's file name without its extension: the entry
+         ' assembly's where there is one (under Mono MainModule is the mono binary), else
+         ' MainModule's. A name with no dot makes Substring throw, which also falls back to "MELRADEX".
+         m_ProgramName = MELRADEX_GetFileFromPath(If(Reflection.Assembly.GetEntryAssembly()?.Location, Process.GetCurrentProcess.MainModule.FileName))
          m_ProgramName = m_ProgramName.Substring(0, m_ProgramName.LastIndexOf("."c))
       Catch ex As Exception
          m_ProgramName = "MELRADEX"
