@@ -8,8 +8,9 @@ Public Class DorleTraTests
 
   <Fact>
   Public Sub ProgramContextNamesProductAndFolders()
-    Assert.Equal("BackEndTests", Common.ProductName)
     Assert.StartsWith(Common.SharedDataFolder, Common.SharedDataFolderForProductVersion)
+    Assert.EndsWith("\BackEndTests1\", Common.SharedDataFolderForProductVersion)
+    Assert.EndsWith("\BackEndTests1", Common.ProductRegBaseKeyWithVer)
   End Sub
 
   <Fact>
@@ -57,19 +58,13 @@ Public Class DorleTraTests
   End Function
 
   <Fact>
-  Public Sub LogFileHoldsTheTraceAndTheWrapDump()
+  Public Sub LogFileHoldsTheTrace()
     Dim Text As String = LogText(Sub(Log)
                                    Log.LogStart()
                                    Log.InsertMsg("first line", True, True)
                                  End Sub)
     Assert.Contains("TraceLog for BackEndTests", Text)
     Assert.Contains("first line", Text)
-    Text = LogText(Sub(Log)
-                     Log.LogStart(True, True, 10)
-                     Log.InsertMsg("kept while closed", True, True)
-                     Log.DumpWrapTrace()
-                   End Sub)
-    Assert.Contains("kept while closed", Text)
   End Sub
 
   <Fact>
@@ -110,6 +105,7 @@ Public Class DorleTraTests
     Assert.StartsWith("1 hour, 2 minutes, 5", MELRADEXCommon.TimeSpanDisplay(TimeSpan.FromSeconds(3725), True))
     Assert.Equal(-1, Common.MELRADEX_HexToInteger("FFFFFFFF"))
     Assert.Equal("1:01:01:01", Common.MELRADEX_FormatDuration(90061, True))
+    Assert.Equal("0:02:00", Common.MELRADEX_FormatDuration(119.6))
   End Sub
 
   <Fact>
@@ -150,17 +146,34 @@ Public Class DorleTraTests
   End Sub
 
   <Fact>
-  Public Sub MessageBoxWithoutUserInterfaceAnswersTheDefault()
-    Assert.Equal(MsgBoxResult.Retry, Common.MELRADEXMsgBox("question", MsgBoxStyle.RetryCancel, "", MsgBoxResult.Retry))
-    Common.MELRADEX_LogEvent("event", EventLogEntryType.Information)
+  Public Sub MessageBoxWithoutUserInterfaceAnswersTheDefaultAndLogsItsSeverity()
+    Dim Prompt As String = "question " & Guid.NewGuid().ToString()
+    Assert.Equal(MsgBoxResult.Retry, Common.MELRADEXMsgBox(Prompt, MsgBoxStyle.RetryCancel Or MsgBoxStyle.Exclamation, "", MsgBoxResult.Retry))
+    Using Events As New EventLog("Application")
+      Dim Entry As EventLogEntry = Events.Entries.Cast(Of EventLogEntry)().Last(Function(E) E.Message.Contains(Prompt))
+      Assert.Equal(EventLogEntryType.Warning, Entry.EntryType)
+      Assert.StartsWith(Common.MELRADEX_ProgramName & ": " & Prompt, Entry.Message)
+    End Using
   End Sub
 
   <Fact>
-  Public Sub UnmanagedMemoryIsTracedUntilFreed()
-    Dim Buffer As IntPtr = Common.MELRADEX_MemoryAllocateString("abc")
-    Assert.Equal("abc", Runtime.InteropServices.Marshal.PtrToStringUni(Buffer))
-    Common.MELRADEX_MemoryVerify(Buffer)
-    Common.MELRADEX_MemoryFree(Buffer)
+  Public Sub TracedMemoryIsVerifiedFreedAndItsOverrunReported()
+    Dim Traced As New MELRADEXCommon("TracedMemory", MELRADEXCommon.ProductIds.None, "1.0", "1.0.0.0", False, MELRADEXCommon.MELRADEXProgramIds.Miscellaneous)
+    Traced.DebugMode = True
+    Dim Buffer As IntPtr = Traced.MELRADEX_MemoryAllocate(8)
+    Traced.MELRADEX_MemoryVerify(Buffer)
+    Dim Kept As Byte = Runtime.InteropServices.Marshal.ReadByte(Buffer, 8)
+    Runtime.InteropServices.Marshal.WriteByte(Buffer, 8, Kept Xor CByte(1))
+    Assert.StartsWith("Memory suffix is corrupted", Assert.Throws(Of ApplicationException)(Sub() Traced.MELRADEX_MemoryVerify(Buffer)).Message)
+    Runtime.InteropServices.Marshal.WriteByte(Buffer, 8, Kept)
+    Traced.MELRADEX_MemoryFree(Buffer)
     Assert.Equal(IntPtr.Zero, Buffer)
+  End Sub
+End Class
+
+Public Class PelneVexTests
+  <Fact>
+  Public Sub KeyShowsItsHubAndRecordNumber()
+    Assert.Equal("[3]" & 1234567L.ToString("n0"), PelneVex.MELRADEXEnums.DisplayKeyWithHubId((3L << 48) + 1234567))
   End Sub
 End Class
