@@ -206,6 +206,8 @@ Partial Public Class MELRADEXCommon
         Dim s As System.Text.StringBuilder = New System.Text.StringBuilder(128)
 
         MELRADEX_LocaleInitialize()
+        ' Rounded to what is shown before the split, so 119.6 seconds gives "0:02:00", not "0:01:60".
+        Duration = Math.Round(Duration, If(ShowMilliSeconds, 3, 0), MidpointRounding.AwayFromZero)
         ' Days are shown only when the duration is strictly more than a day. So exactly 86400
         ' seconds gives "24:00:00" even with ShowDays.
         If Duration > SECONDS_PER_DAY AndAlso ShowDays Then
@@ -601,7 +603,7 @@ Partial Public Class MELRADEXCommon
 
             ' The stack trace is added only after the box is shown and the reply logged, so it
             ' reaches the event log but not the user.
-            If (Buttons And MsgBoxStyle.Critical) <> 0 Then
+            If (Buttons And &H70) = MsgBoxStyle.Critical Then
                 EventSeverity = EventLogEntryType.Error
                 If Not MELRADEXMsgManager4.MELRADEX_MsgEnabled Then
                     ' Text resources aren't available yet, hard-code a message for this function
@@ -614,7 +616,7 @@ Partial Public Class MELRADEXCommon
                             MELRADEXMsgManager4.MELRADEX_Msg(MELRADEXMsgNums.MELRADEXMsg_StackTrace) & StackTrace(DebugMode, 2)
                     End If
                 End If
-            ElseIf (Buttons And MsgBoxStyle.Exclamation) = MsgBoxStyle.Exclamation Then
+            ElseIf (Buttons And &H70) = MsgBoxStyle.Exclamation Then
                 EventSeverity = EventLogEntryType.Warning
                 If Not MELRADEXMsgManager4.MELRADEX_MsgEnabled Then
                     ' Text resources aren't available yet, hard-code a message for this function
