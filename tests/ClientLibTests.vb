@@ -47,4 +47,57 @@ Imports ZendaTec
             End Using
         End Using
     End Sub
+
+    <Fact> Public Sub C1_NewComputerListsItsConnectionOnce()
+        Dim Box = New MELRADEXComConfig(TestCommon.Instance, IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString() & ".xml")).FindOrCreateServiceConfig("Box3", "box3.lan")
+        Assert.Equal({"box3.lan"}, Box.DestinationConfigs.Select(Function(c) c.AccessName))
+        Box.DeleteConnection(Box.DestinationConfigs(0).AgentConfigId)
+        Assert.Empty(Box.DestinationConfigs)
+    End Sub
+
+    <Fact> Public Sub C2_UnreachableServiceIsOneLostConnection()
+        Dim Free As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        Free.Start()
+        Free.Stop()
+        Dim Config As New MELRADEXComConfig(TestCommon.Instance, IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString() & ".xml"))
+        Config.FindOrCreateServiceConfig("Gone1", "127.0.0.1", , , , CType(Free.LocalEndpoint, Net.IPEndPoint).Port)
+        Dim Lost = 0
+        Using ServiceSet As New ComServiceSet(TestCommon.Instance, Config)
+            AddHandler ServiceSet.ConnectionLost, Sub(i, ex, Name) Threading.Interlocked.Increment(Lost)
+            For Each Unused In {1, 2}
+                Assert.Throws(Of DorleTra.MELRADEXException)(Sub() ServiceSet.FindOrCreateServiceItem("Gone1").StatusGetServiceStatus())
+            Next
+        End Using
+        Assert.Equal(1, Lost)
+    End Sub
+
+    <Fact> Public Sub K3_LostConnectionComesBackByItself()
+        ComServiceSet.AnnouncementSeconds = 1
+        Using StandIn = WcfServices.WcfStandIn.Start(), Host As New ServiceHost(StandIn.Status)
+            Dim Config As New MELRADEXComConfig(TestCommon.Instance, IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString() & ".xml"))
+            Config.FindOrCreateServiceConfig("Sched2", StandIn.StatusAddress.Uri.Host, , , , StandIn.StatusAddress.Uri.Port)
+            Dim Events As New Concurrent.BlockingCollection(Of String), Received As New Concurrent.BlockingCollection(Of StatusPackage())
+            Using ServiceSet As New ComServiceSet(TestCommon.Instance, Config)
+                AddHandler ServiceSet.StatusPackages, Sub(Pkgs, Id) Received.Add(Pkgs)
+                AddHandler ServiceSet.ConnectionLost, Sub(i, ex, Name) Events.Add("Lost")
+                ' As the tray program does: each established connection subscribes again.
+                AddHandler ServiceSet.ConnectionEstablished, Sub(Item)
+                                                                 Item.StatusSubscribe(New SubscribeRequest With {.DetailsNeeded = SubscribeRequest.StatusDetailFlags.LockStatusAll})
+                                                                 Events.Add("Established")
+                                                             End Sub
+                StandIn.Dispose()
+                Assert.Throws(Of DorleTra.MELRADEXException)(Sub() ServiceSet.FindOrCreateServiceItem("Sched2").StatusGetServiceStatus())
+                Host.AddServiceEndpoint(GetType(ISPIStatus), WcfServices.WcfStandIn.Binding(), StandIn.StatusAddress.Uri)
+                Host.Open()
+                Dim E1 As String = Nothing, E2 As String = Nothing
+                Assert.True(Events.TryTake(E1, 10000) AndAlso Events.TryTake(E2, 10000))
+                Assert.Equal("Lost Established", E1 & " " & E2)
+                Dim Publisher = New DuplexChannelFactory(Of ISPIStatus)(New InstanceContext(New RalveTec.MELRADEXStatusBus), WcfServices.WcfStandIn.Binding(), StandIn.StatusAddress).CreateChannel()
+                Publisher.Publish(New PublisherInfo With {.ComServiceId = Guid.NewGuid, .StatusChange = PublisherInfo.StatusChangeFlags.LockStatuses, .LockStatuses = {New LockStatus With {.FileName = "b.txt"}}})
+                Dim Packages As StatusPackage() = Nothing
+                Assert.True(Received.TryTake(Packages, 10000))
+                Assert.Equal("b.txt", Packages.Single().LockStatuses.Single().FileName)
+            End Using
+        End Using
+    End Sub
 End Class

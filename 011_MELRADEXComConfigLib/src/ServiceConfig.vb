@@ -108,7 +108,8 @@ Public Class ServiceConfig
         Conn("EncryptionType") = CInt(EncryptionType)
         Conn("Flags") = CInt(Flags)
         Conn.Table.Rows.Add(Conn)
-        DestinationConfigs.Add(Conn)
+        ' A list not read yet takes the new row from the table when it is read.
+        If m_DestinationConfigs IsNot Nothing Then m_DestinationConfigs.Add(Conn)
         Return Conn
     End Function
 

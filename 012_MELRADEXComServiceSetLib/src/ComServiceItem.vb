@@ -60,6 +60,13 @@ Public Class ComServiceItem
         End Get
     End Property
 
+    ''' <summary>True from a ConnectionLost until the item connects again.</summary>
+    Friend ReadOnly Property IsLost As Boolean
+        Get
+            Return m_Lost
+        End Get
+    End Property
+
     Public ReadOnly Property StatusConnected As Boolean
         Get
             Dim Channel = m_Channel
@@ -112,7 +119,7 @@ Public Class ComServiceItem
         Dim Result As T
         Try
             Result = ServiceCall(StatusChannel())
-        Catch ex As Exception When (TypeOf ex Is CommunicationException AndAlso Not TypeOf ex Is FaultException) OrElse TypeOf ex Is TimeoutException OrElse TypeOf ex Is ObjectDisposedException
+        Catch ex As Exception When (TypeOf ex Is CommunicationException AndAlso Not TypeOf ex Is FaultException) OrElse TypeOf ex Is TimeoutException OrElse TypeOf ex Is ObjectDisposedException OrElse TypeOf ex Is Net.Sockets.SocketException
             Lost(ex)
             Throw New MELRADEXException(m_Set.Common, ex)
         End Try

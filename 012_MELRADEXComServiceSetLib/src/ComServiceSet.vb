@@ -14,8 +14,8 @@ Public Class ComServiceSet
 
     ''' <summary>The status service's port when a connection's Port is 0.</summary>
     Public Const DefaultStatusPort As Integer = 9502
-    ''' <summary>Seconds between ListenForAnnouncements rounds.</summary>
-    Public Const AnnouncementSeconds As Integer = 10
+    ''' <summary>Seconds between ListenForAnnouncements rounds, and between tries of the lost connections.</summary>
+    Public Shared AnnouncementSeconds As Integer = 10
 
     Public Event AgentDiscovered(ServiceItem As ComServiceItem)
     Public Event ConnectionEstablished(ServiceItem As ComServiceItem)
@@ -33,6 +33,8 @@ Public Class ComServiceSet
         Me.Common = Common
         clsMELRADEXComConfig = ComConfig
         MELRADEXStatusBus.ptrCallbackStatusPackages = CType([Delegate].Combine(MELRADEXStatusBus.ptrCallbackStatusPackages, m_OnStatusPackages), MELRADEXStatusBus.CallbackStatusPackagesDelegate)
+        ' Each lost item that answers again raises ConnectionEstablished as it connects.
+        Threading.Tasks.Task.Factory.StartNew(Sub() PollServices(Function(i) i.IsLost, Nothing), Threading.Tasks.TaskCreationOptions.LongRunning)
     End Sub
 
     Default Public ReadOnly Property Item(ComServiceId As Guid) As ComServiceItem
@@ -112,12 +114,22 @@ Public Class ComServiceSet
     ''' </summary>
     Public Sub ListenForAnnouncements()
         Dim Unused = LocalServiceItem
+        PollServices(Function(i) Not i.StatusConnected, Sub(Service)
+                                                             Service.AutoDiscovered = Service.Config Is Nothing
+                                                             RaiseEvent AgentDiscovered(Service)
+                                                         End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' Runs until Dispose: every AnnouncementSeconds asks the chosen services for their status,
+    ''' which connects them, and hands each that answers to Answered (when given).
+    ''' </summary>
+    Private Sub PollServices(Chosen As Func(Of ComServiceItem, Boolean), Answered As Action(Of ComServiceItem))
         Do
-            For Each Service In Items().Where(Function(i) Not i.StatusConnected)
+            For Each Service In Items().Where(Chosen)
                 Try
                     Service.StatusGetServiceStatus()
-                    Service.AutoDiscovered = Service.Config Is Nothing
-                    RaiseEvent AgentDiscovered(Service)
+                    Answered?.Invoke(Service)
                 Catch ex As Exception
                 End Try
             Next
