@@ -73,23 +73,57 @@ Public Class DialogWindow
     ''' Shows Message without the input box: OK alone, or OK and Cancel when Confirm. True only when OK closed it.
     ''' </summary>
     Friend Function DisplayMessage(ByVal Message As String, ByVal Owner As Window, ByVal IconContent As ImageSource, ByVal DialogStartupLocation As WindowStartupLocation, ByVal Header As String, ByVal Width As Integer, ByVal Confirm As Boolean, ByVal DefaultToNo As Boolean) As Boolean
-        Title = If(Len(Header) = 0, cMELRADEX.ProductName, Header)
-        If Owner Is Nothing AndAlso Application.Current IsNot Nothing AndAlso Application.Current.MainWindow IsNot Nothing AndAlso Application.Current.MainWindow.IsVisible Then Owner = Application.Current.MainWindow
-        If Owner IsNot Nothing Then Me.Owner = Owner
-        MaxHeight = If(Owner Is Nothing, WPFScreen.Primary, WPFScreen.GetScreenFromElement(Owner)).WorkingArea.Height - 300
-        Me.Width = Width
-        If IconContent IsNot Nothing Then Icon = IconContent
-        WindowStartupLocation = DialogStartupLocation
-        txtMessage.Text = Message
-        txtInputArea.Visibility = Windows.Visibility.Collapsed
-        btnOKYes.Content = MELRADEX_Msg(6271)
-        btnNoCancel.Content = MELRADEX_Msg(3)
-        btnNoCancel.Visibility = If(Confirm, Windows.Visibility.Visible, Windows.Visibility.Collapsed)
-        btnOKYes.IsDefault = Not DefaultToNo
-        btnNoCancel.IsDefault = DefaultToNo
-        cMELRADEX.cMELRADEXLog.InsertMsg("DisplayMessage: " & Message, True, True)
-        ShowDialog()
-        Return DialogResult.GetValueOrDefault(False)
+        Dim PopRtn As Integer
+        Dim DialogOutcome As Boolean = False
+
+        Try
+            PopRtn = cMELRADEX.MELRADEX_RoutinePush("DialogWindow.DisplayMessage", -2)
+
+            If Len(Header) = 0 Then
+                Title = cMELRADEX.ProductName
+            Else
+                Title = Header
+            End If
+
+            If Owner Is Nothing AndAlso Application.Current IsNot Nothing AndAlso Application.Current.MainWindow IsNot Nothing AndAlso Application.Current.MainWindow.IsVisible Then Owner = Application.Current.MainWindow
+
+            If Owner IsNot Nothing Then
+                Me.Owner = Owner
+                MaxHeight = (WPFScreen.GetScreenFromElement(Owner).WorkingArea.Height - 300)
+            Else
+                MaxHeight = (WPFScreen.Primary.WorkingArea.Height - 300)
+            End If
+            Me.Width = Width
+
+            If IconContent IsNot Nothing Then Icon = IconContent
+
+            WindowStartupLocation = DialogStartupLocation
+
+            txtMessage.Text = Message
+            txtInputArea.Visibility = Windows.Visibility.Collapsed
+            btnOKYes.Content = MELRADEX_Msg(6271)
+            btnNoCancel.Content = MELRADEX_Msg(3)
+            If Confirm Then
+                btnNoCancel.Visibility = Windows.Visibility.Visible
+            Else
+                btnNoCancel.Visibility = Windows.Visibility.Collapsed
+            End If
+            btnOKYes.IsDefault = Not DefaultToNo
+            btnNoCancel.IsDefault = DefaultToNo
+            cMELRADEX.cMELRADEXLog.InsertMsg("DisplayMessage: " & Message, True, True)
+
+            ShowDialog()
+
+            DialogOutcome = DialogResult.GetValueOrDefault(False)
+
+        Catch ex As Exception
+            MELRADEX_AssertErrAttach(ex)
+
+        Finally
+            cMELRADEX.MELRADEX_RoutinePop(PopRtn)
+
+        End Try
+        Return DialogOutcome
     End Function
 
     Private Sub btnOKYes_Click(sender As Object, e As RoutedEventArgs) Handles btnOKYes.Click

@@ -11,6 +11,7 @@ Imports ZendaTec
 ''' a failed call drops the connection and raises ConnectionLost on the set.
 ''' </summary>
 Public Class ComServiceItem
+    Private Const ModuleName As String = "ComServiceItem"
     Friend Const StatusServiceName As String = "MELRADEXStatus"
 
     Private ReadOnly m_Set As ComServiceSet
@@ -130,18 +131,45 @@ Public Class ComServiceItem
 
     ''' <summary>Subscribes this program (ComServiceId, this machine) with the request's details.</summary>
     Public Sub StatusSubscribe(Request As SubscribeRequest)
-        Request.ComServiceId = ComServiceId
-        Request.SubscriberType = m_Set.Common.MELRADEXProgramId
-        If Len(Request.RequestorMachine) = 0 Then Request.RequestorMachine = DorleTra.MachineName.LocalMachine.ComputerName
-        StatusCall(Function(c) c.Subscribe(Request))
+        Dim RoutineLevel As Int32
+        Try
+            RoutineLevel = m_Set.Common.MELRADEX_RoutinePush(Me.ModuleName & ".StatusSubscribe", -2)
+            Request.ComServiceId = ComServiceId
+            Request.SubscriberType = m_Set.Common.MELRADEXProgramId
+            If Len(Request.RequestorMachine) = 0 Then Request.RequestorMachine = DorleTra.MachineName.LocalMachine.ComputerName
+            StatusCall(Function(c) c.Subscribe(Request))
+        Catch ex As Exception
+            m_Set.Common.MELRADEX_ErrAttach(0, "", True, False, -1, False, CType(0, EventSeverity), CType(0, EventCategory), ex, "")
+            Throw
+        Finally
+            m_Set.Common.MELRADEX_RoutinePop(RoutineLevel)
+        End Try
     End Sub
 
     Public Function StatusGetServiceStatus() As StatusServiceStatus
-        Return StatusCall(Function(c) c.GetServiceStatus(Guid.Empty, m_Set.Common.MELRADEXProgramId, DorleTra.MachineName.LocalMachine.ComputerName, MELRADEXCommon.MELRADEX_ProductVersion(), 0))
+        Dim RoutineLevel As Int32
+        Try
+            RoutineLevel = m_Set.Common.MELRADEX_RoutinePush(Me.ModuleName & ".StatusGetServiceStatus", -2)
+            Return StatusCall(Function(c) c.GetServiceStatus(Guid.Empty, m_Set.Common.MELRADEXProgramId, DorleTra.MachineName.LocalMachine.ComputerName, MELRADEXCommon.MELRADEX_ProductVersion(), 0))
+        Catch ex As Exception
+            m_Set.Common.MELRADEX_ErrAttach(0, "", True, False, -1, False, CType(0, EventSeverity), CType(0, EventCategory), ex, "")
+            Throw
+        Finally
+            m_Set.Common.MELRADEX_RoutinePop(RoutineLevel)
+        End Try
     End Function
 
     Public Sub StatusSendCommand(Request As CommandRequest)
-        StatusCall(Function(c) c.SendCommand(Request))
+        Dim RoutineLevel As Int32
+        Try
+            RoutineLevel = m_Set.Common.MELRADEX_RoutinePush(Me.ModuleName & ".StatusSendCommand", -2)
+            StatusCall(Function(c) c.SendCommand(Request))
+        Catch ex As Exception
+            m_Set.Common.MELRADEX_ErrAttach(0, "", True, False, -1, False, CType(0, EventSeverity), CType(0, EventCategory), ex, "")
+            Throw
+        Finally
+            m_Set.Common.MELRADEX_RoutinePop(RoutineLevel)
+        End Try
     End Sub
 
     Friend Function StatusGetConfiguration(Options As CommandRequest.GetConfigurationOptions) As String
@@ -150,19 +178,30 @@ Public Class ComServiceItem
 
     ''' <summary>Closes the connection; with RaiseConnectionLost the set hears of it as a loss.</summary>
     Public Sub DropConnections(Optional RaiseConnectionLost As Boolean = False)
-        SyncLock Me
-            Dim Channel = CType(m_Channel, ICommunicationObject)
-            m_Channel = Nothing
-            If Channel IsNot Nothing Then
-                Try
-                    If Channel.State = CommunicationState.Opened Then Channel.Close(TimeSpan.FromSeconds(2)) Else Channel.Abort()
-                Catch ex As Exception
-                    Channel.Abort()
-                End Try
-            End If
-            m_Factory?.Abort()
-            m_Factory = Nothing
-        End SyncLock
-        If RaiseConnectionLost Then Lost(New CommunicationException(ComServerName))
+        Dim RoutineLevel As Int32
+        Try
+            RoutineLevel = m_Set.Common.MELRADEX_RoutinePush(Me.ModuleName & ".DropConnections", -2)
+            SyncLock Me
+                Dim Channel = CType(m_Channel, ICommunicationObject)
+                m_Channel = Nothing
+                If Channel IsNot Nothing Then
+                    Try
+                        If Channel.State = CommunicationState.Opened Then Channel.Close(TimeSpan.FromSeconds(2)) Else Channel.Abort()
+                    Catch ex As Exception
+                        ' A channel that does not close is aborted; its failure goes to the trace.
+                        m_Set.Common.MELRADEX_ErrAttach(0, "", True, False, -1, False, CType(0, EventSeverity), CType(0, EventCategory), ex, "")
+                        Channel.Abort()
+                    End Try
+                End If
+                m_Factory?.Abort()
+                m_Factory = Nothing
+            End SyncLock
+            If RaiseConnectionLost Then Lost(New CommunicationException(ComServerName))
+        Catch ex As Exception
+            m_Set.Common.MELRADEX_ErrAttach(0, "", True, False, -1, False, CType(0, EventSeverity), CType(0, EventCategory), ex, "")
+            Throw
+        Finally
+            m_Set.Common.MELRADEX_RoutinePop(RoutineLevel)
+        End Try
     End Sub
 End Class

@@ -12,6 +12,7 @@ Imports ZendaTec
 Public Class ComServiceSet
     Implements IDisposable
 
+    Private Const ModuleName As String = "ComServiceSet"
     ''' <summary>The status service's port when a connection's Port is 0.</summary>
     Public Const DefaultStatusPort As Integer = 9502
     ''' <summary>Seconds between ListenForAnnouncements rounds, and between tries of the lost connections.</summary>
@@ -89,21 +90,32 @@ Public Class ComServiceSet
     ''' with the answering services whose config has the Scheduler flag.
     ''' </summary>
     Public Function LocateSchedulers() As List(Of ComServiceItem)
-        Dim Schedulers As New List(Of ComServiceItem)
-        For Each Service In Items()
-            Dim Names As String
-            Try
-                Names = Service.StatusGetConfiguration(CommandRequest.GetConfigurationOptions.Schedulers)
-            Catch ex As Exception
-                Continue For
-            End Try
-            If (Service.ServiceConfigsFlags And Server_ServiceConfigsFlags.Scheduler) <> 0 AndAlso Not Schedulers.Contains(Service) Then Schedulers.Add(Service)
-            For Each Name In If(Names, "").Split({","c, ";"c, " "c}, StringSplitOptions.RemoveEmptyEntries)
-                Dim Scheduler = FindOrCreateServiceItem(Name)
-                If Not Schedulers.Contains(Scheduler) Then Schedulers.Add(Scheduler)
+        Dim RoutineLevel As Int32
+        Try
+            RoutineLevel = Common.MELRADEX_RoutinePush(Me.ModuleName & ".LocateSchedulers", -2)
+            Dim Schedulers As New List(Of ComServiceItem)
+            For Each Service In Items()
+                Dim Names As String
+                Try
+                    Names = Service.StatusGetConfiguration(CommandRequest.GetConfigurationOptions.Schedulers)
+                Catch ex As Exception
+                    ' A service that does not answer is passed over; its failure goes to the trace.
+                    Common.MELRADEX_ErrAttach(0, "", True, False, -1, False, CType(0, EventSeverity), CType(0, EventCategory), ex, "")
+                    Continue For
+                End Try
+                If (Service.ServiceConfigsFlags And Server_ServiceConfigsFlags.Scheduler) <> 0 AndAlso Not Schedulers.Contains(Service) Then Schedulers.Add(Service)
+                For Each Name In If(Names, "").Split({","c, ";"c, " "c}, StringSplitOptions.RemoveEmptyEntries)
+                    Dim Scheduler = FindOrCreateServiceItem(Name)
+                    If Not Schedulers.Contains(Scheduler) Then Schedulers.Add(Scheduler)
+                Next
             Next
-        Next
-        Return Schedulers
+            Return Schedulers
+        Catch ex As Exception
+            Common.MELRADEX_ErrAttach(0, "", True, False, -1, False, CType(0, EventSeverity), CType(0, EventCategory), ex, "")
+            Throw
+        Finally
+            Common.MELRADEX_RoutinePop(RoutineLevel)
+        End Try
     End Function
 
     ''' <summary>
@@ -113,11 +125,20 @@ Public Class ComServiceSet
     ''' own counts as auto-discovered.
     ''' </summary>
     Public Sub ListenForAnnouncements()
-        Dim Unused = LocalServiceItem
-        PollServices(Function(i) Not i.StatusConnected, Sub(Service)
-                                                             Service.AutoDiscovered = Service.Config Is Nothing
-                                                             RaiseEvent AgentDiscovered(Service)
-                                                         End Sub)
+        Dim RoutineLevel As Int32
+        Try
+            RoutineLevel = Common.MELRADEX_RoutinePush(Me.ModuleName & ".ListenForAnnouncements", -2)
+            Dim Unused = LocalServiceItem
+            PollServices(Function(i) Not i.StatusConnected, Sub(Service)
+                                                                 Service.AutoDiscovered = Service.Config Is Nothing
+                                                                 RaiseEvent AgentDiscovered(Service)
+                                                             End Sub)
+        Catch ex As Exception
+            Common.MELRADEX_ErrAttach(0, "", True, False, -1, False, CType(0, EventSeverity), CType(0, EventCategory), ex, "")
+            Throw
+        Finally
+            Common.MELRADEX_RoutinePop(RoutineLevel)
+        End Try
     End Sub
 
     ''' <summary>
@@ -131,6 +152,8 @@ Public Class ComServiceSet
                     Service.StatusGetServiceStatus()
                     Answered?.Invoke(Service)
                 Catch ex As Exception
+                    ' A service that does not answer is passed over until the next round; its failure goes to the trace.
+                    Common.MELRADEX_ErrAttach(0, "", True, False, -1, False, CType(0, EventSeverity), CType(0, EventCategory), ex, "")
                 End Try
             Next
         Loop Until m_Disposed.WaitOne(AnnouncementSeconds * 1000)
