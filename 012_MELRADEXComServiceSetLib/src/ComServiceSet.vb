@@ -12,10 +12,11 @@ Imports ZendaTec
 Public Class ComServiceSet
     Implements IDisposable
 
+    Private Const ModuleName As String = "ComServiceSet"
     ''' <summary>The status service's port when a connection's Port is 0.</summary>
     Public Const DefaultStatusPort As Integer = 9502
-    ''' <summary>Seconds between ListenForAnnouncements rounds.</summary>
-    Public Const AnnouncementSeconds As Integer = 10
+    ''' <summary>Seconds between ListenForAnnouncements rounds, and between tries of the lost connections.</summary>
+    Public Shared AnnouncementSeconds As Integer = 10
 
     Public Event AgentDiscovered(ServiceItem As ComServiceItem)
     Public Event ConnectionEstablished(ServiceItem As ComServiceItem)
@@ -33,6 +34,8 @@ Public Class ComServiceSet
         Me.Common = Common
         clsMELRADEXComConfig = ComConfig
         MELRADEXStatusBus.ptrCallbackStatusPackages = CType([Delegate].Combine(MELRADEXStatusBus.ptrCallbackStatusPackages, m_OnStatusPackages), MELRADEXStatusBus.CallbackStatusPackagesDelegate)
+        ' Each lost item that answers again raises ConnectionEstablished as it connects.
+        Threading.Tasks.Task.Factory.StartNew(Sub() PollServices(Function(i) i.IsLost, Nothing), Threading.Tasks.TaskCreationOptions.LongRunning)
     End Sub
 
     Default Public ReadOnly Property Item(ComServiceId As Guid) As ComServiceItem
@@ -87,21 +90,32 @@ Public Class ComServiceSet
     ''' with the answering services whose config has the Scheduler flag.
     ''' </summary>
     Public Function LocateSchedulers() As List(Of ComServiceItem)
-        Dim Schedulers As New List(Of ComServiceItem)
-        For Each Service In Items()
-            Dim Names As String
-            Try
-                Names = Service.StatusGetConfiguration(CommandRequest.GetConfigurationOptions.Schedulers)
-            Catch ex As Exception
-                Continue For
-            End Try
-            If (Service.ServiceConfigsFlags And Server_ServiceConfigsFlags.Scheduler) <> 0 AndAlso Not Schedulers.Contains(Service) Then Schedulers.Add(Service)
-            For Each Name In If(Names, "").Split({","c, ";"c, " "c}, StringSplitOptions.RemoveEmptyEntries)
-                Dim Scheduler = FindOrCreateServiceItem(Name)
-                If Not Schedulers.Contains(Scheduler) Then Schedulers.Add(Scheduler)
+        Dim RoutineLevel As Int32
+        Try
+            RoutineLevel = Common.MELRADEX_RoutinePush(Me.ModuleName & ".LocateSchedulers", -2)
+            Dim Schedulers As New List(Of ComServiceItem)
+            For Each Service In Items()
+                Dim Names As String
+                Try
+                    Names = Service.StatusGetConfiguration(CommandRequest.GetConfigurationOptions.Schedulers)
+                Catch ex As Exception
+                    ' A service that does not answer is passed over; its failure goes to the trace.
+                    Common.MELRADEX_ErrAttach(0, "", True, False, -1, False, CType(0, EventSeverity), CType(0, EventCategory), ex, "")
+                    Continue For
+                End Try
+                If (Service.ServiceConfigsFlags And Server_ServiceConfigsFlags.Scheduler) <> 0 AndAlso Not Schedulers.Contains(Service) Then Schedulers.Add(Service)
+                For Each Name In If(Names, "").Split({","c, ";"c, " "c}, StringSplitOptions.RemoveEmptyEntries)
+                    Dim Scheduler = FindOrCreateServiceItem(Name)
+                    If Not Schedulers.Contains(Scheduler) Then Schedulers.Add(Scheduler)
+                Next
             Next
-        Next
-        Return Schedulers
+            Return Schedulers
+        Catch ex As Exception
+            Common.MELRADEX_ErrAttach(0, "", True, False, -1, False, CType(0, EventSeverity), CType(0, EventCategory), ex, "")
+            Throw
+        Finally
+            Common.MELRADEX_RoutinePop(RoutineLevel)
+        End Try
     End Function
 
     ''' <summary>
@@ -111,14 +125,35 @@ Public Class ComServiceSet
     ''' own counts as auto-discovered.
     ''' </summary>
     Public Sub ListenForAnnouncements()
-        Dim Unused = LocalServiceItem
+        Dim RoutineLevel As Int32
+        Try
+            RoutineLevel = Common.MELRADEX_RoutinePush(Me.ModuleName & ".ListenForAnnouncements", -2)
+            Dim Unused = LocalServiceItem
+            PollServices(Function(i) Not i.StatusConnected, Sub(Service)
+                                                                 Service.AutoDiscovered = Service.Config Is Nothing
+                                                                 RaiseEvent AgentDiscovered(Service)
+                                                             End Sub)
+        Catch ex As Exception
+            Common.MELRADEX_ErrAttach(0, "", True, False, -1, False, CType(0, EventSeverity), CType(0, EventCategory), ex, "")
+            Throw
+        Finally
+            Common.MELRADEX_RoutinePop(RoutineLevel)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Runs until Dispose: every AnnouncementSeconds asks the chosen services for their status,
+    ''' which connects them, and hands each that answers to Answered (when given).
+    ''' </summary>
+    Private Sub PollServices(Chosen As Func(Of ComServiceItem, Boolean), Answered As Action(Of ComServiceItem))
         Do
-            For Each Service In Items().Where(Function(i) Not i.StatusConnected)
+            For Each Service In Items().Where(Chosen)
                 Try
                     Service.StatusGetServiceStatus()
-                    Service.AutoDiscovered = Service.Config Is Nothing
-                    RaiseEvent AgentDiscovered(Service)
+                    Answered?.Invoke(Service)
                 Catch ex As Exception
+                    ' A service that does not answer is passed over until the next round; its failure goes to the trace.
+                    Common.MELRADEX_ErrAttach(0, "", True, False, -1, False, CType(0, EventSeverity), CType(0, EventCategory), ex, "")
                 End Try
             Next
         Loop Until m_Disposed.WaitOne(AnnouncementSeconds * 1000)
