@@ -255,10 +255,11 @@ Partial Public Class MELRADEXAdoNet
             If m_TransNestIndex = 0 Then m_TransStartTime = DateTime.UtcNow
 
         Catch Ex As Exception
-            ' This undoes the increment made above. The owner is cleared only when no outer level
-            ' remains.
+            ' This undoes the increment made above and gives back the lock this level took. The owner
+            ' is cleared only when no outer level remains.
             m_TransNestIndex -= 1
             If m_TransNestIndex < 0 Then m_TransactionThreadId = 0
+            ClassLock.ReleaseMutex()
             MELRADEX_AssertErrAttach(Ex)
             Throw
 
@@ -334,13 +335,16 @@ Partial Public Class MELRADEXAdoNet
 
         Catch Ex As Exception
             If m_UseTransactionScope Then
+                ' The loop has already popped this level's scope and lowered the level; only the
+                ' scope that failed to complete or dispose is disposed here.
                 Try
-                    m_TransactionScope.Pop.Dispose()
+                    If TransScope IsNot Nothing Then TransScope.Dispose()
                 Catch ExS As Exception
                     MELRADEX_AssertErrAttach(ExS)
                 End Try
+            Else
+                m_TransNestIndex -= 1
             End If
-            m_TransNestIndex -= 1
             MELRADEX_AssertErrAttach(Ex)
             Throw
 
