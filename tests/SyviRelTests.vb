@@ -145,18 +145,44 @@ Public Class SyviRelTests
       Db.BeginTransaction()
       Assert.Equal(2, Db.TransactionNestingLevel)
       Db.CommitTransaction(True)
-      Dim LockFree As Boolean = Task.Run(Function()
-                                           If Not Db.ClassLock.WaitOne(2000) Then Return False
-                                           Db.ClassLock.ReleaseMutex()
-                                           Return True
-                                         End Function).Result
-      Assert.True(LockFree, "ClassLock still held after CommitTransaction(True)")
+      Assert.True(LockFree(Db), "ClassLock still held after CommitTransaction(True)")
       Db.BeginTransaction()
       Db.ControlValueSet("S6.Dropped", 1)
       Db.RollbackTransaction()
       Assert.Equal(0, Db.TransactionNestingLevel)
       Assert.Equal(1, Db.ControlValueGet("S6.Kept", 0))
       Assert.Equal(0, Db.ControlValueGet("S6.Dropped", 0))
+    End Using
+  End Sub
+
+  ''' <summary>Whether another thread can take the instance's lock within two seconds.</summary>
+  Private Shared Function LockFree(Db As MELRADEXAdoNet) As Boolean
+    Return Task.Run(Function()
+                      If Not Db.ClassLock.WaitOne(2000) Then Return False
+                      Db.ClassLock.ReleaseMutex()
+                      Return True
+                    End Function).Result
+  End Function
+
+  <Fact>
+  Public Sub TransactionThatCannotStartFreesTheLock()
+    Using Db As MELRADEXAdoNet = Open()
+      Db.OpenDatabase()
+      Using Own As SqlTransaction = Db.SQLDBConnection.BeginTransaction()
+        Assert.Throws(Of InvalidOperationException)(Sub() Db.BeginTransaction())
+      End Using
+      Assert.Equal(0, Db.TransactionNestingLevel)
+      Assert.True(LockFree(Db), "ClassLock still held after a failed BeginTransaction")
+    End Using
+  End Sub
+
+  <Fact>
+  Public Sub ControlRowInsertedByNameTakesTheDefaults()
+    Using Db As MELRADEXAdoNet = Open()
+      Db.ExecuteCmd("INSERT INTO MELRADEX_Control (ItemName) VALUES (@ItemName)", , , {"Bare"}, {"@ItemName"})
+      Dim Setting As Task(Of Boolean) = Task.Run(Function() Db.ControlValueSet("Bare", "abc"))
+      Assert.True(Setting.Wait(20000), "ControlValueSet never ended")
+      Assert.Equal("abc", Db.ControlValueGet("Bare", ""))
     End Using
   End Sub
 
