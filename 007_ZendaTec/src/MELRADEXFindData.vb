@@ -378,11 +378,12 @@ Public Class MELRADEXFindDataMember
   'convert local file times to utc
   Private Sub ConvertTimeToUTC()
 
-    Dim dt As Date = Date.FromFileTime(m_LastWriteTime).ToUniversalTime()
+    ' Each time's clock value is read as local time; the UTC result converts back unchanged.
+    Dim dt As Date = Date.SpecifyKind(Date.FromFileTimeUtc(m_LastWriteTime), DateTimeKind.Local).ToUniversalTime()
     m_LastWriteTime = dt.ToFileTime
-    dt = Date.FromFileTime(m_CreationTime).ToUniversalTime
+    dt = Date.SpecifyKind(Date.FromFileTimeUtc(m_CreationTime), DateTimeKind.Local).ToUniversalTime
     m_CreationTime = dt.ToFileTime
-    dt = Date.FromFileTime(m_LastAccessTime).ToUniversalTime
+    dt = Date.SpecifyKind(Date.FromFileTimeUtc(m_LastAccessTime), DateTimeKind.Local).ToUniversalTime
     m_LastAccessTime = dt.ToFileTime
 
   End Sub
