@@ -74,7 +74,7 @@ Public Class ZendaTecTests
     Assert.Equal("Z:\dir\f", New MELRADEXPathInfo("Z:\dir\f", SetUNCPath:=True).UNCPath)
   End Sub
 
-  ' Z5: a find-data entry takes name, size and times; FixZone moves the times by the zone offset.
+  ' Z5: a find-data entry takes name, size and times; FixZone moves the times by the zone offset, ConvertToUTC to UTC.
   <Fact>
   Public Sub FindDataTakesEntryAndFixesZone()
     Dim Ft As Long = New Date(2020, 1, 1).ToFileTimeUtc()
@@ -93,6 +93,8 @@ Public Class ZendaTecTests
       Assert.Equal(4294967301L, M.FileSize)
       Assert.Equal(Ft - TimeZone.CurrentTimeZone.GetUtcOffset(Now).Ticks, M.ftLastWriteTime)
       Assert.Equal(TimeSpan.FromHours(-5), TimeZone.CurrentTimeZone.GetUtcOffset(Now))
+      ' ConvertToUTC reads the times as local clock times: midnight at UTC-5 is 05:00 UTC.
+      Assert.Equal(Ft + TimeSpan.FromHours(5).Ticks, New MELRADEXFindDataMember(W, ConvertToUTC:=True).ftLastWriteTime)
     Finally
       SetZone(TZ)
     End Try
@@ -139,17 +141,22 @@ Public Class ZendaTecTests
     Assert.Equal(Guid.Empty, MELRADEXMsgHeader(Of Guid).ValueFromHeaders(Msg.Headers, "TaskId"))
   End Sub
 
-  ' Z9: contracts round-trip through DataContractSerializer and protobuf-net, and print themselves.
+  ' Z9: contracts round-trip through DataContractSerializer, as their operations send them, and print themselves;
+  ' members that share an Order go on the wire by name.
   <Fact>
   Public Sub ContractsSerializeAndPrint()
+    Dim Wire As String = Nothing
+    Dim RoundTrip = Function(Value As Object) As Object
+                      Dim Dcs As New Runtime.Serialization.DataContractSerializer(Value.GetType())
+                      Dim Ms As New IO.MemoryStream
+                      Dcs.WriteObject(Ms, Value) : Wire = Text.Encoding.UTF8.GetString(Ms.ToArray()) : Ms.Position = 0
+                      Return Dcs.ReadObject(Ms)
+                    End Function
     Dim Data As New FileIOConnectData With {.ComputerName = "AGENT1", .VersionInt = 7, .Flags = FileIOConnectData.ConnectFlags.DropOldCallbacks}
-    Dim Dcs As New Runtime.Serialization.DataContractSerializer(GetType(FileIOConnectData))
-    Dim Ms As New IO.MemoryStream
-    Dcs.WriteObject(Ms, Data) : Ms.Position = 0
-    Assert.Equal(Data.ToString(), Dcs.ReadObject(Ms).ToString())
-    Assert.Equal(Data.ToString(), ProtoBuf.Serializer.DeepClone(Data).ToString())
+    Assert.Equal(Data.ToString(), RoundTrip(Data).ToString())
+    Assert.True(Wire.IndexOf("<Flags>") < Wire.IndexOf("<VersionInt>"), Wire)
     Assert.Contains("ComputerName=AGENT1", Data.ToString())
     Dim Db As New MELRADEXSqlDatabase With {.DBName = "Sales", .BackupFileList = {New MELRADEXSqlBackupFile}}
-    Assert.Equal(Db.ToString(), ProtoBuf.Serializer.DeepClone(Db).ToString())
+    Assert.Equal(Db.ToString(), RoundTrip(Db).ToString())
   End Sub
 End Class

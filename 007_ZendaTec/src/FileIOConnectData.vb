@@ -24,7 +24,11 @@ Public Class FileIOConnectData
     Public Property VersionString As String
     <DataMember(Order:=4)>
     Public Property VersionInt As Int32
-    <DataMember(Order:=10)>
+    ''' <summary>
+    ''' Shares Order 4 with VersionInt; members with equal Order are serialized alphabetically, so
+    ''' Flags goes before VersionInt.
+    ''' </summary>
+    <DataMember(Order:=4)>
     Public Property Flags As ConnectFlags
     <DataMember(Order:=5)>
     Public Property ComputerName As String

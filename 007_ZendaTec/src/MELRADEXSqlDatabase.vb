@@ -21,7 +21,11 @@ Public Class MELRADEXSqlDatabase
     Public Property LastLogBackupDate As Date
   <DataMember(Order:=6)> _
      Public Property FileList As SqlFileItem()
-  <DataMember(Order:=7)> _
+  ''' <summary>
+  ''' This shares Order 6 with FileList. DataContractSerializer orders equal Order values
+  ''' alphabetically, so BackupFileList is written before FileList.
+  ''' </summary>
+  <DataMember(Order:=6)> _
        Public Property BackupFileList As MELRADEXSqlBackupFile()
 
   ''' <summary>
