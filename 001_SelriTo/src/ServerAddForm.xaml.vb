@@ -183,7 +183,9 @@ Friend Class ServerAddForm
 
         Try
             lRoutineActive = cMELRADEX.MELRADEX_RoutinePush(RoutineName, -2)
-            If Len(txtAccessName.Text) = 0 Then txtAccessName.Text = txtComputerName.Text
+            Dim sComputerName As String = txtComputerName.Text.Trim()
+            If sComputerName.StartsWith("\\") Then sComputerName = sComputerName.Substring(2)
+            If Len(txtAccessName.Text) = 0 Then txtAccessName.Text = sComputerName
         Catch ex As Exception
             g_WPFThemes.DebugNotify(ex, Me, "", "")
         Finally
