@@ -80,6 +80,8 @@ Partial Class ServerEdit
                 ' test command, so a call already running finishes first.
                 m_TestConnectionThread.CancelAsync()
                 While m_TestConnectionThread.IsBusy
+                    Dispatcher.Invoke(System.Windows.Threading.DispatcherPriority.Background, New Action(Sub()
+                                                                                                        End Sub))
                     cMELRADEX.MELRADEX_Sleep(250)
                 End While
                 m_TestConnectionThread = Nothing
@@ -389,9 +391,9 @@ Partial Class ServerEdit
                         Throw New MELRADEXException(cMELRADEX, MELRADEX_Msg(5744) + MELRADEX_Msg(5745), 0)
 
                     End If
-                    ' The comparison is case-sensitive: only "." and upper-case "LOCALHOST" are
+                    ' The comparison ignores case: "." and "localhost" in any case are
                     ' replaced by this computer's name.
-                    If .AccessName = "." OrElse .AccessName = "LOCALHOST" Then
+                    If .AccessName = "." OrElse String.Equals(.AccessName, "LOCALHOST", StringComparison.OrdinalIgnoreCase) Then
                         .AccessName = MachineName.LocalMachine.ComputerName
                     End If
 
