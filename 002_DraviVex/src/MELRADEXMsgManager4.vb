@@ -227,11 +227,12 @@ Module MELRADEXMsgManager4
             ' insert. Placeholders with a format part, such as "{0:d}", are left unchanged.
             Juncture = 0
             Dim InsertString As String = ""
+            Dim IntlInsertString As String = ""
             For Each Insert In Inserts
                 OrdinalArg = "{" & CStr(Juncture) & "}"
                 TempMsg = Replace(MELRADEX_Msg, OrdinalArg, Insert) ' Recognize omitted replacement                         
                 If TempMsg = MELRADEX_Msg Then
-                    InsertString &= " " & TempMsg
+                    InsertString &= " " & Insert
                 Else
                     MELRADEX_Msg = TempMsg
                 End If
@@ -239,7 +240,7 @@ Module MELRADEXMsgManager4
                 If Len(IntlMsg) > 0 Then
                     TempMsg = Replace(IntlMsg, OrdinalArg, Insert) ' Recognize omitted replacement                         
                     If TempMsg = IntlMsg Then
-                        InsertString &= " " & TempMsg
+                        IntlInsertString &= " " & Insert
                     Else
                         IntlMsg = TempMsg
                     End If
@@ -249,7 +250,7 @@ Module MELRADEXMsgManager4
             Next
 
             MELRADEX_Msg &= InsertString
-            If Len(IntlMsg) > 0 Then IntlMsg &= InsertString
+            If Len(IntlMsg) > 0 Then IntlMsg &= IntlInsertString
         Catch ex As MissingManifestResourceException
             If IsMELRADEXCommonInitialized Then MELRADEX_AssertErrAttach(ex)
             MELRADEX_MsgEnabled = False
@@ -477,7 +478,7 @@ Module MELRADEXMsgManager4
             ' assigning zero brings the default back on the next read.
             If m_DefaultTransactionTimeout.Ticks = 0 Then
                 m_DefaultTransactionTimeout = New TimeSpan(0, 0, 120)
-                If m_cMELRADEX.DebugMode Then m_DefaultTransactionTimeout = New TimeSpan(0, 30, 0)
+                If m_cMELRADEX IsNot Nothing AndAlso m_cMELRADEX.DebugMode Then m_DefaultTransactionTimeout = New TimeSpan(0, 30, 0)
             End If
             Return m_DefaultTransactionTimeout
         End Get
