@@ -858,8 +858,8 @@ Partial Public Class MELRADEXAdoNet
                     'Establish the parameter type
                     With SQLParam
                         ' Any value whose VarType is not listed, including DBNull.Value, reaches
-                        ' Case Else. There Guid is the only type accepted; everything else raises
-                        ' the ApplicationException.
+                        ' Case Else. There Nothing, DBNull and Guid are accepted; everything else
+                        ' raises the ApplicationException.
                         Select Case VarType(Params(Index))
                             Case VariantType.Integer
                                 .DbType = DbType.Int32
@@ -876,10 +876,13 @@ Partial Public Class MELRADEXAdoNet
                             Case VariantType.Double
                                 .DbType = DbType.Double
 
-                            ' Both Decimal and Long (Int64) values are sent as Currency, which is
-                            ' SQL Server money with four decimal places.
-                            Case VariantType.Decimal, VariantType.Long
+                            ' Decimal values are sent as Currency, which is SQL Server money with
+                            ' four decimal places. Long (Int64) values are sent as Int64.
+                            Case VariantType.Decimal
                                 .DbType = DbType.Currency
+
+                            Case VariantType.Long
+                                .DbType = DbType.Int64
 
                             Case VariantType.String
                                 .DbType = DbType.String
@@ -892,7 +895,9 @@ Partial Public Class MELRADEXAdoNet
                                 .DbType = DbType.Byte
 
                             Case Else
-                                If Params(Index).GetType Is GetType(System.Guid) Then
+                                If Params(Index) Is Nothing OrElse IsDBNull(Params(Index)) Then
+                                    'Keep the default DbType; the value is sent as a database null.
+                                ElseIf Params(Index).GetType Is GetType(System.Guid) Then
                                     .DbType = DbType.Guid
                                 Else
                                     Throw New ApplicationException("Unknown variable type parameter=" & VarType(Params(Index)).ToString & " for parameter=" & Index)
@@ -904,7 +909,7 @@ Partial Public Class MELRADEXAdoNet
 
                         'Provide support for FillDataTable to load parameters from the source tables.
                         If ParamSrcColumn Is Nothing Then
-                            .Value = Params(Index)
+                            .Value = If(Params(Index), DBNull.Value)
                             .SourceColumnNullMapping = False
                         Else
                             .SourceColumnNullMapping = True
