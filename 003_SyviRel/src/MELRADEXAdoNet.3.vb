@@ -51,7 +51,7 @@ Partial Public Class MELRADEXAdoNet
                 ' Values are set by position, so the command must already hold at least as
                 ' many parameters as Params has elements.
                 For I = LBound(Params) To UBound(Params)
-                    SQLCommand.Parameters(I).Value = Params(I)
+                    SQLCommand.Parameters(I).Value = If(Params(I) Is Nothing, DBNull.Value, Params(I))
                 Next
             End If
 
@@ -82,7 +82,7 @@ Partial Public Class MELRADEXAdoNet
         Try
             If Params IsNot Nothing Then
                 For I = LBound(Params) To UBound(Params)
-                    OleCommand.Parameters(I).Value = Params(I)
+                    OleCommand.Parameters(I).Value = If(Params(I) Is Nothing, DBNull.Value, Params(I))
                 Next
             End If
 
@@ -150,7 +150,9 @@ Partial Public Class MELRADEXAdoNet
                                 DbParam.DbType = DbType.Byte
                             Case Else
                                 'Not standard variables.
-                                If Params(I).GetType Is GetType(Guid) Then
+                                If Params(I) Is Nothing OrElse TypeOf Params(I) Is DBNull Then
+                                    'Null value: the provider default type is kept.
+                                ElseIf Params(I).GetType Is GetType(Guid) Then
                                     DbParam.DbType = DbType.Guid
                                 Else
                                     Throw New ApplicationException("Unknown variable type parameter=" & VarType(Params(I)).ToString & " for parameter=" & I)
@@ -164,7 +166,7 @@ Partial Public Class MELRADEXAdoNet
                         'Set the source to the Data table and column
                         If ParamSrcColumn Is Nothing Then
                             'Use the direct parameter value
-                            .Value = Params(I)
+                            .Value = If(Params(I) Is Nothing, DBNull.Value, Params(I))
                             .SourceColumnNullMapping = False
                         Else
                             ' Here ParamSrcColumn must be as long as Params. Each entry is
