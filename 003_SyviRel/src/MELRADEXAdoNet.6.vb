@@ -707,6 +707,7 @@ Partial Public Class MELRADEXAdoNet
                 ' The copy uses this object's OleDBConnection rather than the source command's
                 ' connection.
                 .Connection = Me.OleDBConnection
+                .Transaction = Me.OLETransaction
                 .Parameters.Clear()
                 For Each OleParameter In OleCommand.Parameters
                     newOleParameter = New OleDbParameter
