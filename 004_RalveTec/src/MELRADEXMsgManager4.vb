@@ -174,18 +174,19 @@ Module MELRADEXMsgManager4
             ' with two inserts. Here each "{n}" is replaced literally one index at a time.
             Dim CurIndex As Integer = 0
             Dim TrailingInserts As String = ""
+            Dim MsgTextTrailingInserts As String = ""
             Dim Instance As String
             For Each Insert As String In Inserts
                 Instance = Replace(MELRADEX_Msg, "{" & CurIndex & "}", Insert)
                 If Instance = MELRADEX_Msg Then
-                    TrailingInserts &= " " & Instance
+                    TrailingInserts &= " " & Insert
                 Else
                     MELRADEX_Msg = Instance
                 End If
                 If Len(MsgText) > 0 Then
                     Instance = Replace(MsgText, "{" & CurIndex & "}", Insert)
                     If Instance = MsgText Then
-                        TrailingInserts &= " " & Instance
+                        MsgTextTrailingInserts &= " " & Insert
                     Else
                         MsgText = Instance
                     End If
@@ -193,7 +194,7 @@ Module MELRADEXMsgManager4
                 CurIndex += 1
             Next
             MELRADEX_Msg &= TrailingInserts
-            If Len(MsgText) > 0 Then MsgText &= TrailingInserts
+            If Len(MsgText) > 0 Then MsgText &= MsgTextTrailingInserts
         Catch ex As System.Resources.MissingManifestResourceException
             If IsMELRADEXCommonInitialized Then MELRADEX_AssertErrAttach(ex)
             MELRADEX_MsgEnabled = False
@@ -326,7 +327,7 @@ Module MELRADEXMsgManager4
             ' Setting zero brings the default back on the next read.
             If m_DefaultTransactionTimeout.Ticks = 0 Then
                 m_DefaultTransactionTimeout = New TimeSpan(0, 0, 120)
-                If m_cMELRADEX.DebugMode Then m_DefaultTransactionTimeout = New TimeSpan(0, 30, 0)
+                If m_cMELRADEX IsNot Nothing AndAlso m_cMELRADEX.DebugMode Then m_DefaultTransactionTimeout = New TimeSpan(0, 30, 0)
             End If
             Return m_DefaultTransactionTimeout
         End Get
