@@ -240,7 +240,7 @@ Partial Public Class MELRADEXCommon : Implements IDisposable
 
         ' Short timeouts are polled in quarter slices, e.g. 200 ms waits in 50 ms steps; slices
         ' never go below 15 ms.
-        If millisecondsTimeout < 500 Then
+        If millisecondsTimeout <> Timeout.Infinite AndAlso millisecondsTimeout < 500 Then
             SleepMilliseconds = millisecondsTimeout \ 4
         End If
 
@@ -252,7 +252,7 @@ Partial Public Class MELRADEXCommon : Implements IDisposable
         Do
             If EventItem.WaitOne(SleepMilliseconds) Then Return True
             MELRADEX_DoEvents()
-        Loop Until HighResTimer() >= EndHires
+        Loop Until millisecondsTimeout <> Timeout.Infinite AndAlso HighResTimer() >= EndHires
         Return False
 
     End Function
@@ -735,7 +735,7 @@ Partial Public Class MELRADEXCommon : Implements IDisposable
             ' convention of MELRADEX_ErrAttach.
             ErrNum = Abs(Number) And &HFFFF
         Else
-            ErrNum = -1
+            ErrNum = 0
         End If
 
         ErrDescription = DecodeAPIError(ErrNum)
@@ -873,7 +873,7 @@ Partial Public Class MELRADEXCommon : Implements IDisposable
         ArrayRet = New String() {}
         Pos = 1
 
-        Do While Pos < BufferSize \ 2
+        Do While Pos <= BufferSize
             NPos = InStr(Pos, StrBuffer, vbNullChar)
             ' Stops at an empty string (two nulls in a row) or when no further null is found; an
             ' empty buffer gives an empty array, not Nothing.
