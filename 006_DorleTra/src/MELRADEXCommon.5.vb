@@ -318,19 +318,20 @@ Partial Public Class MELRADEXCommon : Implements IDisposable
         Try
             StackFrameNumber = MELRADEX_RoutinePush("MELRADEXCommon.ReplaceFileContents", -2)
 
-            Dim Stream As New System.IO.FileStream(Path, IO.FileMode.OpenOrCreate, IO.FileAccess.Write)
-            ' OpenOrCreate does not truncate, so SetLength(0) is what removes old content longer
-            ' than the new. The file is emptied before encoding, so if GetBytes throws (this
-            ' default encoder throws on invalid surrogates) the file is left empty.
-            Stream.SetLength(0)
-            Stream.Seek(0, IO.SeekOrigin.Begin)
+            Using Stream As New System.IO.FileStream(Path, IO.FileMode.OpenOrCreate, IO.FileAccess.Write)
+                ' OpenOrCreate does not truncate, so SetLength(0) is what removes old content longer
+                ' than the new. The file is emptied before encoding, so if GetBytes throws (this
+                ' default encoder throws on invalid surrogates) the file is left empty.
+                Stream.SetLength(0)
+                Stream.Seek(0, IO.SeekOrigin.Begin)
 
-            If Encoding Is Nothing Then
-                Encoding = New System.Text.UTF8Encoding(True, True)
-            End If
-            Dim Buffer() As Byte = Encoding.GetBytes(NewContent)
-            Stream.Write(Buffer, 0, CInt(Buffer.Length))
-            Stream.Close()
+                If Encoding Is Nothing Then
+                    Encoding = New System.Text.UTF8Encoding(True, True)
+                End If
+                Dim Buffer() As Byte = Encoding.GetBytes(NewContent)
+                Stream.Write(Buffer, 0, CInt(Buffer.Length))
+                Stream.Close()
+            End Using
 
         Catch Ex As Exception
             MELRADEXMsgManager4.MELRADEX_AssertErrAttach(Ex, "", "")
