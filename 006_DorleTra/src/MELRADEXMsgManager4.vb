@@ -215,6 +215,7 @@ Friend Module MELRADEXMsgManager4
             ' Support Inserts' for SureSync LockDown and Commander messages retained from the past.
             Dim i As Integer = 0
             Dim MELRADEX_MsgAppended As String = ""
+            Dim MELRADEX_MsgEngAppended As String = ""
             Dim tmp As String
             ' Fallback when the text has stray braces: each "{i}" is replaced literally, and any
             ' insert whose placeholder is absent is appended instead.
@@ -222,7 +223,7 @@ Friend Module MELRADEXMsgManager4
                 tmp = Replace(MELRADEX_Msg, "{" & i & "}", insertStr)
                 If tmp = MELRADEX_Msg Then
                     ' SureSync LockDown message 1001: Replace() does not insert any string because placeholder,{0}, {1}, ..., does not exist.
-                    MELRADEX_MsgAppended &= " " & tmp
+                    MELRADEX_MsgAppended &= " " & insertStr
                 Else
                     MELRADEX_Msg = tmp
                 End If
@@ -230,7 +231,7 @@ Friend Module MELRADEXMsgManager4
                     tmp = Replace(MELRADEX_MsgEng, "{" & i & "}", insertStr)
                     If tmp = MELRADEX_MsgEng Then
                         ' SureSync LockDown message 1001: Replace() does not insert any string because placeholder,{0}, {1}, ..., does not exist.
-                        MELRADEX_MsgAppended &= " " & tmp
+                        MELRADEX_MsgEngAppended &= " " & insertStr
                     Else
                         MELRADEX_MsgEng = tmp
                     End If
@@ -240,7 +241,7 @@ Friend Module MELRADEXMsgManager4
 
             MELRADEX_Msg &= MELRADEX_MsgAppended
             If Len(MELRADEX_MsgEng) > 0 Then
-                MELRADEX_MsgEng &= MELRADEX_MsgAppended
+                MELRADEX_MsgEng &= MELRADEX_MsgEngAppended
             End If
 
         Catch ex As System.Resources.MissingManifestResourceException
@@ -398,9 +399,8 @@ Friend Module MELRADEXMsgManager4
                 ' Not initialized, set a default value.
                 m_DefaultTransactionTimeout = New TimeSpan(0, 0, 120)
 
-                ' Reads the field directly, so a MELRADEXCommon instance must exist before the
-                ' first read.
-                If m_cMELRADEX.DebugMode Then
+                ' Reads the field directly, so the read never creates the MELRADEXCommon instance.
+                If m_cMELRADEX IsNot Nothing AndAlso m_cMELRADEX.DebugMode Then
                     m_DefaultTransactionTimeout = New TimeSpan(0, 30, 0)
                 End If
             End If
