@@ -74,7 +74,7 @@ Imports System.ServiceModel
 			ReDim tmpDBInfo.PermissionsGranted(UBound(PermissionsGroups))
 			Array.Copy(PermissionsGroups, tmpDBInfo.PermissionsGroups, PermissionsGroups.Length)
 			If PermissionsGranted IsNot Nothing Then
-				For indx As Integer = 0 To PermissionsGranted.Length - 1
+				For indx As Integer = 0 To Math.Min(PermissionsGranted.Length, PermissionsGroups.Length) - 1
 					tmpDBInfo.PermissionsGranted(indx) = PermissionsGranted(indx)
 				Next
 			End If
