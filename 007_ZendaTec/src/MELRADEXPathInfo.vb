@@ -259,7 +259,7 @@ Public Class MELRADEXPathInfo
       End If
 
       'Drop a trailing separator from the root path, if available.
-      If (m_RootPathLen > 0) AndAlso (m_FullPath.Chars(m_RootPathLen - 1) = m_PathSeparator) Then ' Skip separator
+      If (m_RootPathLen > m_FullPath.Length) OrElse ((m_RootPathLen > 0) AndAlso (m_FullPath.Chars(m_RootPathLen - 1) = m_PathSeparator)) Then ' Skip separator
         m_RootPathLen -= 1
       End If
     End Set
@@ -281,8 +281,8 @@ Public Class MELRADEXPathInfo
       If ConvertDFS AndAlso m_TestedDFS = False Then
         SetDFSRoot()
       End If
-      ' The value is cached. Only the FullPath setter clears it, so a later DFS change does not
-      ' rebuild it.
+      ' The value is cached. The FullPath setter and a DFS change clear it, so it is rebuilt
+      ' here when needed.
       If (Len(m_InternalPath) = 0) Then
         If (m_IsURL = True) Then
           m_InternalPath = m_FullPath
@@ -645,6 +645,20 @@ Public Class MELRADEXPathInfo
         End If
         ' The DFS path is replaced by the physical one, e.g. "\\srv\share\a".
         m_FullPath = m_UNCPath
+        m_InternalPath = ""
+        m_IdxShare = m_FullPath.IndexOf(m_PathSeparator, 2)
+        m_IdxDirectory = m_DriveOrShare.Length
+        m_IdxFileName = m_FullPath.LastIndexOf(m_PathSeparator)
+        If (m_IdxFileName = -1) OrElse (m_IdxFileName < m_IdxDirectory) Then
+          m_IdxFileName = m_FullPath.Length
+          m_IdxFileExt = m_FullPath.Length
+        Else
+          m_IdxFileName += 1
+          m_IdxFileExt = m_FullPath.LastIndexOf(".")
+          If (m_IdxFileExt = -1) OrElse (m_IdxFileExt < m_IdxFileName) Then
+            m_IdxFileExt = m_FullPath.Length
+          End If
+        End If
       End If
       NetApiBufferFree(ppInfo)
     End If
