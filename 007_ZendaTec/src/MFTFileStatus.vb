@@ -19,8 +19,7 @@ Public Class MFTFileStatus
         ' ActionsQueued dictionary and its entries.
         Clone = MemberwiseClone()
         With Clone
-            If ActionsQueued IsNot Nothing AndAlso
-                ActionsQueued.Count > 0 Then
+            If ActionsQueued IsNot Nothing Then
                 .ActionsQueued = New Dictionary(Of Byte, MFTActionsQueued)
                 For Each _mftaq As MFTActionsQueued In ActionsQueued.Values
                     ' Keys are rebuilt from each entry's Priority, so two entries with the same
