@@ -125,7 +125,7 @@ Public Class SPISQLServer
         End Get
         Set(ByVal Value As String)
             If String.Compare(m_Version, Trim(Value), True) <> 0 Then
-                m_Version = Value
+                m_Version = Trim(Value)
                 OnPropertyChanged("Version")
             End If
         End Set
