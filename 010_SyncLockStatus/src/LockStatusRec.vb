@@ -118,7 +118,7 @@ Implements INotifyPropertyChanged
 
   Public ReadOnly Property MyAccessBlocked() As Boolean
     Get
-      Return ((_BlockedUsersUppercase IsNot Nothing) AndAlso (_BlockedUsersUppercase.Length <> 0))
+      Return ((_BlockedUsersUppercase IsNot Nothing) AndAlso (Array.IndexOf(_BlockedUsersUppercase, (Environment.UserDomainName & "\" & Environment.UserName).ToUpperInvariant()) >= 0))
     End Get
   End Property
 
