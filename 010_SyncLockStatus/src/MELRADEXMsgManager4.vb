@@ -164,18 +164,19 @@ Module MELRADEXMsgManager4
       ' text substitution.
       Dim NumericInsert As Integer = 0
       Dim SuffixMsg As String = ""
+      Dim EnglishSuffixMsg As String = ""
       Dim NewMsg As String
       For Each Insert As String In Inserts
         NewMsg = Replace(Msg, "{" & NumericInsert & "}", Insert)
         If NewMsg = Msg Then
-          SuffixMsg &= " " & NewMsg
+          SuffixMsg &= " " & Insert
         Else
           Msg = NewMsg
         End If
         If Len(EnglishMsg) > 0 Then
           NewMsg = Replace(EnglishMsg, "{" & NumericInsert & "}", Insert)
           If NewMsg = EnglishMsg Then
-            SuffixMsg &= " " & NewMsg
+            EnglishSuffixMsg &= " " & Insert
           Else
             EnglishMsg = NewMsg
           End If
@@ -184,7 +185,7 @@ Module MELRADEXMsgManager4
       Next
       Msg &= SuffixMsg
       If Len(EnglishMsg) > 0 Then
-        EnglishMsg &= SuffixMsg
+        EnglishMsg &= EnglishSuffixMsg
       End If
     Catch Except As System.Resources.MissingManifestResourceException
       If (IsMELRADEXCommonInitialized) Then MELRADEX_AssertErrAttach(Except)
@@ -304,7 +305,7 @@ Module MELRADEXMsgManager4
       If m_DefaultTransactionTimeout.ticks = 0 Then
         m_DefaultTransactionTimeout = New System.TimeSpan(0, 0, 120) '2 minutes
 
-        If m_cMelradex.DebugMode Then
+        If m_cMELRADEX IsNot Nothing AndAlso m_cMELRADEX.DebugMode Then
           m_DefaultTransactionTimeout = New System.TimeSpan(0, 30, 0) '30 minutes
         End If
       End If
