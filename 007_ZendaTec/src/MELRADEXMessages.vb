@@ -73,9 +73,8 @@ Public Class MFTServerStatus
     Public Function Clone() As MFTServerStatus
         Dim aCopy As MFTServerStatus = Me.MemberwiseClone
         With aCopy
-            ' A Nothing or empty dictionary is not replaced, so the copy refers to the same
-            ' instance as the original.
-            If ActionsQueued IsNot Nothing AndAlso ActionsQueued.Count > 0 Then
+            ' The copy gets its own dictionary, even when the original's is empty.
+            If ActionsQueued IsNot Nothing Then
                 .ActionsQueued = New Dictionary(Of Byte, MFTActionsQueued)
                 For Each v In ActionsQueued.Values
                     ' The copy is keyed by each entry's Priority, not by its original key; two
@@ -229,11 +228,10 @@ Public Class MFTVolStats
     Public Function Clone() As MFTVolStats
         Dim aCopy As MFTVolStats = Me.MemberwiseClone
         With aCopy
-            If ActionsQueued IsNot Nothing AndAlso ActionsQueued.Count > 0 Then
+            If ActionsQueued IsNot Nothing Then
                 .ActionsQueued = New Dictionary(Of Byte, MFTActionsQueued)
                 ' The copy is keyed by each entry's Priority, not by its original key; two
-                ' entries with the same Priority make Add throw ArgumentException. A Nothing
-                ' or empty dictionary stays shared with the original.
+                ' entries with the same Priority make Add throw ArgumentException.
                 For Each v In ActionsQueued.Values
                     .ActionsQueued.Add(v.Priority, v.Clone)
                 Next
