@@ -123,6 +123,9 @@ Public Class DorleTraTests
     Assert.InRange(Common.MELRADEX_TimerValue() - Start, 50.0, 5000.0)
     Assert.True(MELRADEXCommon.EnabledEventWait(New ManualResetEvent(True), 1000))
     Assert.False(MELRADEXCommon.EnabledEventWait(New ManualResetEvent(False), 100, 20))
+    Dim SetLater As New ManualResetEvent(False)
+    Threading.Tasks.Task.Delay(200).ContinueWith(Sub(T) SetLater.Set())
+    Assert.True(MELRADEXCommon.EnabledEventWait(SetLater))
   End Sub
 
   <Fact>
@@ -131,6 +134,8 @@ Public Class DorleTraTests
     Dim Target As String = Path.Combine(Folder, "a.txt")
     Common.ReplaceFileContents(Target, "12345")
     Assert.Equal("12345", File.ReadAllText(Target))
+    Assert.ThrowsAny(Of Exception)(Sub() Common.ReplaceFileContents(Target, ChrW(&HD800)))
+    Common.ReplaceFileContents(Target, "12345")
     Assert.Equal(5L, Common.MELRADEX_BytesInFolder(Folder))
     Common.MoveFileWithRetry(Target, Path.Combine(Folder, "b.txt"))
     MELRADEXCommon.DeleteFileIfExists(Path.Combine(Folder, "b.txt"))

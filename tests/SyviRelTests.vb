@@ -78,6 +78,12 @@ Public Class SyviRelTests
       Dim Rows As DataTable = Nothing
       Db.FillDataTable("SELECT Id, Name FROM Items WHERE Id = @Id", Rows, , , {10}, {"@Id"})
       Assert.Equal("ten", Rows.Rows(0)("Name"))
+      Assert.Equal(1, Db.ExecuteCmd("INSERT INTO Items (Id, Name) VALUES (@Id, @Name)", , , {11, Nothing}, {"@Id", "@Name"}))
+      Db.ExecutePreparedCmd("SELECT Name FROM Items WHERE Id = @Id", , , , {11}, {"@Id"}, Name, True)
+      Assert.IsType(Of DBNull)(Name)
+      Dim Key As Object = Nothing
+      Db.ExecutePreparedCmd("SELECT @Key", , , , {9000000000000000001L}, {"@Key"}, Key, True)
+      Assert.Equal(9000000000000000001L, CLng(Key))
     End Using
   End Sub
 

@@ -72,6 +72,7 @@ Public Class ZendaTecTests
     Dim Local As String = "\\" & DorleTra.MachineName.LocalMachine.ComputerName & "\docs\a.txt"
     Assert.Equal(Local, New MELRADEXPathInfo(Local).LocalPath())
     Assert.Equal("Z:\dir\f", New MELRADEXPathInfo("Z:\dir\f", SetUNCPath:=True).UNCPath)
+    Assert.Equal("C:\root", New MELRADEXPathInfo("C:\root\", RootPathLength:=8).RootPath)
   End Sub
 
   ' Z5: a find-data entry takes name, size and times; FixZone moves the times by the zone offset, ConvertToUTC to UTC.
