@@ -8,7 +8,7 @@ Imports ZendaTec
 ''' <summary>In the status bus's collection: its handlers are shared by the whole process.</summary>
 <Collection("MELRADEXStatusBus")> Public Class ClientLibTests
 
-    <Fact> Public Sub C1_ConfigIsWrittenAndReadBack()
+    <Fact> Public Sub ConfigIsWrittenAndReadBack()
         Dim File = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString(), "Config.xml")
         Dim Config As New MELRADEXComConfig(TestCommon.Instance, File)
         Dim Box = Config.FindOrCreateServiceConfig("Box1", "box1.lan", AgentConfig_Flags.Source, BindingTypes.GUI_SERVICE, EncryptionTypes.UseDefault, 9100, Server_ServiceConfigsFlags.ManualAdd)
@@ -29,7 +29,7 @@ Imports ZendaTec
         IO.Directory.Delete(IO.Path.GetDirectoryName(File), True)
     End Sub
 
-    <Fact> Public Sub C2_SubscriptionBringsLockStatusesToTheEvent()
+    <Fact> Public Sub SubscriptionBringsLockStatusesToTheEvent()
         Using StandIn = WcfServices.WcfStandIn.Start()
             Dim Config As New MELRADEXComConfig(TestCommon.Instance, IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString() & ".xml"))
             Config.FindOrCreateServiceConfig("Sched1", StandIn.StatusAddress.Uri.Host, , , , StandIn.StatusAddress.Uri.Port)
@@ -48,14 +48,14 @@ Imports ZendaTec
         End Using
     End Sub
 
-    <Fact> Public Sub C1_NewComputerListsItsConnectionOnce()
+    <Fact> Public Sub NewComputerListsItsConnectionOnce()
         Dim Box = New MELRADEXComConfig(TestCommon.Instance, IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString() & ".xml")).FindOrCreateServiceConfig("Box3", "box3.lan")
         Assert.Equal({"box3.lan"}, Box.DestinationConfigs.Select(Function(c) c.AccessName))
         Box.DeleteConnection(Box.DestinationConfigs(0).AgentConfigId)
         Assert.Empty(Box.DestinationConfigs)
     End Sub
 
-    <Fact> Public Sub C2_UnreachableServiceIsOneLostConnection()
+    <Fact> Public Sub UnreachableServiceIsOneLostConnection()
         Dim Free As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
         Free.Start()
         Free.Stop()
@@ -71,7 +71,7 @@ Imports ZendaTec
         Assert.Equal(1, Lost)
     End Sub
 
-    <Fact> Public Sub K3_LostConnectionComesBackByItself()
+    <Fact> Public Sub LostConnectionComesBackByItself()
         ComServiceSet.AnnouncementSeconds = 1
         Using StandIn = WcfServices.WcfStandIn.Start(), Host As New ServiceHost(StandIn.Status)
             Dim Config As New MELRADEXComConfig(TestCommon.Instance, IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString() & ".xml"))

@@ -11,7 +11,7 @@ Public Class DalvaTixTests
         Return StandIn
     End Function
 
-    <Fact> Public Sub L1_ProductLeadsToItsLicencesAndActivations()
+    <Fact> Public Sub ProductLeadsToItsLicencesAndActivations()
         Dim Db As New DBLicense()
         Dim Now As Date = Date.Now
         Dim Product = Db.Products.AddProductsRow(Guid.NewGuid(), 11, "P", "Product", "PN", 30, True, False, False, False, True, 0, "", "", "", "me", Now, "me", Now)
@@ -24,7 +24,7 @@ Public Class DalvaTixTests
         Assert.Single(CType(Db.Copy(), DBLicense).Licenses.FindByLicenseId(Licence.LicenseId).GetActivationsRows())
     End Sub
 
-    <Fact> Public Sub L2_LatestVersionIsRefusedByTheLicenceService()
+    <Fact> Public Sub LatestVersionIsRefusedByTheLicenceService()
         Using StandIn As LicenseService.LicenseServiceStandIn = StartLicenceService(),
               Licence As New MELRADEXLicense(TestCommon.Instance)
             Dim NewVersionAvailable As Boolean
@@ -33,12 +33,12 @@ Public Class DalvaTixTests
         End Using
     End Sub
 
-    <Fact> Public Sub L3_StoredRegisterDecrypts()
+    <Fact> Public Sub StoredRegisterDecrypts()
         Assert.Equal("sa", MELRADEXCrypto.Symmetric.TranslateFrom("AAECAwQFBgcICQoLDA0OD2UrLJfEi24dBNkvJGM8VnI=", 1))
         Assert.ThrowsAny(Of Security.Cryptography.CryptographicException)(Function() MELRADEXCrypto.Symmetric.TranslateFrom("AAECAwQFBgcICQoLDA0OD2UrLJfEi24dBNkvJGM8VnI=", 2))
     End Sub
 
-    <Fact> Public Sub L4_VersionAnswerTravels()
+    <Fact> Public Sub VersionAnswerTravels()
         Dim Info As New ProductVersionInfo With {.MajorVersion = 5, .MinorVersion = 1, .CurrentVersionString = "5.1", .Flags = ProductVersionInfo.ProductVersionInfo_Flags.InternalBuild}
         Dim Serializer As New Runtime.Serialization.DataContractSerializer(GetType(ProductVersionInfo))
         Using Stream As New IO.MemoryStream()

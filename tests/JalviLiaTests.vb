@@ -40,7 +40,7 @@ Public Class JalviLiaTests
     T.SaveReadStatistics(Common, Bytes, M, Nothing, LogDetailLevels.None)
   End Sub
 
-  ' T1: a limit set per machine or per job holds back-to-back writes to it (5 x 43,192 B on the wire at 500 B/ms
+  ' A limit set per machine or per job holds back-to-back writes to it (5 x 43,192 B on the wire at 500 B/ms
   ' need at least 4 x 86 ms), the writer's sleep counted as part of each write.
   <Fact>
   Public Sub LimitsHoldBackToBackWrites()
@@ -56,7 +56,7 @@ Public Class JalviLiaTests
     Next
   End Sub
 
-  ' T2: writes, reads and stream writes are counted for the job with the wire overhead (+114 B per 1,460 B).
+  ' Writes, reads and stream writes are counted for the job with the wire overhead (+114 B per 1,460 B).
   <Fact>
   Public Sub TrafficIsCounted()
     Dim T As New Throttle, JobId As Guid = Guid.NewGuid, TaskId As Guid = Guid.NewGuid
@@ -67,7 +67,7 @@ Public Class JalviLiaTests
     Assert.Equal({2L, 1114L + 3342L, 500L + 3342L, 1L, 1114L}, {S.WriteCount, S.WriteEncodedBytes, S.WriteDataBytes, S.ReadCount, S.ReadEncodedBytes})
   End Sub
 
-  ' T3: the same traffic read per task, per machine and for the whole system; an unknown job reads as nothing.
+  ' The same traffic read per task, per machine and for the whole system; an unknown job reads as nothing.
   <Fact>
   Public Sub StatisticsPerTaskMachineAndSystem()
     Dim T As New Throttle, JobId As Guid = Guid.NewGuid, TaskId As Guid = Guid.NewGuid
@@ -83,7 +83,7 @@ Public Class JalviLiaTests
     Assert.Equal(0L, T(Guid.NewGuid, Common).WriteCount)
   End Sub
 
-  ' T4: the program's one throttle; its 1 s timer turns a timed block (a large write to a machine with a share-of-net
+  ' The program's one throttle; its 1 s timer turns a timed block (a large write to a machine with a share-of-net
   ' limit, acknowledged by a read) into the machine's current rate; released jobs and tasks read as nothing.
   <Fact>
   Public Sub LifeCycleTimerAndRelease()

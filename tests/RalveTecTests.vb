@@ -19,7 +19,7 @@ Imports ZendaTec
     Return Got.Task.Result
   End Function
 
-  ' R1: a file-IO request comes back through FileIOResponse; a copy-block ping through CallbackPingCopyBlockTask.
+  ' A file-IO request comes back through FileIOResponse; a copy-block ping through CallbackPingCopyBlockTask.
   <Fact>
   Public Sub FileIOBusCallsAndCallbacks()
     Dim P As IFileIOService = Proxy(Of IFileIOService)(SPIIOBus.CallbackFileIO, Server.FileIOAddress)
@@ -39,7 +39,7 @@ Imports ZendaTec
     Assert.Equal(TaskId, Arrived(Ping))
   End Sub
 
-  ' R2: a lock list sent comes back through CallbackLockList.
+  ' A lock list sent comes back through CallbackLockList.
   <Fact>
   Public Sub JrnlBusLockListComesBack()
     Dim P As ISPIFileJrnl = Proxy(Of ISPIFileJrnl)(MELRADEXJrnlBus.CallbackJrnl, Server.JrnlAddress)
@@ -54,7 +54,7 @@ Imports ZendaTec
     Assert.Equal("a.txt", Back.Locks.Single().FileName)
   End Sub
 
-  ' R3: published status reaches the subscriber as a package; a command and its completion come back; configuration kept.
+  ' Published status reaches the subscriber as a package; a command and its completion come back; configuration kept.
   <Fact>
   Public Sub StatusBusPublishCommandsAndConfiguration()
     Dim P As ISPIStatus = Proxy(Of ISPIStatus)(MELRADEXStatusBus.CallbackStatus, Server.StatusAddress)

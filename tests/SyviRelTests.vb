@@ -41,7 +41,7 @@ Public Class SyviRelTests
   End Function
 
   <Fact>
-  Public Sub S1_ConnectionInfoFileConnects()
+  Public Sub ConnectionInfoFileConnects()
     Dim InfoFolder As String = Path.Combine(Folder, "info") & Path.DirectorySeparatorChar
     Using Writer As New MELRADEXAdoNet(TestCommon.Instance)
       Writer.Register1 = Register("sa", 1) : Writer.Register2 = Register("sa", 2)
@@ -57,7 +57,7 @@ Public Class SyviRelTests
   End Sub
 
   <Fact>
-  Public Sub S2_OpensAndClosesKeepingTheCallersTimeout()
+  Public Sub OpensAndClosesKeepingTheCallersTimeout()
     Using Db As MELRADEXAdoNet = Open(";Connect Timeout=7")
       Dim Opened As Boolean
       Assert.Equal(0, Db.OpenDatabase("", Opened))
@@ -69,7 +69,7 @@ Public Class SyviRelTests
   End Sub
 
   <Fact>
-  Public Sub S3_RunsSql()
+  Public Sub RunsSql()
     Using Db As MELRADEXAdoNet = Open()
       Assert.Equal(1, Db.ExecuteCmd("INSERT INTO Items (Id, Name) VALUES (@Id, @Name)", , , {10, "ten"}, {"@Id", "@Name"}))
       Dim Name As Object = Nothing
@@ -88,22 +88,22 @@ Public Class SyviRelTests
   End Sub
 
   <Fact>
-  Public Sub S4_ControlValuesKeepEachType()
+  Public Sub ControlValuesKeepEachType()
     Using Db As MELRADEXAdoNet = Open()
       Dim Day As Date = #1/2/2020 3:04:05 AM#
-      Assert.True(Db.ControlValueSet("S4.Text", "abc") And Db.ControlValueSet("S4.Int", 42) And Db.ControlValueSet("S4.Flag", True) And
-                  Db.ControlValueSet("S4.Date", Day) And Db.ControlValueSet("S4.Float", 1.5) And Db.ControlValueSet("S4.Money", 12.25D) And
-                  Db.ControlValueSet("S4.Long", 8589934591L) And Db.ControlValueSet("S4.Int", 43))
-      Assert.Equal("abc", Db.ControlValueGet("S4.Text", ""))
-      Assert.Equal(43, Db.ControlValueGet("S4.Int", 0))
-      Assert.True(Db.ControlValueGet("S4.Flag", False))
-      Assert.Equal(Day, Db.ControlValueGet("S4.Date", Date.MinValue))
-      Assert.Equal(1.5, Db.ControlValueGet("S4.Float", 0.0))
-      Assert.Equal(12.25D, Db.ControlValueGet("S4.Money", 0D))
-      Assert.Equal(8589934591L, Db.ControlValueGet("S4.Long", 0L))
-      Assert.Equal(7, Db.ControlValueGet("S4.Missing", 7))
+      Assert.True(Db.ControlValueSet("EachType.Text", "abc") And Db.ControlValueSet("EachType.Int", 42) And Db.ControlValueSet("EachType.Flag", True) And
+                  Db.ControlValueSet("EachType.Date", Day) And Db.ControlValueSet("EachType.Float", 1.5) And Db.ControlValueSet("EachType.Money", 12.25D) And
+                  Db.ControlValueSet("EachType.Long", 8589934591L) And Db.ControlValueSet("EachType.Int", 43))
+      Assert.Equal("abc", Db.ControlValueGet("EachType.Text", ""))
+      Assert.Equal(43, Db.ControlValueGet("EachType.Int", 0))
+      Assert.True(Db.ControlValueGet("EachType.Flag", False))
+      Assert.Equal(Day, Db.ControlValueGet("EachType.Date", Date.MinValue))
+      Assert.Equal(1.5, Db.ControlValueGet("EachType.Float", 0.0))
+      Assert.Equal(12.25D, Db.ControlValueGet("EachType.Money", 0D))
+      Assert.Equal(8589934591L, Db.ControlValueGet("EachType.Long", 0L))
+      Assert.Equal(7, Db.ControlValueGet("EachType.Missing", 7))
       Dim Original As Integer = 1
-      Assert.False(Db.ControlValueSet("S4.Int", 44, Original))
+      Assert.False(Db.ControlValueSet("EachType.Int", 44, Original))
       Assert.Equal(43, Original)
     End Using
   End Sub
@@ -120,15 +120,15 @@ Public Class SyviRelTests
   End Sub
 
   <Fact>
-  Public Sub S5_SequenceNumbersComeInBlocks()
+  Public Sub SequenceNumbersComeInBlocks()
     Using Db As MELRADEXAdoNet = Open()
       Dim NextNum, EndOfRange As Integer
-      Assert.Equal(1, Db.ControlNumIncrement("S5.Seq", 10, False, NextNum, EndOfRange))
+      Assert.Equal(1, Db.ControlNumIncrement("Blocks.Seq", 10, False, NextNum, EndOfRange))
       Assert.Equal(10, EndOfRange)
-      Assert.Equal(2, Db.ControlNumIncrement("S5.Seq", 10, False, NextNum, EndOfRange))
-      Assert.Equal(11, Db.ControlNumIncrement("S5.Seq", 10))
-      Assert.Equal(1D, Db.ControlNumIncrementDec("S5.Dec", 5D))
-      Assert.Equal(6D, Db.ControlNumIncrementDec("S5.Dec", 5D))
+      Assert.Equal(2, Db.ControlNumIncrement("Blocks.Seq", 10, False, NextNum, EndOfRange))
+      Assert.Equal(11, Db.ControlNumIncrement("Blocks.Seq", 10))
+      Assert.Equal(1D, Db.ControlNumIncrementDec("Blocks.Dec", 5D))
+      Assert.Equal(6D, Db.ControlNumIncrementDec("Blocks.Dec", 5D))
       Assert.Equal(1244, Db.CheckDigitMod11Next(1236))
     End Using
   End Sub
@@ -144,20 +144,20 @@ Public Class SyviRelTests
   End Sub
 
   <Fact>
-  Public Sub S6_NestedTransactionsCommitAndRollBack()
+  Public Sub NestedTransactionsCommitAndRollBack()
     Using Db As MELRADEXAdoNet = Open()
       Db.BeginTransaction()
-      Db.ControlValueSet("S6.Kept", 1)
+      Db.ControlValueSet("Nested.Kept", 1)
       Db.BeginTransaction()
       Assert.Equal(2, Db.TransactionNestingLevel)
       Db.CommitTransaction(True)
       Assert.True(LockFree(Db), "ClassLock still held after CommitTransaction(True)")
       Db.BeginTransaction()
-      Db.ControlValueSet("S6.Dropped", 1)
+      Db.ControlValueSet("Nested.Dropped", 1)
       Db.RollbackTransaction()
       Assert.Equal(0, Db.TransactionNestingLevel)
-      Assert.Equal(1, Db.ControlValueGet("S6.Kept", 0))
-      Assert.Equal(0, Db.ControlValueGet("S6.Dropped", 0))
+      Assert.Equal(1, Db.ControlValueGet("Nested.Kept", 0))
+      Assert.Equal(0, Db.ControlValueGet("Nested.Dropped", 0))
     End Using
   End Sub
 
@@ -193,7 +193,7 @@ Public Class SyviRelTests
   End Sub
 
   <Fact>
-  Public Sub S7_DataAdapterSyncsATable()
+  Public Sub DataAdapterSyncsATable()
     Using Db As MELRADEXAdoNet = Open()
       Db.ExecuteCmd("INSERT INTO Items (Id, Name) VALUES (@Id, @Name)", , , {1, "one"}, {"@Id", "@Name"})
       Dim Items As New DataTable("Items"), Adapter As SqlDataAdapter = Nothing
@@ -209,7 +209,7 @@ Public Class SyviRelTests
   End Sub
 
   <Fact>
-  Public Sub S8_SqlDialectHelpers()
+  Public Sub SqlDialectHelpers()
     Using Db As MELRADEXAdoNet = Open()
       Assert.Equal("Name = N'O''Brien'", Db.FormatSQLCommands("Name = <N>'<1>'", {"O'Brien"}))
       Assert.Equal("a%b_", Db.SqlLike("a*b?"))
@@ -219,7 +219,7 @@ Public Class SyviRelTests
   End Sub
 
   <Fact>
-  Public Sub S9_CopiesAndDiagnostics()
+  Public Sub CopiesAndDiagnostics()
     Dim Source As New DataTable("T")
     Source.Columns.Add("A", GetType(Integer))
     Source.Rows.Add(1) : Source.Rows.Add(2) : Source.AcceptChanges() : Source.Rows(1).Delete()

@@ -11,7 +11,7 @@ End Class
 
 <Collection("ProcessTimeZone")>
 Public Class ZendaTecTests
-  ' Z2: a package larger than the budget drains in chunks; the last one says EndOfReply and nothing is lost.
+  ' A package larger than the budget drains in chunks; the last one says EndOfReply and nothing is lost.
   <Fact>
   Public Sub StatusPackageDrainsInChunks()
     Dim Pkg As New MFTFileStatusPkg With {.CompletedActions = New List(Of MFTCompletedAction)}
@@ -26,7 +26,7 @@ Public Class ZendaTecTests
     Assert.Equal(10, Moved)
   End Sub
 
-  ' Z2: the lock that does not fit is not charged, so a later part still fits in the same chunk.
+  ' The lock that does not fit is not charged, so a later part still fits in the same chunk.
   <Fact>
   Public Sub LockChunksLeaveRoomForLaterParts()
     Dim L As Integer = New LockStatus().ClassSize
@@ -43,7 +43,7 @@ Public Class ZendaTecTests
     Assert.NotNull(PubChunk.QueuedForRetry)
   End Sub
 
-  ' Z3: a task request clones with its own paths, keeps its chain, and sorts by request order.
+  ' A task request clones with its own paths, keeps its chain, and sorts by request order.
   <Fact>
   Public Sub FileTaskRequestClonesAndSorts()
     Dim T As New FileTaskRequest(1) With {.Subfolder = "Reports\", .RequestOrder = 9, .WhenToProcess = #1/1/2020#}
@@ -60,7 +60,7 @@ Public Class ZendaTecTests
     Assert.Contains("a.txt", T.ToString())
   End Sub
 
-  ' Z4: a UNC path is parsed; with no network here the server name, local path and DFS fall back to the path itself.
+  ' A UNC path is parsed; with no network here the server name, local path and DFS fall back to the path itself.
   <Fact>
   Public Sub PathInfoParsesAndResolves()
     Dim P As New MELRADEXPathInfo("\\srv\share\dir\file.txt", SetServerName:=True)
@@ -75,7 +75,7 @@ Public Class ZendaTecTests
     Assert.Equal("C:\root", New MELRADEXPathInfo("C:\root\", RootPathLength:=8).RootPath)
   End Sub
 
-  ' Z5: a find-data entry takes name, size and times; FixZone moves the times by the zone offset, ConvertToUTC to UTC.
+  ' A find-data entry takes name, size and times; FixZone moves the times by the zone offset, ConvertToUTC to UTC.
   <Fact>
   Public Sub FindDataTakesEntryAndFixesZone()
     Dim Ft As Long = New Date(2020, 1, 1).ToFileTimeUtc()
@@ -101,7 +101,7 @@ Public Class ZendaTecTests
     End Try
   End Sub
 
-  ' Z6: matching parts drop out of SecInfo, and the SACL section does not repeat the DACL-defaulted note.
+  ' Matching parts drop out of SecInfo, and the SACL section does not repeat the DACL-defaulted note.
   <Fact>
   Public Sub SecurityDescriptorsCompareAndTrace()
     Dim A As New CommonSecurityDescriptor(False, False, "O:BAG:BAD:(A;;FA;;;BA)S:(AU;SA;FA;;;WD)")
@@ -119,7 +119,7 @@ Public Class ZendaTecTests
     Assert.Single(Text.Split({"DACL values obtained from defaults."}, StringSplitOptions.None).Skip(1))
   End Sub
 
-  ' Z7: browse nodes build paths from their parents and report rule-state changes.
+  ' Browse nodes build paths from their parents and report rule-state changes.
   <Fact>
   Public Sub BrowseNodesBuildPaths()
     Dim Root As New ShellObject With {.DisplayName = "Server", .ParseName = "C:"}
@@ -132,7 +132,7 @@ Public Class ZendaTecTests
     Assert.Equal("ObjectRuleState", Changed)
   End Sub
 
-  ' Z8: a typed header is read back from a message's headers; a missing one gives the default.
+  ' A typed header is read back from a message's headers; a missing one gives the default.
   <Fact>
   Public Sub MessageHeadersReadBack()
     Dim Msg As Message = Message.CreateMessage(MessageVersion.Soap12WSAddressing10, "Test")
@@ -142,7 +142,7 @@ Public Class ZendaTecTests
     Assert.Equal(Guid.Empty, MELRADEXMsgHeader(Of Guid).ValueFromHeaders(Msg.Headers, "TaskId"))
   End Sub
 
-  ' Z9: contracts round-trip through DataContractSerializer, as their operations send them, and print themselves;
+  ' Contracts round-trip through DataContractSerializer, as their operations send them, and print themselves;
   ' members that share an Order go on the wire by name.
   <Fact>
   Public Sub ContractsSerializeAndPrint()
