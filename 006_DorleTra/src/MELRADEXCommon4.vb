@@ -436,7 +436,7 @@ Partial Public Class MELRADEXCommon
             PathParts.PathType = MELRADEXPathTypes.PathIsFile
             Exit Sub
         Catch ex As Exception
-            Throw New MELRADEXException(Me, ex, 0, "", EventSeverity.Event_Warning, CType(133, EventCategory), "")
+            Throw New MELRADEXException(Me, ex, 0, "", EventSeverity.Event_Warning, EventCategory.Exception, "")
         Finally
             ' Runs on every early Exit Sub as well, so each push is always matched by a pop.
             MELRADEX_RoutinePop(routineId)

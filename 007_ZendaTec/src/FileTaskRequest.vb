@@ -1091,7 +1091,7 @@ Public Class FileTaskRequest
 
     Public Overrides Function ToString() As String
         ' 0 is passed as the detail level.
-        Return ToString(CType(0, MELRADEXEnums.LogDetailLevels))
+        Return ToString(MELRADEXEnums.LogDetailLevels.None)
     End Function
 
     Public Overloads Function ToString(DetailLevel As MELRADEXEnums.LogDetailLevels) As String

@@ -201,7 +201,7 @@ Public Class MELRADEXThrottle
             End If
 
         Catch ex As Exception
-            clsMELRADEX.MELRADEX_ErrAttach(0, "", True, False, -1, False, CType(0, EventSeverity), CType(0, EventCategory), ex, "")
+            clsMELRADEX.MELRADEX_ErrAttach(0, "", True, False, -1, False, EventSeverity.Event_None, EventCategory.None, ex, "")
             Throw
         End Try
     End Sub
@@ -238,7 +238,7 @@ Public Class MELRADEXThrottle
                 End SyncLock
 
             Catch ex As Exception
-                clsMELRADEX.MELRADEX_ErrAttach(0, "", True, False, -1, False, CType(0, EventSeverity), CType(0, EventCategory), ex, "")
+                clsMELRADEX.MELRADEX_ErrAttach(0, "", True, False, -1, False, EventSeverity.Event_None, EventCategory.None, ex, "")
                 Throw
 
             Finally
@@ -290,7 +290,7 @@ Public Class MELRADEXThrottle
             End With
 
         Catch ex As Exception
-            clsMELRADEX.MELRADEX_ErrAttach(0, "", True, False, -1, False, CType(0, EventSeverity), CType(0, EventCategory), ex, "")
+            clsMELRADEX.MELRADEX_ErrAttach(0, "", True, False, -1, False, EventSeverity.Event_None, EventCategory.None, ex, "")
             Throw
         Finally
             clsMELRADEX.MELRADEX_RoutinePop(RoutineLevel)
@@ -329,7 +329,7 @@ Public Class MELRADEXThrottle
                 End SyncLock
 
             Catch ex As Exception
-                clsMELRADEX.MELRADEX_ErrAttach(0, "", True, False, -1, False, CType(0, EventSeverity), CType(0, EventCategory), ex, "")
+                clsMELRADEX.MELRADEX_ErrAttach(0, "", True, False, -1, False, EventSeverity.Event_None, EventCategory.None, ex, "")
                 Throw
 
             Finally
@@ -370,7 +370,7 @@ Public Class MELRADEXThrottle
             End If
 
         Catch ex As Exception
-            clsMELRADEX.MELRADEX_ErrAttach(0, "", True, False, -1, False, CType(0, EventSeverity), CType(0, EventCategory), ex, "")
+            clsMELRADEX.MELRADEX_ErrAttach(0, "", True, False, -1, False, EventSeverity.Event_None, EventCategory.None, ex, "")
             Throw
         End Try
     End Sub
@@ -548,7 +548,7 @@ Public Class MELRADEXThrottle
         Catch ex As Exception
             clsMELRADEX.DebugMode = True
             clsMELRADEX.cMELRADEXLog.LogStart(True, True)
-            clsMELRADEX.MELRADEX_ErrAttach(0, "", True, False, -1, False, CType(0, EventSeverity), CType(0, EventCategory), ex, "")
+            clsMELRADEX.MELRADEX_ErrAttach(0, "", True, False, -1, False, EventSeverity.Event_None, EventCategory.None, ex, "")
             Throw
         End Try
     End Sub
@@ -618,7 +618,7 @@ Public Class MELRADEXThrottle
         Catch ex As Exception
             ' Errors here are logged but not rethrown, so a bad acknowledgement header does not
             ' fail the read that carried it.
-            clsMELRADEX.MELRADEX_ErrAttach(0, "Unexpected error in " & "MELRADEXThrottle.ProcessTimedBlock", True, False, -1, False, CType(0, EventSeverity), CType(0, EventCategory), ex, "")
+            clsMELRADEX.MELRADEX_ErrAttach(0, "Unexpected error in " & "MELRADEXThrottle.ProcessTimedBlock", True, False, -1, False, EventSeverity.Event_None, EventCategory.None, ex, "")
         Finally
             ' Every path clears the pending measurement, so the endpoint can start a new timed
             ' block on a later large write.
@@ -864,7 +864,7 @@ Public Class MELRADEXThrottle
             ' so the failure is recorded.
             clsMELRADEX.DebugMode = True
             clsMELRADEX.cMELRADEXLog.LogStart(True, True)
-            clsMELRADEX.MELRADEX_ErrAttach(0, "", True, False, -1, False, CType(0, EventSeverity), CType(0, EventCategory), ex, "")
+            clsMELRADEX.MELRADEX_ErrAttach(0, "", True, False, -1, False, EventSeverity.Event_None, EventCategory.None, ex, "")
             Throw
         Finally
             Me.TraceMessageHeaders(clsMELRADEX, Message, TraceMsg, LogDetailLevel, "")
@@ -918,7 +918,7 @@ Public Class MELRADEXThrottle
                 TraceMsg.AppendFormat("MELRADEXThrottle.IncrementWriteStreamCounters JobId={0}, TaskId={1}, DestMachine={2}, EncodedBytesWritten={3:n0}", JobId, TaskId, DestMachine, EncodedBytesWritten)
             End If
         Catch ex As Exception
-            clsMELRADEX.MELRADEX_ErrAttach(0, "", True, False, -1, False, CType(0, EventSeverity), CType(0, EventCategory), ex, "")
+            clsMELRADEX.MELRADEX_ErrAttach(0, "", True, False, -1, False, EventSeverity.Event_None, EventCategory.None, ex, "")
             Throw
         End Try
     End Sub
@@ -962,7 +962,7 @@ Public Class MELRADEXThrottle
             End If
 
         Catch ex As Exception
-            clsMELRADEX.MELRADEX_ErrAttach(0, "", True, False, -1, False, CType(0, EventSeverity), CType(0, EventCategory), ex, "")
+            clsMELRADEX.MELRADEX_ErrAttach(0, "", True, False, -1, False, EventSeverity.Event_None, EventCategory.None, ex, "")
             Throw
         End Try
     End Sub
@@ -981,7 +981,7 @@ Public Class MELRADEXThrottle
             End If
 
         Catch ex As Exception
-            clsMELRADEX.MELRADEX_ErrAttach(0, "", True, False, -1, False, CType(0, EventSeverity), CType(0, EventCategory), ex, "")
+            clsMELRADEX.MELRADEX_ErrAttach(0, "", True, False, -1, False, EventSeverity.Event_None, EventCategory.None, ex, "")
             Throw
         End Try
     End Sub
@@ -1306,7 +1306,7 @@ Public Class MELRADEXThrottle
             Me.m_Timer.Start()
 
         Catch ex As Exception
-            Me.m_clsMELRADEX.MELRADEX_ErrAttach(0, "", True, False, -1, False, CType(0, EventSeverity), CType(0, EventCategory), ex, "")
+            Me.m_clsMELRADEX.MELRADEX_ErrAttach(0, "", True, False, -1, False, EventSeverity.Event_None, EventCategory.None, ex, "")
         Finally
             Me.m_clsMELRADEX.MELRADEX_RoutinePop(RoutineLevel)
             Me.m_clsMELRADEX.LogTaskId = OriginalLogTaskId
@@ -1487,7 +1487,7 @@ Public Class MELRADEXThrottle
                 End With
 
             Catch ex As Exception
-                clsMELRADEX.MELRADEX_ErrAttach(0, "", True, False, -1, False, CType(0, EventSeverity), CType(0, EventCategory), ex, "")
+                clsMELRADEX.MELRADEX_ErrAttach(0, "", True, False, -1, False, EventSeverity.Event_None, EventCategory.None, ex, "")
             End Try
         End If
     End Sub

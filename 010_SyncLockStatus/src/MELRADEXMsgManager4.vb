@@ -24,7 +24,7 @@ Module MELRADEXMsgManager4
       ' m_cMELRADEX directly.
       If (m_cMELRADEX Is Nothing) Then
         'This should not happen in a client app. Only for backwards compatibility with applications that have not been converted to clsMELRADEX=cMELRADEX
-        m_cMELRADEX = New MELRADEXCommon("MELRADEX", CType(0, MELRADEXCommon.ProductIds), MELRADEX_ProductVersion(), MELRADEX_AssemblyFileVersion(), False, CType(0, MELRADEXCommon.MELRADEXProgramIds))
+        m_cMELRADEX = New MELRADEXCommon("MELRADEX", MELRADEXCommon.ProductIds.None, MELRADEX_ProductVersion(), MELRADEX_AssemblyFileVersion(), False, MELRADEXCommon.MELRADEXProgramIds.Unknown)
       End If
       Return m_cMELRADEX
     End Get
@@ -268,7 +268,7 @@ Module MELRADEXMsgManager4
     Catch ex As Exception
       ' Reads m_cMELRADEX rather than cMELRADEX, because the cMELRADEX getter calls this while it
       ' builds the instance.
-      If (Not m_cMELRADEX Is Nothing) Then m_cMELRADEX.MELRADEX_ErrAttach(0, "", True, False, -1, False, CType(0, MELRADEXCommon.EventSeverity), CType(0, MELRADEXCommon.EventCategory), ex, "")
+      If (Not m_cMELRADEX Is Nothing) Then m_cMELRADEX.MELRADEX_ErrAttach(0, "", True, False, -1, False, MELRADEXCommon.EventSeverity.Event_None, MELRADEXCommon.EventCategory.None, ex, "")
       MELRADEX_ProductVersion = MELRADEX_Msg(112)
     End Try
   End Function
@@ -277,13 +277,13 @@ Module MELRADEXMsgManager4
     Try
       MELRADEX_AssemblyFileVersion = FileVersionInfo.GetVersionInfo(Reflection.Assembly.GetExecutingAssembly().Location).FileVersion
     Catch ex As Exception
-      If (Not m_cMELRADEX Is Nothing) Then m_cMELRADEX.MELRADEX_ErrAttach(0, "", True, False, -1, False, CType(0, MELRADEXCommon.EventSeverity), CType(0, MELRADEXCommon.EventCategory), ex, "")
+      If (Not m_cMELRADEX Is Nothing) Then m_cMELRADEX.MELRADEX_ErrAttach(0, "", True, False, -1, False, MELRADEXCommon.EventSeverity.Event_None, MELRADEXCommon.EventCategory.None, ex, "")
       MELRADEX_AssemblyFileVersion = ""
     End Try
   End Function
 
   Friend Sub MELRADEX_AssertErrAttach(Exception As Exception, Optional Desc As String = "", Optional Suffix As String = "")
-    cMELRADEX.MELRADEX_ErrAttach(0, Desc, True, False, -1, False, CType(0, MELRADEXCommon.EventSeverity), CType(0, MELRADEXCommon.EventCategory), Exception, Suffix)
+    cMELRADEX.MELRADEX_ErrAttach(0, Desc, True, False, -1, False, MELRADEXCommon.EventSeverity.Event_None, MELRADEXCommon.EventCategory.None, Exception, Suffix)
     ' Buffered lines from all threads are written out only for errors and worse.
     If cMELRADEX.MELRADEX_ThreadException.EventSeverity >= MELRADEXCommon.EventSeverity.Event_Exception Then
       cMELRADEX.cMELRADEXLog.FlushBufferedLinesAllThreads()
@@ -291,7 +291,7 @@ Module MELRADEXMsgManager4
   End Sub
 
   Friend Sub MELRADEX_AssertNotify(Exception As Exception, Optional Desc As String = "", Optional Suffix As String = "", Optional OptIcon As MsgBoxStyle = MsgBoxStyle.Critical)
-    cMELRADEX.MELRADEX_ErrAttach(0, Desc, True, False, -1, False, CType(0, MELRADEXCommon.EventSeverity), CType(0, MELRADEXCommon.EventCategory), Exception, Suffix)
+    cMELRADEX.MELRADEX_ErrAttach(0, Desc, True, False, -1, False, MELRADEXCommon.EventSeverity.Event_None, MELRADEXCommon.EventCategory.None, Exception, Suffix)
     If cMELRADEX.MELRADEX_ThreadException.ErrNumber <> 0 Then
       cMELRADEX.cMELRADEXLog.FlushBufferedLinesAllThreads()
     End If

@@ -37,7 +37,7 @@ Public Class SyncLockStatusAppInitialize
       ServiceSet = AppInitUtil.GetConfiguredComServiceSet(cMELRADEX)
 
       Dim LocalConfig As MELRADEXComConfigLib.ServiceConfig = _
-        ServiceSet.clsMELRADEXComConfig.FindOrCreateServiceConfig(System.Environment.MachineName, "", PelneVex.MFTEnums.AgentConfig_Flags.Server, CType(2, PelneVex.MFTEnums.BindingTypes), CType(0, PelneVex.MFTEnums.EncryptionTypes), 0, CType(0, PelneVex.MFTEnums.Server_ServiceConfigsFlags))
+        ServiceSet.clsMELRADEXComConfig.FindOrCreateServiceConfig(System.Environment.MachineName, "", PelneVex.MFTEnums.AgentConfig_Flags.Server, PelneVex.MFTEnums.BindingTypes.NetTcp, PelneVex.MFTEnums.EncryptionTypes.UseDefault, 0, PelneVex.MFTEnums.Server_ServiceConfigsFlags.None)
 
       ' Needs ServiceSet from above, so this step must not move before GetConfiguredComServiceSet.
       g_ClientConfig = New SelriTo.MELRADEXClientConfig(cMELRADEX, ServiceSet, g_WPFThemes, g_Servers, NotifyIcon, Dispatcher, ClientAppIcon)

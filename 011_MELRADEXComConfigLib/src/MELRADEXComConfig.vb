@@ -24,7 +24,7 @@ Public Class MELRADEXComConfig
                 m_DB.AcceptChanges()
             End If
         Catch ex As Exception
-            m_Common.MELRADEX_ErrAttach(0, "", True, False, -1, False, CType(0, EventSeverity), CType(0, EventCategory), ex, "")
+            m_Common.MELRADEX_ErrAttach(0, "", True, False, -1, False, EventSeverity.Event_None, EventCategory.None, ex, "")
             Throw
         Finally
             m_Common.MELRADEX_RoutinePop(RoutineLevel)
@@ -66,7 +66,7 @@ Public Class MELRADEXComConfig
                 Return Config
             End SyncLock
         Catch ex As Exception
-            m_Common.MELRADEX_ErrAttach(0, "", True, False, -1, False, CType(0, EventSeverity), CType(0, EventCategory), ex, "")
+            m_Common.MELRADEX_ErrAttach(0, "", True, False, -1, False, EventSeverity.Event_None, EventCategory.None, ex, "")
             Throw
         Finally
             m_Common.MELRADEX_RoutinePop(RoutineLevel)
@@ -86,7 +86,7 @@ Public Class MELRADEXComConfig
                 m_DB.ServiceConfigs.Rows.Find(ServiceConfigId)?.Delete()
             End SyncLock
         Catch ex As Exception
-            m_Common.MELRADEX_ErrAttach(0, "", True, False, -1, False, CType(0, EventSeverity), CType(0, EventCategory), ex, "")
+            m_Common.MELRADEX_ErrAttach(0, "", True, False, -1, False, EventSeverity.Event_None, EventCategory.None, ex, "")
             Throw
         Finally
             m_Common.MELRADEX_RoutinePop(RoutineLevel)
@@ -104,7 +104,7 @@ Public Class MELRADEXComConfig
                 m_DB.AcceptChanges()
             End SyncLock
         Catch ex As Exception
-            m_Common.MELRADEX_ErrAttach(0, "", True, False, -1, False, CType(0, EventSeverity), CType(0, EventCategory), ex, "")
+            m_Common.MELRADEX_ErrAttach(0, "", True, False, -1, False, EventSeverity.Event_None, EventCategory.None, ex, "")
             Throw
         Finally
             m_Common.MELRADEX_RoutinePop(RoutineLevel)
@@ -123,7 +123,7 @@ Public Class MELRADEXComConfig
                 Next
             End SyncLock
         Catch ex As Exception
-            m_Common.MELRADEX_ErrAttach(0, "", True, False, -1, False, CType(0, EventSeverity), CType(0, EventCategory), ex, "")
+            m_Common.MELRADEX_ErrAttach(0, "", True, False, -1, False, EventSeverity.Event_None, EventCategory.None, ex, "")
             Throw
         Finally
             m_Common.MELRADEX_RoutinePop(RoutineLevel)
@@ -142,7 +142,7 @@ Public Class MELRADEXComConfig
             Copy.AcceptChanges()
             Return Copy
         Catch ex As Exception
-            m_Common.MELRADEX_ErrAttach(0, "", True, False, -1, False, CType(0, EventSeverity), CType(0, EventCategory), ex, "")
+            m_Common.MELRADEX_ErrAttach(0, "", True, False, -1, False, EventSeverity.Event_None, EventCategory.None, ex, "")
             Throw
         Finally
             m_Common.MELRADEX_RoutinePop(RoutineLevel)

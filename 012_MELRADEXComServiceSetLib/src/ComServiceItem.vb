@@ -139,7 +139,7 @@ Public Class ComServiceItem
             If Len(Request.RequestorMachine) = 0 Then Request.RequestorMachine = DorleTra.MachineName.LocalMachine.ComputerName
             StatusCall(Function(c) c.Subscribe(Request))
         Catch ex As Exception
-            m_Set.Common.MELRADEX_ErrAttach(0, "", True, False, -1, False, CType(0, EventSeverity), CType(0, EventCategory), ex, "")
+            m_Set.Common.MELRADEX_ErrAttach(0, "", True, False, -1, False, EventSeverity.Event_None, EventCategory.None, ex, "")
             Throw
         Finally
             m_Set.Common.MELRADEX_RoutinePop(RoutineLevel)
@@ -152,7 +152,7 @@ Public Class ComServiceItem
             RoutineLevel = m_Set.Common.MELRADEX_RoutinePush(Me.ModuleName & ".StatusGetServiceStatus", -2)
             Return StatusCall(Function(c) c.GetServiceStatus(Guid.Empty, m_Set.Common.MELRADEXProgramId, DorleTra.MachineName.LocalMachine.ComputerName, MELRADEXCommon.MELRADEX_ProductVersion(), 0))
         Catch ex As Exception
-            m_Set.Common.MELRADEX_ErrAttach(0, "", True, False, -1, False, CType(0, EventSeverity), CType(0, EventCategory), ex, "")
+            m_Set.Common.MELRADEX_ErrAttach(0, "", True, False, -1, False, EventSeverity.Event_None, EventCategory.None, ex, "")
             Throw
         Finally
             m_Set.Common.MELRADEX_RoutinePop(RoutineLevel)
@@ -165,7 +165,7 @@ Public Class ComServiceItem
             RoutineLevel = m_Set.Common.MELRADEX_RoutinePush(Me.ModuleName & ".StatusSendCommand", -2)
             StatusCall(Function(c) c.SendCommand(Request))
         Catch ex As Exception
-            m_Set.Common.MELRADEX_ErrAttach(0, "", True, False, -1, False, CType(0, EventSeverity), CType(0, EventCategory), ex, "")
+            m_Set.Common.MELRADEX_ErrAttach(0, "", True, False, -1, False, EventSeverity.Event_None, EventCategory.None, ex, "")
             Throw
         Finally
             m_Set.Common.MELRADEX_RoutinePop(RoutineLevel)
@@ -189,7 +189,7 @@ Public Class ComServiceItem
                         If Channel.State = CommunicationState.Opened Then Channel.Close(TimeSpan.FromSeconds(2)) Else Channel.Abort()
                     Catch ex As Exception
                         ' A channel that does not close is aborted; its failure goes to the trace.
-                        m_Set.Common.MELRADEX_ErrAttach(0, "", True, False, -1, False, CType(0, EventSeverity), CType(0, EventCategory), ex, "")
+                        m_Set.Common.MELRADEX_ErrAttach(0, "", True, False, -1, False, EventSeverity.Event_None, EventCategory.None, ex, "")
                         Channel.Abort()
                     End Try
                 End If
@@ -198,7 +198,7 @@ Public Class ComServiceItem
             End SyncLock
             If RaiseConnectionLost Then Lost(New CommunicationException(ComServerName))
         Catch ex As Exception
-            m_Set.Common.MELRADEX_ErrAttach(0, "", True, False, -1, False, CType(0, EventSeverity), CType(0, EventCategory), ex, "")
+            m_Set.Common.MELRADEX_ErrAttach(0, "", True, False, -1, False, EventSeverity.Event_None, EventCategory.None, ex, "")
             Throw
         Finally
             m_Set.Common.MELRADEX_RoutinePop(RoutineLevel)

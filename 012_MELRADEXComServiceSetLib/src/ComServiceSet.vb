@@ -100,7 +100,7 @@ Public Class ComServiceSet
                     Names = Service.StatusGetConfiguration(CommandRequest.GetConfigurationOptions.Schedulers)
                 Catch ex As Exception
                     ' A service that does not answer is passed over; its failure goes to the trace.
-                    Common.MELRADEX_ErrAttach(0, "", True, False, -1, False, CType(0, EventSeverity), CType(0, EventCategory), ex, "")
+                    Common.MELRADEX_ErrAttach(0, "", True, False, -1, False, EventSeverity.Event_None, EventCategory.None, ex, "")
                     Continue For
                 End Try
                 If (Service.ServiceConfigsFlags And Server_ServiceConfigsFlags.Scheduler) <> 0 AndAlso Not Schedulers.Contains(Service) Then Schedulers.Add(Service)
@@ -111,7 +111,7 @@ Public Class ComServiceSet
             Next
             Return Schedulers
         Catch ex As Exception
-            Common.MELRADEX_ErrAttach(0, "", True, False, -1, False, CType(0, EventSeverity), CType(0, EventCategory), ex, "")
+            Common.MELRADEX_ErrAttach(0, "", True, False, -1, False, EventSeverity.Event_None, EventCategory.None, ex, "")
             Throw
         Finally
             Common.MELRADEX_RoutinePop(RoutineLevel)
@@ -134,7 +134,7 @@ Public Class ComServiceSet
                                                                  RaiseEvent AgentDiscovered(Service)
                                                              End Sub)
         Catch ex As Exception
-            Common.MELRADEX_ErrAttach(0, "", True, False, -1, False, CType(0, EventSeverity), CType(0, EventCategory), ex, "")
+            Common.MELRADEX_ErrAttach(0, "", True, False, -1, False, EventSeverity.Event_None, EventCategory.None, ex, "")
             Throw
         Finally
             Common.MELRADEX_RoutinePop(RoutineLevel)
@@ -153,7 +153,7 @@ Public Class ComServiceSet
                     Answered?.Invoke(Service)
                 Catch ex As Exception
                     ' A service that does not answer is passed over until the next round; its failure goes to the trace.
-                    Common.MELRADEX_ErrAttach(0, "", True, False, -1, False, CType(0, EventSeverity), CType(0, EventCategory), ex, "")
+                    Common.MELRADEX_ErrAttach(0, "", True, False, -1, False, EventSeverity.Event_None, EventCategory.None, ex, "")
                 End Try
             Next
         Loop Until m_Disposed.WaitOne(AnnouncementSeconds * 1000)
