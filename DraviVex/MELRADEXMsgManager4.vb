@@ -185,7 +185,7 @@ Module MELRADEXMsgManager4
 
         Dim Insert As String
         Dim TempMsg As String = ""
-        Dim Juncture As Integer
+        Dim CurIndex As Integer
         Dim OrdinalArg As String
         Dim IntlMsg As String = ""
 
@@ -225,11 +225,11 @@ Module MELRADEXMsgManager4
         Catch ex As System.FormatException        ' If improper Formatting Syntax - easiest way to get replacement by ordinal
             ' When String.Format rejects the text, each "{n}" is replaced literally by the n-th
             ' insert. Placeholders with a format part, such as "{0:d}", are left unchanged.
-            Juncture = 0
+            CurIndex = 0
             Dim InsertString As String = ""
             Dim IntlInsertString As String = ""
             For Each Insert In Inserts
-                OrdinalArg = "{" & CStr(Juncture) & "}"
+                OrdinalArg = "{" & CStr(CurIndex) & "}"
                 TempMsg = Replace(MELRADEX_Msg, OrdinalArg, Insert) ' Recognize omitted replacement                         
                 If TempMsg = MELRADEX_Msg Then
                     InsertString &= " " & Insert
@@ -246,7 +246,7 @@ Module MELRADEXMsgManager4
                     End If
                 End If
 
-                Juncture += 1    ' Point to next arg
+                CurIndex += 1    ' Point to next arg
             Next
 
             MELRADEX_Msg &= InsertString

@@ -128,7 +128,7 @@ Public Class ComServiceSet
         Dim RoutineLevel As Int32
         Try
             RoutineLevel = Common.MELRADEX_RoutinePush(Me.ModuleName & ".ListenForAnnouncements", -2)
-            Dim Unused = LocalServiceItem
+            FindOrCreateServiceItem(MachineName.LocalMachine.ComputerName)
             PollServices(Function(i) Not i.StatusConnected, Sub(Service)
                                                                  Service.AutoDiscovered = Service.Config Is Nothing
                                                                  RaiseEvent AgentDiscovered(Service)

@@ -175,20 +175,20 @@ Module MELRADEXMsgManager4
             Dim CurIndex As Integer = 0
             Dim TrailingInserts As String = ""
             Dim MsgTextTrailingInserts As String = ""
-            Dim Instance As String
+            Dim NewMsg As String
             For Each Insert As String In Inserts
-                Instance = Replace(MELRADEX_Msg, "{" & CurIndex & "}", Insert)
-                If Instance = MELRADEX_Msg Then
+                NewMsg = Replace(MELRADEX_Msg, "{" & CurIndex & "}", Insert)
+                If NewMsg = MELRADEX_Msg Then
                     TrailingInserts &= " " & Insert
                 Else
-                    MELRADEX_Msg = Instance
+                    MELRADEX_Msg = NewMsg
                 End If
                 If Len(MsgText) > 0 Then
-                    Instance = Replace(MsgText, "{" & CurIndex & "}", Insert)
-                    If Instance = MsgText Then
+                    NewMsg = Replace(MsgText, "{" & CurIndex & "}", Insert)
+                    If NewMsg = MsgText Then
                         MsgTextTrailingInserts &= " " & Insert
                     Else
-                        MsgText = Instance
+                        MsgText = NewMsg
                     End If
                 End If
                 CurIndex += 1

@@ -559,7 +559,7 @@ Public Class MELRADEXPathInfo
   Public Function LocalPath() As String
     Dim strTemp As String = String.Empty
     Dim ptrShareInfo As IntPtr = IntPtr.Zero
-    Dim melradex As MELRADEXPathInfo
+    Dim UNCInfo As MELRADEXPathInfo
 
     Try
       If (String.IsNullOrEmpty(m_LocalPath) = False) Then Exit Function
@@ -578,10 +578,10 @@ Public Class MELRADEXPathInfo
           ' We have a local machine UNC address
           Me.m_LocalPath = strTemp
           ' - the share info structure has the drive letter and path.
-          melradex = New MELRADEXPathInfo(strTemp, False, False, 0, False, 0, "")
+          UNCInfo = New MELRADEXPathInfo(strTemp, False, False, 0, False, 0, "")
           ' The share name is DriveOrShare minus "\\", the server and "\". For "\\me\docs" that is
           ' "docs". Level 2 returns SHARE_INFO_2.
-          Me.m_LastError = NetShareGetInfo(melradex.ServerName(True), melradex.DriveOrShare(False).Substring(melradex.ServerName(False).Length + 3), 2, ptrShareInfo)
+          Me.m_LastError = NetShareGetInfo(UNCInfo.ServerName(True), UNCInfo.DriveOrShare(False).Substring(UNCInfo.ServerName(False).Length + 3), 2, ptrShareInfo)
           If (m_LastError <> 0) Then
             '1. error messages are in winerror.h
             '2419 = net server may not be started, or access is denied
@@ -597,7 +597,7 @@ Public Class MELRADEXPathInfo
           ' With shi2_path "D:\Docs", the path "\\me\docs\a\b.txt" becomes "D:\Docs" + "\a\" +
           ' "b.txt".
           Me.m_LocalPath = sinfo.shi2_path.TrimEnd("\"c)
-          Me.m_LocalPath = Me.m_LocalPath + melradex.Directory() + melradex.FileNameAndExt()
+          Me.m_LocalPath = Me.m_LocalPath + UNCInfo.Directory() + UNCInfo.FileNameAndExt()
         Else
           Me.m_LocalPath = strTemp
         End If

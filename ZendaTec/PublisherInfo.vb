@@ -315,8 +315,8 @@ Public Class PublisherInfo
                 Dim OutOfRoom As Boolean = False
                 'Remove extra locks from view
                 For X As Integer = LockStatusSent.Count - 1 To 0 Step -1
-                    Dim LockStatus0 As LockStatus = LockStatusSent.Values(X)
-                    If Not LockStatusList.ContainsKey(LockStatus0.LockId) Then
+                    Dim SentLock As LockStatus = LockStatusSent.Values(X)
+                    If Not LockStatusList.ContainsKey(SentLock.LockId) Then
                         ' A lock the client has but the publisher no longer holds is sent as an
                         ' entry with only its LockId set, then dropped from the sent record.
                         Dim LockStatus As New LockStatus
@@ -328,36 +328,36 @@ Public Class PublisherInfo
                         End If
                         locksStatuses.Add(LockStatus)
                         BytesAvail -= Sz
-                        LockStatusSent.Remove(LockStatus0.LockId)
+                        LockStatusSent.Remove(SentLock.LockId)
                     End If
                 Next
 
                 'Add locks to client view
-                For Each LockStatusY As LockStatus In Me.LockStatusList.Values
+                For Each CurrentLock As LockStatus In Me.LockStatusList.Values
                     ' A lock already sent is sent again only when its NextLockTestTime is later
                     ' than the copy the client has.
-                    Dim LockStatusYY As LockStatus = Nothing
-                    If LockStatusSent.TryGetValue(LockStatusY.LockId, LockStatusYY) Then
-                        If LockStatusY.NextLockTestTime > LockStatusYY.NextLockTestTime Then
-                            Dim Sz As Integer = LockStatusY.ClassSize
+                    Dim SentLock As LockStatus = Nothing
+                    If LockStatusSent.TryGetValue(CurrentLock.LockId, SentLock) Then
+                        If CurrentLock.NextLockTestTime > SentLock.NextLockTestTime Then
+                            Dim Sz As Integer = CurrentLock.ClassSize
                             If Sz > BytesAvail Then
                                 OutOfRoom = True
                                 Exit For
                             End If
-                            Dim LockStatus As LockStatus = LockStatusY.Clone
+                            Dim LockStatus As LockStatus = CurrentLock.Clone
                             locksStatuses.Add(LockStatus)
                             BytesAvail -= Sz
                             ' The record keeps the clone that was sent, so the next comparison is
                             ' against what the client holds.
                             LockStatusSent(LockStatus.LockId) = LockStatus
                         End If
-                    ElseIf AllLocks OrElse (LockStatusY.BlockedUsers IsNot Nothing AndAlso LockStatusY.BlockedUsers.Count <> 0) OrElse (LockStatusY.Flags And LockStatus.LockStatus_Flags.MultipleLocks) <> 0 Then
-                        Dim Sz As Integer = LockStatusY.ClassSize
+                    ElseIf AllLocks OrElse (CurrentLock.BlockedUsers IsNot Nothing AndAlso CurrentLock.BlockedUsers.Count <> 0) OrElse (CurrentLock.Flags And LockStatus.LockStatus_Flags.MultipleLocks) <> 0 Then
+                        Dim Sz As Integer = CurrentLock.ClassSize
                         If Sz > BytesAvail Then
                             OutOfRoom = True
                             Exit For
                         End If
-                        Dim LockStatus As LockStatus = LockStatusY.Clone
+                        Dim LockStatus As LockStatus = CurrentLock.Clone
                         locksStatuses.Add(LockStatus)
                         BytesAvail -= Sz
                         LockStatusSent.Add(LockStatus.LockId, LockStatus)
