@@ -51,7 +51,7 @@ Partial Public Class MELRADEXAdoNet
                 ' Values are set by position, so the command must already hold at least as
                 ' many parameters as Params has elements.
                 For I = LBound(Params) To UBound(Params)
-                    SQLCommand.Parameters(I).Value = If(Params(I) Is Nothing, DBNull.Value, Params(I))
+                    SQLCommand.Parameters(I).Value = If(Params(I), DBNull.Value)
                 Next
             End If
 
@@ -82,7 +82,7 @@ Partial Public Class MELRADEXAdoNet
         Try
             If Params IsNot Nothing Then
                 For I = LBound(Params) To UBound(Params)
-                    OleCommand.Parameters(I).Value = If(Params(I) Is Nothing, DBNull.Value, Params(I))
+                    OleCommand.Parameters(I).Value = If(Params(I), DBNull.Value)
                 Next
             End If
 
@@ -166,7 +166,7 @@ Partial Public Class MELRADEXAdoNet
                         'Set the source to the Data table and column
                         If ParamSrcColumn Is Nothing Then
                             'Use the direct parameter value
-                            .Value = If(Params(I) Is Nothing, DBNull.Value, Params(I))
+                            .Value = If(Params(I), DBNull.Value)
                             .SourceColumnNullMapping = False
                         Else
                             ' Here ParamSrcColumn must be as long as Params. Each entry is
