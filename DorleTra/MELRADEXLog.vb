@@ -783,8 +783,9 @@ Public Class MELRADEXLog
       End If
 
     Catch Ex As Exception
-      ' Any failure while writing turns logging off. LogStop re-enters the mutex this thread
-      ' already holds.
+      ' Any failure while writing closes the file and turns logging off, so LogStop writes no
+      ' closing lines to the writer that failed. Both re-enter the mutex this thread already holds.
+      CloseLogFile()
       LogStop()
     End Try
 
