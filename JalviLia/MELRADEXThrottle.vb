@@ -782,52 +782,56 @@ Public Class MELRADEXThrottle
                 Me.PrepJobTracing(clsMELRADEX, TraceMsg, LogDetailLevel)
             End If
 
-            If Not TransStats Is Nothing Then
-                With TransStats
-                    Dim JobEndpointStats As EndpointStatsForJob = Nothing
-                    If EndpointStats IsNot Nothing Then
-                        .JobEndpointDict.TryGetValue(Machine, JobEndpointStats)
-                    End If
-                    If JobEndpointStats IsNot Nothing Then
-                        ' The properties passed ByRef are copied back when ThrottleWrite returns,
-                        ' so updated write times and byte counts are stored on the entry.
-                        Me.ThrottleWrite(EncodedBytesWritten, .LimitBytesPerMS, JobEndpointStats.LimitDynBytesPerMS, _
-                                         JobEndpointStats.LastWriteStartTime, _
-                                         JobEndpointStats.LastWriteReadBytes, _
-                                         JobEndpointStats.BytesInInterval, .TransStats.JobId, Machine, _
-                                         clsMELRADEX, TraceMsg, LogDetailLevel, CurrentTime, SleepInterval)
-                        ' After a write throttled per job endpoint, the job-wide timing is
-                        ' cleared. A later write with no endpoint restarts the job-wide
-                        ' measurement with no delay.
-                        .LastWriteStartTime = 0
-                        .LastWriteReadBytes = 0
-                    Else
+            ' The write timing and byte counts are shared with reads and the timer, so they are
+            ' throttled under the same lock.
+            SyncLock Me.m_LockObj
+                If Not TransStats Is Nothing Then
+                    With TransStats
+                        Dim JobEndpointStats As EndpointStatsForJob = Nothing
+                        If EndpointStats IsNot Nothing Then
+                            .JobEndpointDict.TryGetValue(Machine, JobEndpointStats)
+                        End If
+                        If JobEndpointStats IsNot Nothing Then
+                            ' The properties passed ByRef are copied back when ThrottleWrite returns,
+                            ' so updated write times and byte counts are stored on the entry.
+                            Me.ThrottleWrite(EncodedBytesWritten, .LimitBytesPerMS, JobEndpointStats.LimitDynBytesPerMS, _
+                                             JobEndpointStats.LastWriteStartTime, _
+                                             JobEndpointStats.LastWriteReadBytes, _
+                                             JobEndpointStats.BytesInInterval, .TransStats.JobId, Machine, _
+                                             clsMELRADEX, TraceMsg, LogDetailLevel, CurrentTime, SleepInterval)
+                            ' After a write throttled per job endpoint, the job-wide timing is
+                            ' cleared. A later write with no endpoint restarts the job-wide
+                            ' measurement with no delay.
+                            .LastWriteStartTime = 0
+                            .LastWriteReadBytes = 0
+                        Else
+                            Me.ThrottleWrite(EncodedBytesWritten, .LimitBytesPerMS, .LimitDynBytesPerMS, _
+                                             .LastWriteStartTime, _
+                                             .LastWriteReadBytes, _
+                                             .BytesInInterval, .TransStats.JobId, .TransStats.URIPath, _
+                                             clsMELRADEX, TraceMsg, LogDetailLevel, CurrentTime, SleepInterval)
+                        End If
+                    End With
+                End If
+
+                If Not EndpointStats Is Nothing Then
+                    With EndpointStats
                         Me.ThrottleWrite(EncodedBytesWritten, .LimitBytesPerMS, .LimitDynBytesPerMS, _
-                                         .LastWriteStartTime, _
-                                         .LastWriteReadBytes, _
+                                         .LastWriteStartTime, .LastWriteReadBytes, _
                                          .BytesInInterval, .TransStats.JobId, .TransStats.URIPath, _
                                          clsMELRADEX, TraceMsg, LogDetailLevel, CurrentTime, SleepInterval)
-                    End If
-                End With
-            End If
+                    End With
+                End If
 
-            If Not EndpointStats Is Nothing Then
-                With EndpointStats
+                ' The system entry is throttled on every write, including messages without a JobId or
+                ' without a destination machine.
+                With Me.m_TransStatsForSystem
                     Me.ThrottleWrite(EncodedBytesWritten, .LimitBytesPerMS, .LimitDynBytesPerMS, _
                                      .LastWriteStartTime, .LastWriteReadBytes, _
                                      .BytesInInterval, .TransStats.JobId, .TransStats.URIPath, _
                                      clsMELRADEX, TraceMsg, LogDetailLevel, CurrentTime, SleepInterval)
                 End With
-            End If
-
-            ' The system entry is throttled on every write, including messages without a JobId or
-            ' without a destination machine.
-            With Me.m_TransStatsForSystem
-                Me.ThrottleWrite(EncodedBytesWritten, .LimitBytesPerMS, .LimitDynBytesPerMS, _
-                                 .LastWriteStartTime, .LastWriteReadBytes, _
-                                 .BytesInInterval, .TransStats.JobId, .TransStats.URIPath, _
-                                 clsMELRADEX, TraceMsg, LogDetailLevel, CurrentTime, SleepInterval)
-            End With
+            End SyncLock
 
             If Not TraceMsg Is Nothing Then
                 If Not TransStats Is Nothing Then
