@@ -761,6 +761,7 @@ Partial Public Class MELRADEXAdoNet
          End If
       Catch ex As Exception
          MELRADEX_AssertErrAttach(ex, "", "")
+         Throw
       Finally
          cMELRADEX.MELRADEX_RoutinePop(MsgId)
          ClassLock.ReleaseMutex()
