@@ -212,7 +212,9 @@ Partial Public Class MELRADEXAdoNet
                 Catch Ex As Exception
                     MELRADEX_AssertErrAttach(Ex, "Aborting use of TransactionScope. ")
                     ' A failed scope start switches this instance to plain ADO.NET transactions
-                    ' for good. Execution then falls through to start one of those below.
+                    ' for good. The scope this level pushed is disposed, so it is no longer
+                    ' ambient, and execution falls through to start one of those below.
+                    If m_TransactionScope.Count > m_TransNestIndex Then m_TransactionScope.Pop.Dispose()
                     m_UseTransactionScope = False
                 End Try
                 If m_UseTransactionScope Then
