@@ -423,8 +423,12 @@ Partial Public Class MELRADEXAdoNet
                 Catch ExN As Exception
                     MELRADEX_AssertErrAttach(ExN)
                 End Try
+            ElseIf m_TransNestIndex >= 0 AndAlso m_SQLServer Then
+                ' The failed level's entry is dropped with its level, so no later call uses it.
+                m_SQLTransaction.RemoveAt(m_TransNestIndex)
             End If
-            m_TransNestIndex -= 1
+            ' The OLE branch lowers the level before its rollback, so it is not lowered again.
+            If m_UseTransactionScope OrElse m_SQLServer Then m_TransNestIndex -= 1
 
         Finally
             If cMELRADEX.cMELRADEXLog.LogIsActive Then _
