@@ -207,7 +207,7 @@ Partial Public Class MELRADEXAdoNet
             End If
          Else
             If OleAdapter Is Nothing Then
-               DataAdapterInit(Tbl, False, SQLAdapter, OleAdapter, False, "")
+               DataAdapterInit(Tbl, True, SQLAdapter, OleAdapter, False, "")
             End If
             If OleDBConnection Is Nothing OrElse OleDBConnection.State <> ConnectionState.Open Then
                OpenDatabase("", False, True)
