@@ -521,7 +521,7 @@ Partial Public Class MELRADEXCommon
         If Decimals >= 0 Then
             MELRADEX_Round = CDec(CInt(CDbl(Value) * 10 ^ Decimals) / 10 ^ Decimals)
         Else
-            MELRADEX_Round = CDec(CInt(CDbl(Value) / 10 ^ Decimals) * 10 ^ Decimals)
+            MELRADEX_Round = CDec(CInt(CDbl(Value) / 10 ^ -Decimals) * 10 ^ -Decimals)
         End If
     End Function
 

@@ -106,6 +106,7 @@ Public Class DorleTraTests
     Assert.Equal(-1, Common.MELRADEX_HexToInteger("FFFFFFFF"))
     Assert.Equal("1:01:01:01", Common.MELRADEX_FormatDuration(90061, True))
     Assert.Equal("0:02:00", Common.MELRADEX_FormatDuration(119.6))
+    Assert.Equal(1200D, Common.MELRADEX_Round(1234D, -2))
   End Sub
 
   <Fact>
