@@ -85,39 +85,41 @@ Partial Public Class MELRADEXCommon
             ' Windows numbers the first weekday from 0 for Monday to 6 for Sunday.
             Locale1stWeekday = CInt(MELRADEX_CstrToVBstr(sLocale))
 
-            sLocale = StrDup(4, " ")
+            ' A locale's day name may take up to 80 characters with its null, as "lun." already
+            ' needs 5, so each name gets a buffer of that size.
+            sLocale = StrDup(80, " ")
             LcType = LocaleTypes.LOCALE_SABBREVDAYNAME1
             GetLocaleInfo(LocaleDefaultType.LOCALE_USER_DEFAULT, LcType, sLocale, Len(sLocale))
             ' SABBREVDAYNAME1 is Monday, so index 0 holds Monday and the array follows the same
             ' numbering as Locale1stWeekday.
             LocaleAbbrWeekdays(0) = Trim(MELRADEX_CstrToVBstr(sLocale))
 
-            sLocale = StrDup(4, " ")
+            sLocale = StrDup(80, " ")
             LcType = LocaleTypes.LOCALE_SABBREVDAYNAME2
             GetLocaleInfo(LocaleDefaultType.LOCALE_USER_DEFAULT, LcType, sLocale, Len(sLocale))
             LocaleAbbrWeekdays(1) = Trim(MELRADEX_CstrToVBstr(sLocale))
 
-            sLocale = StrDup(4, " ")
+            sLocale = StrDup(80, " ")
             LcType = LocaleTypes.LOCALE_SABBREVDAYNAME3
             GetLocaleInfo(LocaleDefaultType.LOCALE_USER_DEFAULT, LcType, sLocale, Len(sLocale))
             LocaleAbbrWeekdays(2) = Trim(MELRADEX_CstrToVBstr(sLocale))
 
-            sLocale = StrDup(4, " ")
+            sLocale = StrDup(80, " ")
             LcType = LocaleTypes.LOCALE_SABBREVDAYNAME4
             GetLocaleInfo(LocaleDefaultType.LOCALE_USER_DEFAULT, LcType, sLocale, Len(sLocale))
             LocaleAbbrWeekdays(3) = Trim(MELRADEX_CstrToVBstr(sLocale))
 
-            sLocale = StrDup(4, " ")
+            sLocale = StrDup(80, " ")
             LcType = LocaleTypes.LOCALE_SABBREVDAYNAME5
             GetLocaleInfo(LocaleDefaultType.LOCALE_USER_DEFAULT, LcType, sLocale, Len(sLocale))
             LocaleAbbrWeekdays(4) = Trim(MELRADEX_CstrToVBstr(sLocale))
 
-            sLocale = StrDup(4, " ")
+            sLocale = StrDup(80, " ")
             LcType = LocaleTypes.LOCALE_SABBREVDAYNAME6
             GetLocaleInfo(LocaleDefaultType.LOCALE_USER_DEFAULT, LcType, sLocale, Len(sLocale))
             LocaleAbbrWeekdays(5) = Trim(MELRADEX_CstrToVBstr(sLocale))
 
-            sLocale = StrDup(4, " ")
+            sLocale = StrDup(80, " ")
             LcType = LocaleTypes.LOCALE_SABBREVDAYNAME7
             GetLocaleInfo(LocaleDefaultType.LOCALE_USER_DEFAULT, LcType, sLocale, Len(sLocale))
             LocaleAbbrWeekdays(6) = Trim(MELRADEX_CstrToVBstr(sLocale))
