@@ -130,9 +130,10 @@ Public Class IntegerFormatConverter
         If value Is Nothing OrElse (Not TypeOf value Is String) Then Return 0
         Dim stringValue As String = CType(value, String)
         Dim intvalue As Integer = 0
-        ' This parses with the current culture, not the binding culture. AllowThousands accepts
-        ' group separators, so "1,234" gives 1234 under en-US.
-        If Integer.TryParse(stringValue, Globalization.NumberStyles.AllowThousands, CultureInfo.CurrentCulture, intvalue) Then Return intvalue
+        ' This parses with the current culture, not the binding culture. Integer allows a sign and
+        ' surrounding spaces, and AllowThousands accepts group separators, so " -1,234" gives -1234
+        ' under en-US.
+        If Integer.TryParse(stringValue, Globalization.NumberStyles.Integer Or Globalization.NumberStyles.AllowThousands, CultureInfo.CurrentCulture, intvalue) Then Return intvalue
         Return value
     End Function
 End Class
